@@ -1,0 +1,185 @@
+Imports Microsoft.VisualBasic.FileIO
+Imports System.Reflection
+Imports System.Resources
+Imports System.IO
+Imports C1.Win.C1FlexGrid
+Imports C1.C1Report
+Imports RBReports
+Imports System.Threading
+Imports ECM_Toolbox_Application
+Imports ComPortLogControl
+Imports SyvaRa
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Private Enum StatusEnum
+        Programming
+        CriticalProgramming
+        Stopped
+        LinkMode_Monitoring
+        CableTesting
+        WaitingForDisconnect
+        ProgrammingError
+        PrintingLabel
+        ProgrammingCompleted
+    End Enum
+
+    ''' <summary>
+    ''' Values are powers of two so several failures combine; VerificationPassed is zero, so test it
+    ''' by equality.
+    ''' </summary>
+    <Flags()> _
+    Private Enum VerificationRecoveryStatus
+        VerificationPassed = 0
+        VerificationFailed = 1
+        RecoveryFileNotFound = 2
+        RecoveryFileLoadFailure = 4
+        RecoveryFileSaveFailure = 8
+        MotorDidNotRespond = 16
+        MotorFlashRequired = 32
+    End Enum
+
+    Private Sub mnuToolsReadProgModFirmwareRev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolsReadProgModFirmwareRev.Click
+        Dim tibVersion As Integer
+
+        tibVersion = 0
+
+        ' Without an application or port there is nothing to connect to, so the cursor is left
+        ' unchanged.
+        If App Is Nothing OrElse App.ComPort Is Nothing Then
+            MessageBox.Show(resManager.GetString("strUnableToAttemptConnectionToProgrammingInterfaceModule") & ControlChars.NewLine & ControlChars.NewLine & _
+                resManager.GetString("strCheckCommPortSettingsAndTryAgain"), resManager.GetString("strProgInterfaceModuleFirmwareVersion"), MessageBoxButtons.OK)
+            Exit Sub
+        Else
+            Cursor = Cursors.WaitCursor
+            With App.ComPort
+                ' Clearing first ensures the error text shown below comes only from this attempt.
+                .ClearErrorMessage()
+                .ConnectToPI(True, False)
+                ' --- attempt to read TIB version --- '
+                tibVersion = .ReportTIBVersion()
+                ' Zero is treated as a failed read.
+                If tibVersion = 0 Then
+                    ' The wait cursor is reset before the modal box so it does not persist while
+                    ' the message is shown.
+                    Cursor = Cursors.Default
+                    MessageBox.Show(resManager.GetString("strUnableToReadProgrammingInterfaceModuleFirmwareVersion") & ControlChars.NewLine & ControlChars.NewLine & _
+                        App.ComPort.ErrorMessage, resManager.GetString("strProgInterfaceModuleFirmwareVersion"), MessageBoxButtons.OK)
+                    ' Both outcomes disconnect, so the port is released for the next operation.
+                    .Disconnect(False)
+                Else
+                    Cursor = Cursors.Default
+                    MessageBox.Show(resManager.GetString("strTheFirmwareVersionInTheCurrentlyConnectedProgrammingInterfaceModuleIs") & ControlChars.NewLine & ControlChars.NewLine & _
+                        tibVersion.ToString(), resManager.GetString("strProgInterfaceModuleFirmwareVersion"), MessageBoxButtons.OK)
+                    .Disconnect(False)
+                End If
+
+            End With
+        End If
+    End Sub
+
+    Private Sub mnuToolsReadMotorFirmwareRev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolsReadMotorFirmwareRev.Click
+        Dim sRevision As String
+
+        sRevision = ""
+
+        If App Is Nothing OrElse App.ComPort Is Nothing Then
+            MessageBox.Show(resManager.GetString("strUnableToAttemptConnectionToMotor") & ControlChars.NewLine & ControlChars.NewLine & _
+                resManager.GetString("strCheckCommPortSettingsAndTryAgain"), resManager.GetString("strMotorFirmwareVersion"), MessageBoxButtons.OK)
+            Exit Sub
+        Else
+            Cursor = Cursors.WaitCursor
+            With App.ComPort
+                .ClearErrorMessage()
+                .ConnectToPI(True, False)
+                ' --- attempt to read motor firmware version --- '
+                If Not .ReadFirmwareVersion(sRevision, True) Then
+                    Cursor = Cursors.Default
+                    MessageBox.Show(resManager.GetString("strUnableToReadMotorFirmwareVersion") & ControlChars.NewLine & ControlChars.NewLine & _
+                        App.ComPort.ErrorMessage, resManager.GetString("strMotorFirmwareVersion"), MessageBoxButtons.OK)
+                    .Disconnect(False)
+                Else
+                    Cursor = Cursors.Default
+                    MessageBox.Show(resManager.GetString("strTheFirmwareVersionInTheCurrentlyConnectedMotorIs") & ControlChars.NewLine & ControlChars.NewLine & _
+                        sRevision, resManager.GetString("strMotorFirmwareVersion"), MessageBoxButtons.OK)
+                    .Disconnect(False)
+                End If
+
+            End With
+        End If
+    End Sub
+
+    Private Sub mnuToolsEditECMErrorMessages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolsEditECMErrorMessages.Click
+        ' The editor opens only after a correct password, and modally.
+        If PromptUserForPassword() Then
+            Dim frmEditMsgs As New frmECMErrorMessagesEditor
+            frmEditMsgs.ShowDialog()
+        End If
+    End Sub
+
+    Private Sub mnuOptionsRefreshProgramList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsRefreshProgramList.Click
+        RestartListPopulateTimer(100)
+    End Sub
+
+    Private Sub tmrBlink_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrBlink.Tick
+        ' --- toggle red-black --- '
+        If lblStatus.BackColor = DefaultBackColor Then
+            lblStatus.ForeColor = Color.Yellow
+            lblStatus.BackColor = Color.Red
+            lblStatusError.ForeColor = Color.Black
+            lblStatusError.BackColor = DefaultBackColor
+        Else
+            lblStatus.ForeColor = Color.Black
+            lblStatus.BackColor = DefaultBackColor
+            lblStatusError.ForeColor = Color.Yellow
+            lblStatusError.BackColor = Color.Red
+        End If
+    End Sub
+
+    Private Sub tmrMotorDisconnect_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrMotorDisconnect.Tick
+        If Not App.ComPort.TestCableConnections(64, CType(-1, UserMemory.ProductTypes)) Then
+            ' --- a bad cable or motor was disconnected, stop the program --- '
+            tmrMotorDisconnect.Stop()
+            tmrBlink.Stop()
+            UpdateStatus(StatusEnum.Stopped)
+        End If
+    End Sub
+
+    Private Sub RunPopulateTimerLogic()
+        ' RunWorkerAsync throws if the worker is already running, so a request during a run is
+        ' dropped.
+        If Not populateWorker.IsBusy Then
+            populateWorker.RunWorkerAsync()
+        End If
+    End Sub
+
+    Public Delegate Sub RunWorkerCompletedDelegate(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
+
+    Private Sub mnuHelpFactPgmrHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpFactPgmrHelp.Click
+        Help.ShowHelp(Me, HF, HelpNavigator.TableOfContents)
+    End Sub
+
+    Private Sub frmMain_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
+        ' With no mouse button down the request came from the keyboard and opens the contents;
+        ' otherwise the pointed-at control supplies a popup.
+        If Control.MouseButtons = 0 Then Help.ShowHelp(Me, HF, HelpNavigator.TableOfContents) : hlpevent.Handled = True : Exit Sub
+
+        ' GetChildAtPoint finds only direct children of the form, so a nested control shows its
+        ' container's tip.
+        Dim C As Control = GetChildAtPoint(PointToClient(hlpevent.MousePos))
+        Dim Tip As String = ToolTip1.GetToolTip(C)
+
+        If Tip <> "" Then
+            Help.ShowPopup(C, Tip, hlpevent.MousePos())
+        End If
+        ' Marked handled even without a tip, so no further help processing occurs.
+        hlpevent.Handled = True
+    End Sub
+
+    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
+        ' The license page is expected beside the running executable and opens in its associated
+        ' program.
+        System.Diagnostics.Process.Start(System.IO.Path.GetDirectoryName([System].Reflection.Assembly.GetEntryAssembly.Location) + "\license_agreement.htm")
+    End Sub
+End Class
