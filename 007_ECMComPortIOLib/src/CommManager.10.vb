@@ -7,8 +7,6 @@ Partial Public Class CommManager
 
 #Region "Private constants"
 
-    ' Keyboard SWITCH key code definitions...
-    Private Const SW_KEYCONST_L As Integer = &HF
 #End Region
 
 #Region "Private Variables"

@@ -6,18 +6,7 @@ Imports ComPortLogControl
 
 Partial Public Class CommManager
 
-   ''' <summary>
-   ''' Default X13 read wait in milliseconds, used when a caller passes -1 and by the data flash
-   ''' mode commands.
-   ''' </summary>
-   Private Const c_transmit_timeout As Int32 = 200
-   ''' <summary>
-   ''' Pause in milliseconds between the write and the read in V1 and ClimateTalk exchanges.
-   ''' </summary>
-   Private Const c_message_responsetime As Int32 = 60
    ' module-level FIELD VARIABLES:
-
-   Private Const SW_KEYCONST_L = &HF   '1111b INTERNAL constant used during mode return condition
 
 
    ' Protocol_V1 Packet Handling
@@ -26,7 +15,7 @@ Partial Public Class CommManager
          Return LogFalse("Motor Programming Module Not Connected.")
       End If
 
-      If comState = cState.PortNotActived Then
+      If comState = cState.NotActive Then
          Return LogFalse("COM Port Not Activated")
       End If
 
@@ -99,7 +88,7 @@ Partial Public Class CommManager
          Return LogFalse("Motor Programming Module Not Connected.")
       End If
 
-      If comState = cState.PortNotActived Then
+      If comState = cState.NotActive Then
          Return LogFalse("COM Port Not Activated")
       End If
 
@@ -130,7 +119,7 @@ Partial Public Class CommManager
          Return LogFalse("Motor Programming Module Not Connected.")
       End If
 
-      If comState = cState.PortNotActived Then
+      If comState = cState.NotActive Then
          Return LogFalse("COM Port Not Activated")
       End If
 
@@ -211,7 +200,7 @@ Partial Public Class CommManager
          Return Nothing
       End If
 
-      If comState = cState.PortNotActived Then
+      If comState = cState.NotActive Then
          LogFalse("COM Port Not Activated")
          Return Nothing
       End If
@@ -263,7 +252,7 @@ Partial Public Class CommManager
          Return LogFalse("Motor Programming Module Not Connected.")
       End If
 
-      If comState = cState.PortNotActived Then
+      If comState = cState.NotActive Then
          Return LogFalse("COM Port Not Activated")
       End If
 

@@ -18,8 +18,6 @@ Partial Public Class CommManager
 
     'X13 variables
 
-    'the current key press scan code strings
-    Private Const SW_KEYCONST_L As Integer = &HF
 
     ''' <summary>
     ''' Writes cmd, waits, then checks the reply against the response commands named in
@@ -47,7 +45,7 @@ Partial Public Class CommManager
             Return LogFalse("Motor Programming Module Not Connected.")
         End If
 
-        If comState = cState.PortClosedInit Then
+        If comState = cState.NotActive Then
             Return LogFalse("COM Port Not Activated")
         End If
 

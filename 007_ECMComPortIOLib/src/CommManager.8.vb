@@ -36,7 +36,7 @@ Partial Public Class CommManager
         ' The reply counts only when exactly ResponseMessageLength(pt) bytes arrive and byte 4
         ' echoes the command code; otherwise the error event is raised. Both sides of Or are
         ' evaluated, and index 4 is always inside the array.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -83,7 +83,7 @@ Partial Public Class CommManager
         ' This is the same 22 counts per rpm used by SetSpeedDemandV2 and RequestSpeedV2. Example:
         ' 1200 rpm gives 26400 / 256 = 103.125, sent as 103. From 2979 rpm upward the quotient
         ' reaches 256, and the And &HFF mask wraps it to a small value.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 1, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -131,7 +131,7 @@ Partial Public Class CommManager
         ' under 256 (13 gives 252); 12 gives 273, which the mask turns into 17. Zero makes the
         ' quotient infinite, and Convert.ToInt32 then throws OverflowException before anything is
         ' sent.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 1, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -241,7 +241,7 @@ Partial Public Class CommManager
 
         ' Payload order is d1 to d5 in ResponseData(0) to ResponseData(4). The reply is read into
         ' the same array, so ResponseData(4) is compared with the command code afterwards.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 5, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 5, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -287,7 +287,7 @@ Partial Public Class CommManager
         ResponseData(2) = KD
 
         ' KP, KI and KD go out as three raw bytes in that order, with no scaling.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 3, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 3, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -396,7 +396,7 @@ Partial Public Class CommManager
 
         ' Only the reply length is checked for this command; byte 4 is not compared with the
         ' command code.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 16, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 16, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -440,7 +440,7 @@ Partial Public Class CommManager
         ResponseData(0) = ProfileNumber
 
         ' The profile number goes out as a single raw byte.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_addr, pt, ResponseData, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_addr, pt, ResponseData, 1, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -483,7 +483,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -532,7 +532,7 @@ Partial Public Class CommManager
         ResponseData(0) = Convert.ToByte(RPM_Int And &HFF)
         ResponseData(1) = Convert.ToByte((RPM_Int >> 8) And &HFF)
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -581,7 +581,7 @@ Partial Public Class CommManager
         ResponseData(0) = Convert.ToByte(PercentMaxTorque_Int And &HFF)
         ResponseData(1) = Convert.ToByte((PercentMaxTorque_Int >> 8) And &HFF)
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -628,7 +628,7 @@ Partial Public Class CommManager
         ' when the length is already wrong.
         ResponseData(1) = Convert.ToByte((CFMValue >> 8) And &HFF)
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 2, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -672,7 +672,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -719,7 +719,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, 0, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, 0, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -771,7 +771,7 @@ Partial Public Class CommManager
         ' fails the check below.
         While retry < 3 'added retries because the blower sometimes stops responding to the Request Program version command (and everything else) temporarily
 
-            SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+            SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
             '------------------------------------------
             'DETERMINE BYTES WAITING IN INPUT BUFFER
             '------------------------------------------
@@ -827,7 +827,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -882,7 +882,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -928,7 +928,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -974,7 +974,7 @@ Partial Public Class CommManager
         ' One payload byte, the mask from Protocol_V2.Multiple_ReadingsMask. The reply check below
         ' uses <, so a read longer than ResponseMessageLength(pt) is accepted here, unlike the
         ' exact-length checks elsewhere.
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 1, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -1051,7 +1051,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------
@@ -1105,7 +1105,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(SyvaRa.Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------

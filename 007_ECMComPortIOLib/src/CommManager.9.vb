@@ -434,7 +434,7 @@ Partial Public Class CommManager
     End Function
 
     Public Function IsRBCECMMotorClimateTalk(ByVal txtControlRev As String, ByVal txtSerialNum As String, ByVal txtControlType As String) As Boolean
-        Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.ZALVOLOR_ECM_Validation1 'Protocol 2 Validate
+        Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Software_Key 'ClimateTalk Validate
         Dim i As Integer
         Dim strValidation As String
         Dim HCP, HCR, HSN1, HRN2 As Integer

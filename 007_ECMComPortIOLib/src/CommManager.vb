@@ -30,7 +30,14 @@ Partial Public Class CommManager
 
     Private PIPassthroughModeActive As Boolean = False
 
+    ''' <summary>
+    ''' Default X13 read wait in milliseconds, used when a caller passes -1 and by the data flash
+    ''' mode commands.
+    ''' </summary>
     Private Const c_transmit_timeout As Integer = 200 '(ms) Adjust Later
+    ''' <summary>
+    ''' Pause in milliseconds between the write and the read in V1 and ClimateTalk exchanges.
+    ''' </summary>
     Private Const c_message_responsetime As Integer = 60 '(ms) Adjust Later
 
     ''' <summary>
@@ -60,7 +67,7 @@ Partial Public Class CommManager
     Private dicMotorReadAllowed As Dictionary(Of SyvaRa.UserMemory.ProductTypes, SyvaRa.UserMemory.ProductTypes())
 
     ' Motor Software Versions
-    Private Const SW_KEYCONST_L As Integer = 15
+    Private Const SW_KEYCONST_L As Integer = 15   '1111b INTERNAL constant used during mode return condition
     Private Const SW_KEYCONST_H As Integer = 67
 
 
@@ -324,7 +331,7 @@ Partial Public Class CommManager
         If (Not IsNothing(PortList)) AndAlso (PortList.Count > 0) Then
             Return (PortList)
         Else
-            PortList = Ports.SerialPort.GetPortNames
+            PortList = SerialPort.GetPortNames
             Array.Sort(PortList, New ComPortComparer)
             Return (PortList)
         End If

@@ -157,7 +157,7 @@ Public Class ECMProgramMgr
     Private refCommManager As New CommManager
 
     ' ECM exception class
-    Private ProgrammingError As ECMErrorMessage = Nothing
+    Private ProgrammingError As MELVAVELErrorMessage = Nothing
 
     ' Constant for programming by
     Private Const ProgBy As Byte = 8
@@ -229,7 +229,7 @@ Public Class ECMProgramMgr
     ''' </summary>
     Public Property RecoveryPath() As String
         Set(ByVal Value As String)
-            If Value.Item(Value.Length - 1) = "\" Or Value.Item(Value.Length - 1) = "/" Then
+            If Value.Chars(Value.Length - 1) = "\" Or Value.Chars(Value.Length - 1) = "/" Then
                 m_RecoveryPath = Value
             Else
                 m_RecoveryPath = Value & "\"
@@ -288,7 +288,7 @@ Public Class ECMProgramMgr
 
         ' Return no port detected.
         m_Status_Code = 310
-        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
         m_Status_String = ProgrammingError.LinkModeDescription
         ' if there is a problem then retrieval of the description use this message instead.
         If (m_Status_String = String.Empty) Then
@@ -326,7 +326,7 @@ Public Class ECMProgramMgr
         ' Make sure we have something to work from.
         If (myByteStream.Length = 0) Then
             m_Status_Code = 360
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -356,7 +356,7 @@ Public Class ECMProgramMgr
                     Else
                         ' Cannot decode do not continue
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -376,7 +376,7 @@ Public Class ECMProgramMgr
                     Else
                         ' Cannot decode do not continue
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -396,7 +396,7 @@ Public Class ECMProgramMgr
                     Else
                         ' Cannot decode do not continue
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -411,7 +411,7 @@ Public Class ECMProgramMgr
             If (Not booReturnValue) Then
                 ' No.
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -462,7 +462,7 @@ Public Class ECMProgramMgr
 
             ' Create error variables.
             m_Status_Code = 350
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -550,7 +550,7 @@ Public Class ECMProgramMgr
                 Catch ex As System.IO.IOException
                     ' Create error variables.
                     m_Status_Code = 350
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -600,7 +600,7 @@ Public Class ECMProgramMgr
             Else
                 ' Recovery file is missing
                 m_Status_Code = 370
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -612,7 +612,7 @@ Public Class ECMProgramMgr
         Else
             ' Serial number is blank
             m_Status_Code = 380
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -718,13 +718,13 @@ Public Class ECMProgramMgr
     '''         Sets the status code and looks up its description. If no description is found
     '''         the message passed in is used instead.
     ''' </remarks>
-    Private Sub SetProgrammingError(ByVal shtStatusCode As Short, ByVal objErrorMessageCategory As ECMErrorMessage.ErrorMessageCategory, ByVal strStatusMessage As String)
+    Private Sub SetProgrammingError(ByVal shtStatusCode As Short, ByVal objErrorMessageCategory As MELVAVELErrorMessage.ErrorMessageCategory, ByVal strStatusMessage As String)
 
         ' Create error variables.
         m_Status_Code = shtStatusCode
         ' Same steps as the inline blocks elsewhere in this class: the looked-up description wins,
         ' and strStatusMessage is used only when the lookup returns an empty string.
-        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, objErrorMessageCategory)
+        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, objErrorMessageCategory)
         m_Status_String = ProgrammingError.LinkModeDescription
         ' if there is a problem then retrieval of the description use this message instead.
         If (m_Status_String = String.Empty) Then
@@ -786,7 +786,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.CableTest).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -802,7 +802,7 @@ Public Class ECMProgramMgr
                     If (DecodeLine(m_SetArray(intTemp).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -815,7 +815,7 @@ Public Class ECMProgramMgr
                     If (DecodeLine(m_ErrorCodeArray(0).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -863,7 +863,7 @@ Public Class ECMProgramMgr
                     ' m_ErrorCodeArray holds the last set decoded, so that set's status code is
                     ' reported. A non-numeric code throws and ends as 350.
                     m_Status_Code = CShort(m_ErrorCodeArray(1))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -884,7 +884,7 @@ Public Class ECMProgramMgr
                 Dim strFirmwareVersion As String = ""
                 If (Not refCommManager.ReadFirmwareVersion(strFirmwareVersion, True)) Then
                     m_Status_Code = 40
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -897,7 +897,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.FirmwareRev).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -918,7 +918,7 @@ Public Class ECMProgramMgr
                     If (DecodeLine(m_SetArray(iFirmVer).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -939,7 +939,7 @@ Public Class ECMProgramMgr
                 If (Not blnSkipToLookAtControlTypeNumber) Then
                     ' No.
                     m_Status_Code = CShort(m_ErrorCodeArray(1))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1016,7 +1016,7 @@ Public Class ECMProgramMgr
             If (Not refCommManager.DetermineMPT(m_MPT, m_Rev, m_Type, True)) Then
                 ' No.
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1045,7 +1045,7 @@ Public Class ECMProgramMgr
             If (DecodeLine(m_HeaderValueArray(ByteStream.MemLength).ToString.Trim(), m_CharPositionArray, m_DelimCharSet)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1063,7 +1063,7 @@ Public Class ECMProgramMgr
             If (DecodeLine(m_HeaderValueArray(ByteStream.MemBaseAddress).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1080,7 +1080,7 @@ Public Class ECMProgramMgr
             If (DecodeLine(m_SetArray(iTemp).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1100,7 +1100,7 @@ Public Class ECMProgramMgr
             If (Not refCommManager.ReadMultipleByteMem(myByteArray, baseMemLow, baseMemHigh, numMemoryBytes)) Then
                 ' Get the error code
                 m_Status_Code = 50
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1119,7 +1119,7 @@ Public Class ECMProgramMgr
                 ' read an image whose blocks add up. Every False from VerifyChecksums is reported
                 ' here as status 20, including its parse failures and blank-block result.
                 m_Status_Code = 20
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1140,7 +1140,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.MPTOffset).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1156,7 +1156,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_SetArray(iTemp).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1183,7 +1183,7 @@ Public Class ECMProgramMgr
                 ' Compare the revision number
                 If (Not CheckMemValue(ByteStream.ControlRev, ByteStream.ControlRevOffset)) Then
                     m_Status_Code = 250
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1196,7 +1196,7 @@ Public Class ECMProgramMgr
             If (m_HeaderValueArray(ByteStream.ControlType).ToString.Length > 0) Then
                 If (Not CheckMemValue(ByteStream.ControlType, ByteStream.ControlTypeOffset)) Then
                     m_Status_Code = 260
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1209,7 +1209,7 @@ Public Class ECMProgramMgr
                 ' Compare voltage LED value
                 If (Not CheckMemValueBits(ByteStream.VoltBits, ByteStream.VoltageBitsOffset)) Then
                     m_Status_Code = 30
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1222,7 +1222,7 @@ Public Class ECMProgramMgr
             If (m_HeaderValueArray(ByteStream.MechType).ToString.Length > 0) Then
                 If (Not CheckMemValue(ByteStream.MechType, ByteStream.MechTypeOffset)) Then
                     m_Status_Code = 270
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1237,7 +1237,7 @@ Public Class ECMProgramMgr
                 ' motor byte as the left operand.
                 If (Not CheckMemValue(ByteStream.ToolRevLim, ByteStream.ToolRevLimOffset, "<=")) Then
                     m_Status_Code = 180
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1250,7 +1250,7 @@ Public Class ECMProgramMgr
             If (m_HeaderValueArray(ByteStream.FeatureSet1).ToString.Length > 0) Then
                 If (Not CheckMemValueBits(ByteStream.FeatureSet1, ByteStream.FeatureSet1Offset)) Then
                     m_Status_Code = 280
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1263,7 +1263,7 @@ Public Class ECMProgramMgr
             If (m_HeaderValueArray(ByteStream.FeatureSet2).ToString.Length > 0) Then
                 If (Not CheckMemValueBits(ByteStream.FeatureSet2, ByteStream.FeatureSet2Offset)) Then
                     m_Status_Code = 290
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1276,7 +1276,7 @@ Public Class ECMProgramMgr
             If (m_HeaderValueArray(ByteStream.CustLetters).ToString.Length > 0) Then
                 If (Not CheckMemValueChars(ByteStream.CustLetters, ByteStream.CustLettersOffset)) Then
                     m_Status_Code = 300
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1294,7 +1294,7 @@ Public Class ECMProgramMgr
 
             ' Create error variables.
             m_Status_Code = 350
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -1338,7 +1338,7 @@ Public Class ECMProgramMgr
             ' No.
             ' Bad news.
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -1389,7 +1389,7 @@ Public Class ECMProgramMgr
                     Else
                         ' Bad news.
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -1405,7 +1405,7 @@ Public Class ECMProgramMgr
                         If (DecodeLine(strMapSets(m_Offset).ToString.Trim(), m_SetArray, m_DelimCharPosition)) Then
                         Else
                             m_Status_Code = 320
-                            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                             m_Status_String = ProgrammingError.LinkModeDescription
                             ' if there is a problem then retrieval of the description use this message instead.
                             If (m_Status_String = String.Empty) Then
@@ -1442,7 +1442,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.ProgByOffset).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1455,7 +1455,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_SetArray(m_Offset).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1487,7 +1487,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.ChecksumBlockStartAddress).ToString.Trim(), CrossProgrammingArray, m_DelimCharCrossProgramming)) Then
                 Else
                     ' Bad news.
-                    SetProgrammingError(320, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse Checksum Block Start Addresses from byte stream data.")
+                    SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse Checksum Block Start Addresses from byte stream data.")
                     Return False
                 End If
 
@@ -1495,7 +1495,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.ChecksumOffset).ToString.Trim(), My235MemoryMap, m_DelimCharErrorCode)) Then
                 Else
                     ' Bad news.
-                    SetProgrammingError(320, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse Memory Map values passed in.")
+                    SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse Memory Map values passed in.")
                     Return False
                 End If
 
@@ -1503,14 +1503,14 @@ Public Class ECMProgramMgr
                 If (DecodeLine(CrossProgrammingArray(m_Offset).ToString.Trim, ChkSumStartAddrArray, m_DelimCharSet)) Then
                 Else
                     ' Bad news.
-                    SetProgrammingError(460, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse Checksum Block Start Addresses from cross programming data in byte stream.")
+                    SetProgrammingError(460, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse Checksum Block Start Addresses from cross programming data in byte stream.")
                     Return False
                 End If
 
                 ' Decode the checksum locations
                 If (DecodeLine(My235MemoryMap(m_Offset).ToString.Trim, m_SetArray, m_DelimCharSet)) Then
                 Else
-                    SetProgrammingError(460, ECMErrorMessage.ErrorMessageCategory.None, "Byte stream does not include memory locations for the checksums")
+                    SetProgrammingError(460, MELVAVELErrorMessage.ErrorMessageCategory.None, "Byte stream does not include memory locations for the checksums")
                     Return False
                 End If
 
@@ -1520,14 +1520,14 @@ Public Class ECMProgramMgr
                     ' Decode the Checksum Block Start Address
                     If (DecodeLine(ChkSumStartAddrArray(intSet2), ChkSumBlockStartAddrArray, m_DelimCharPosition)) Then
                     Else
-                        SetProgrammingError(460, ECMErrorMessage.ErrorMessageCategory.None, "Error decoding Checksum Block Start Address for checksum" & intSet2.ToString & " from byte stream.")
+                        SetProgrammingError(460, MELVAVELErrorMessage.ErrorMessageCategory.None, "Error decoding Checksum Block Start Address for checksum" & intSet2.ToString & " from byte stream.")
                         Return False
                     End If
 
                     ' Decode the checksum locations
                     If (DecodeLine(m_SetArray(intSet2).ToString.Trim, m_CharPositionArray, m_DelimCharPosition)) Then
                     Else
-                        SetProgrammingError(460, ECMErrorMessage.ErrorMessageCategory.None, "Byte stream does not include memory locations for the checksums")
+                        SetProgrammingError(460, MELVAVELErrorMessage.ErrorMessageCategory.None, "Byte stream does not include memory locations for the checksums")
                         Return False
                     End If
 
@@ -1564,7 +1564,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_HeaderValueArray(ByteStream.SerialNumOffset).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 400
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1577,7 +1577,7 @@ Public Class ECMProgramMgr
                 If (DecodeLine(m_SetArray(m_Offset).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
                 Else
                     m_Status_Code = 400
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1616,7 +1616,7 @@ Public Class ECMProgramMgr
                         ' No.
                         ' Then move on.
                         m_Status_Code = 330
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -1658,7 +1658,7 @@ Public Class ECMProgramMgr
                 Catch ex As System.IO.IOException
                     ' Create error variables.
                     m_Status_Code = 350
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -1689,7 +1689,7 @@ Public Class ECMProgramMgr
         Catch ex As Exception
             ' Create error variables.
             m_Status_Code = 350
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             ' Every exception in this method ends here as status 350, including index errors from
             ' short stream fields.
             m_Status_String = strErrorInString & vbCr & ProgrammingError.LinkModeDescription
@@ -1733,7 +1733,7 @@ Write_Mem:
             If (Not refCommManager.EnterPIPassthroughMode(True, True)) Then
                 ' No.
                 m_Status_Code = 150
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1757,7 +1757,7 @@ Write_Mem:
             End If
 
             m_Status_Code = 70
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -1777,7 +1777,7 @@ Write_Mem:
             End If
 
             m_Status_Code = 100
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -1797,7 +1797,7 @@ Write_Mem:
             End If
 
             m_Status_Code = 80
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -1824,7 +1824,7 @@ Write_Mem:
             End If
 
             m_Status_Code = 55
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -1848,7 +1848,7 @@ Write_Mem:
 
                 ' Show the missmatch
                 m_Status_Code = 200
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -1896,7 +1896,7 @@ Write_Mem:
                     If (DecodeLine(m_MemoryMapArray(intMap).ToString.Trim(), m_SetArray, m_DelimCharPosition)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -2009,7 +2009,7 @@ Write_Mem:
                         ' No.
                         ' Then move on.
                         m_Status_Code = 330
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -2041,7 +2041,7 @@ Write_Mem:
                 Catch ex As System.IO.IOException
                     ' Create error variables.
                     m_Status_Code = 350
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2071,7 +2071,7 @@ Write_Mem:
         Catch ex As Exception
             ' Create error variables.
             m_Status_Code = 350
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2116,7 +2116,7 @@ Write_Mem:
         If (m_Status_String = String.Empty) Then
 
             m_Status_Code = 80
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
         Else
             ' Use the new error code
@@ -2172,7 +2172,7 @@ Write_Mem:
                         Else
                             ' Cannot decode do not continue
                             m_Status_Code = 320
-                            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                             m_Status_String = ProgrammingError.LinkModeDescription
                             ' if there is a problem then retrieval of the description use this message instead.
                             If (m_Status_String = String.Empty) Then
@@ -2189,7 +2189,7 @@ Write_Mem:
                         Else
                             ' Cannot decode do not continue
                             m_Status_Code = 320
-                            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                             m_Status_String = ProgrammingError.LinkModeDescription
                             ' if there is a problem then retrieval of the description use this message instead.
                             If (m_Status_String = String.Empty) Then
@@ -2206,7 +2206,7 @@ Write_Mem:
                         If Not refCommManager.WriteSecondaryMemory(myByteArray, AddressValue, ValueShift, MaskShift) Then
                             ' No, then we will abort
                             m_Status_Code = 340
-                            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                             m_Status_String = ProgrammingError.LinkModeDescription
                             ' if there is a problem then retrieval of the description use this message instead.
                             If (m_Status_String = String.Empty) Then
@@ -2228,7 +2228,7 @@ Write_Mem:
         Catch ex As Exception
             ' Create error variables.
             m_Status_Code = 350
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2280,7 +2280,7 @@ Write_Mem:
                 If (DecodeLine(m_HeaderValueArray(ByteStream.CableTest).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2296,7 +2296,7 @@ Write_Mem:
                     If (DecodeLine(m_SetArray(intTemp).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -2309,7 +2309,7 @@ Write_Mem:
                     If (DecodeLine(m_ErrorCodeArray(0).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -2347,7 +2347,7 @@ Write_Mem:
                         Return False
                     End If
                     m_Status_Code = CShort(m_ErrorCodeArray(1))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2367,7 +2367,7 @@ Write_Mem:
                 Dim strFirmwareVersion As String = ""
                 If (Not refCommManager.ReadFirmwareVersion(strFirmwareVersion, True)) Then
                     m_Status_Code = 40
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2381,7 +2381,7 @@ Write_Mem:
                 If (DecodeLine(m_HeaderValueArray(ByteStream.FirmwareRev).ToString.Trim(), m_SetArray, m_DelimCharSet)) Then
                 Else
                     m_Status_Code = 320
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2398,7 +2398,7 @@ Write_Mem:
                     If (DecodeLine(m_SetArray(iFirmVer).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
                     Else
                         m_Status_Code = 320
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -2419,7 +2419,7 @@ Write_Mem:
                 If (Not blnSkipToLookAtControlTypeNumber) Then
                     ' No.
                     m_Status_Code = CShort(m_ErrorCodeArray(1))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2434,7 +2434,7 @@ Write_Mem:
             If (DecodeLine(m_HeaderValueArray(ByteStream.MemLength).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -2450,7 +2450,7 @@ Write_Mem:
             If (DecodeLine(m_HeaderValueArray(ByteStream.MemBaseAddress).ToString.Trim(), m_CharPositionArray, m_DelimCharPosition)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -2477,7 +2477,7 @@ Write_Mem:
                     ' No.
                     ' Get the error code
                     m_Status_Code = 50
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                 Else
                     ' Use the code returned by the read
@@ -2501,7 +2501,7 @@ Write_Mem:
                 ' Compare the revision number
                 If (Not CheckMemValue(ByteStream.ControlRev, ByteStream.ControlRevOffset)) Then
                     m_Status_Code = 250
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2514,7 +2514,7 @@ Write_Mem:
             If (m_HeaderValueArray(ByteStream.ControlType).ToString.Length > 0) Then
                 If (Not CheckMemValue(ByteStream.ControlType, ByteStream.ControlTypeOffset)) Then
                     m_Status_Code = 260
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                     m_Status_String = ProgrammingError.LinkModeDescription
                     ' if there is a problem then retrieval of the description use this message instead.
                     If (m_Status_String = String.Empty) Then
@@ -2529,7 +2529,7 @@ Write_Mem:
                     ' Check the Customer Letters
                     If (Not CheckMemValueChars(ByteStream.CustLetters, ByteStream.CustLettersOffset)) Then
                         m_Status_Code = 300
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                         m_Status_String = ProgrammingError.LinkModeDescription
                         ' if there is a problem then retrieval of the description use this message instead.
                         If (m_Status_String = String.Empty) Then
@@ -2549,7 +2549,7 @@ Write_Mem:
             ' Create error variables.
             Console.WriteLine("The process failed: {0}.", ex.ToString())
             m_Status_Code = 350
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2585,7 +2585,7 @@ Write_Mem:
         If m_HeaderValueArray(CInt(memPtr)).ToString.Trim.Length = 0 Then
             ' problem in program file since there is no memory address
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2598,7 +2598,7 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(CInt(memPtr)).ToString.Trim, m_SetArray, m_DelimCharSet)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2624,7 +2624,7 @@ Write_Mem:
         If (DecodeLine(m_SetArray(intLineForPosition).ToString.Trim, m_CharPositionArray, m_DelimCharPosition)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2640,7 +2640,7 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(CInt(valuePtr)).ToString.Trim, m_SetArray, m_DelimCharSet)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2656,7 +2656,7 @@ Write_Mem:
             If (DecodeLine(m_SetArray(intTemp).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -2737,7 +2737,7 @@ Write_Mem:
         If (Not MtrTypeFound) Then
             ' Bad news.
             m_Status_Code = CShort(m_ErrorCodeArray(1))
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             Return False
         End If
@@ -2769,7 +2769,7 @@ Write_Mem:
         If m_HeaderValueArray(CInt(memPtr)).ToString.Trim.Length = 0 Then
             ' problem in program file since there is no memory address
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2782,7 +2782,7 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(CInt(memPtr)).ToString.Trim, m_SetArray, m_DelimCharSet)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2803,7 +2803,7 @@ Write_Mem:
         If (DecodeLine(m_SetArray(intLineForPosition).ToString.Trim, m_CharPositionArray, m_DelimCharPosition)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2819,7 +2819,7 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(CInt(valuePtr)).ToString.Trim, m_SetArray, m_DelimCharSet)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2835,7 +2835,7 @@ Write_Mem:
             If (DecodeLine(m_SetArray(intSet).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -2848,7 +2848,7 @@ Write_Mem:
             If (DecodeLine(m_ErrorCodeArray(0).ToString.Trim, m_CharPositionArray, m_DelimCharPosition)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -2898,7 +2898,7 @@ Write_Mem:
         If (Not MtrTypeFound) Then
             ' Bad news.
             m_Status_Code = CShort(m_ErrorCodeArray(1))
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             Return False
         End If
@@ -2932,7 +2932,7 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(CInt(memPtr)).ToString.Trim, m_CharPositionArray, m_DelimCharPosition)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2947,7 +2947,7 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(CInt(valuePtr)).ToString.Trim, m_SetArray, m_DelimCharSet)) Then
         Else
             m_Status_Code = 320
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             ' if there is a problem then retrieval of the description use this message instead.
             If (m_Status_String = String.Empty) Then
@@ -2963,7 +2963,7 @@ Write_Mem:
             If (DecodeLine(m_SetArray(intSet).ToString.Trim(), m_ErrorCodeArray, m_DelimCharErrorCode)) Then
             Else
                 m_Status_Code = 320
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
                 m_Status_String = ProgrammingError.LinkModeDescription
                 ' if there is a problem then retrieval of the description use this message instead.
                 If (m_Status_String = String.Empty) Then
@@ -2989,7 +2989,7 @@ Write_Mem:
         If (Not CheckMemValueChars) Then
             ' No.
             m_Status_Code = CShort(m_ErrorCodeArray(1))
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, m_Status_Code, ECMErrorMessage.ErrorMessageCategory.None)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, m_Status_Code, MELVAVELErrorMessage.ErrorMessageCategory.None)
             m_Status_String = ProgrammingError.LinkModeDescription
             Return False
         End If
@@ -3079,14 +3079,14 @@ Write_Mem:
         If (DecodeLine(m_HeaderValueArray(ByteStream.ChecksumOffset).ToString.Trim(), CrossProgrammingArray, m_DelimCharCrossProgramming)) Then
         Else
             ' Bad news.
-            SetProgrammingError(320, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse checksum address data from byte stream.")
+            SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse checksum address data from byte stream.")
             Return False
         End If
         ' Retrieve block start addresses.
         If (DecodeLine(m_HeaderValueArray(ByteStream.ChecksumBlockStartAddress).ToString.Trim(), ChldSumStartAddrArray, m_DelimCharCrossProgramming)) Then
         Else
             ' Bad news.
-            SetProgrammingError(320, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse checksum block start address data from byte stream.")
+            SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse checksum block start address data from byte stream.")
             Return False
         End If
         ' Decode the checksum addresses and block start addresses for the memory map type in use.
@@ -3102,14 +3102,14 @@ Write_Mem:
         If (DecodeLine(CrossProgrammingArray(intMapTypeIndex), MemoryMapArray, m_DelimCharSet)) Then
         Else
             ' Bad news.
-            SetProgrammingError(320, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse checksum addresses from checksum address data in the byte stream.")
+            SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse checksum addresses from checksum address data in the byte stream.")
             Return False
         End If
         ' Decode the checksum block start addresses from the CheckSumStartAddress Array
         If (DecodeLine(ChldSumStartAddrArray(intMapTypeIndex), ChkSumAddrArray, m_DelimCharSet)) Then
         Else
             ' Bad news.
-            SetProgrammingError(320, ECMErrorMessage.ErrorMessageCategory.None, "Could not parse checksum block start addresses from checksum block start address data in the byte stream.")
+            SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse checksum block start addresses from checksum block start address data in the byte stream.")
             Return False
         End If
 
@@ -3198,7 +3198,7 @@ Write_Mem:
 
         ' Initial failure at verification that the data contained in memory
         ' is valid.
-        SetProgrammingError(120, ECMErrorMessage.ErrorMessageCategory.None, "Connected motor contains invalid data. Unable to salvage. Programming operation will be aborted.")
+        SetProgrammingError(120, MELVAVELErrorMessage.ErrorMessageCategory.None, "Connected motor contains invalid data. Unable to salvage. Programming operation will be aborted.")
         Return True
 
     End Function

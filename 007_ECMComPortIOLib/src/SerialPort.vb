@@ -131,7 +131,7 @@ Public Class SerialPort
 
 	Public Function DetectPort(ByVal portno As Short) As Boolean
         Dim ports() As String
-        ports = System.IO.Ports.SerialPort.GetPortNames
+        ports = GetPortNames()
 
         For Each port As String In ports
             ' Each name must be COM followed by a number. Any other name makes Convert.ToInt16
@@ -144,8 +144,22 @@ Public Class SerialPort
         Return False
     End Function
 
-    Public Function GetPortNames() As String()
-        Return System.IO.Ports.SerialPort.GetPortNames
+    ''' <summary>
+    ''' The COM ports of this machine. On Windows these are the system's ports; on any other OS
+    ''' they are the COM&lt;n&gt; entries of the working directory (links to tty devices), which
+    ''' Open reaches by that relative name.
+    ''' </summary>
+    Public Shared Function GetPortNames() As String()
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            Return System.IO.Ports.SerialPort.GetPortNames
+        End If
+        Dim names As New List(Of String)
+        For Each entry As String In IO.Directory.GetFileSystemEntries(IO.Directory.GetCurrentDirectory(), "COM*")
+            Dim name As String = IO.Path.GetFileName(entry)
+            Dim n As Short
+            If Short.TryParse(name.Substring(3), n) AndAlso name = "COM" & n Then names.Add(name)
+        Next
+        Return names.ToArray
     End Function
 
     Public Sub Open(ByVal portNo As Short)
