@@ -18,7 +18,7 @@ Public Class frmECMErrorMessagesEditor
     ''' The message currently on screen. Navigation replaces it, and Save, Preview and Restore act
     ''' on it.
     ''' </summary>
-    Private _DisplayedError As ECMErrorMessage
+    Private _DisplayedError As MELVAVELErrorMessage
 
 #End Region
 
@@ -37,7 +37,7 @@ Public Class frmECMErrorMessagesEditor
     End Sub
 
     Private Sub LoadErrorCategories()
-        Dim arrCategories() As String = [Enum].GetNames(GetType(ECMErrorMessage.ErrorMessageCategory))
+        Dim arrCategories() As String = [Enum].GetNames(GetType(MELVAVELErrorMessage.ErrorMessageCategory))
 
         For Each strCategory As String In arrCategories
             cboErrorCategory.Items.Add(strCategory)
@@ -45,7 +45,7 @@ Public Class frmECMErrorMessagesEditor
     End Sub
 
     Private Sub LoadErrorIcons()
-        Dim arrIcons() As String = [Enum].GetNames(GetType(ECMErrorMessage.ErrorMessageIcon))
+        Dim arrIcons() As String = [Enum].GetNames(GetType(MELVAVELErrorMessage.ErrorMessageIcon))
 
         For Each strIcon As String In arrIcons
             cboErrorIcon.Items.Add(strIcon)
@@ -56,7 +56,7 @@ Public Class frmECMErrorMessagesEditor
     ''' Copies every field of the message onto the controls. PrepareErrorMessage is the exact
     ''' reverse.
     ''' </summary>
-    Private Sub LoadErrorMessageOnScreen(ByVal ErrorMessage As ECMErrorMessage)
+    Private Sub LoadErrorMessageOnScreen(ByVal ErrorMessage As MELVAVELErrorMessage)
         With ErrorMessage
             txtErrorNumber.Text = CStr(.ErrorNumber)
             cboErrorNumber.Text = CStr(.ErrorNumber)
@@ -64,7 +64,7 @@ Public Class frmECMErrorMessagesEditor
             ' no gaps, because the list is filled from GetNames in value order.
             cboErrorCategory.SelectedIndex = .Category
             ' The icon is selected by name, not index, so its enum values need not be contiguous.
-            cboErrorIcon.Text = [Enum].GetName(GetType(ECMErrorMessage.ErrorMessageIcon), .Icon)
+            cboErrorIcon.Text = [Enum].GetName(GetType(MELVAVELErrorMessage.ErrorMessageIcon), .Icon)
             txtMMTitle.Text = .ManualModeTitle
             txtMMDesc.Text = .ManualModeDescription
             txtLMTitle.Text = .LinkModeTitle
@@ -95,17 +95,17 @@ Public Class frmECMErrorMessagesEditor
     ''' <summary>
     ''' Reads every control back into the message, overwriting all of its fields.
     ''' </summary>
-    Private Sub PrepareErrorMessage(ByVal ErrorMessage As ECMErrorMessage)
+    Private Sub PrepareErrorMessage(ByVal ErrorMessage As MELVAVELErrorMessage)
         With ErrorMessage
             ' CInt throws on empty or non-numeric text, so the number box must hold a number
             ' before preview or save.
             .ErrorNumber = CInt(txtErrorNumber.Text)
             ' Same rule as the load side: index n is stored as category value n, so a gap in the
             ' enum values would shift every category after it.
-            .Category = CType(cboErrorCategory.SelectedIndex, ECMErrorMessage.ErrorMessageCategory)
+            .Category = CType(cboErrorCategory.SelectedIndex, MELVAVELErrorMessage.ErrorMessageCategory)
             ' The icon is mapped by position in GetValues, which lists values in the same order as
             ' GetNames, so non-contiguous icon values still round-trip.
-            .Icon = [Enum].GetValues(GetType(ECMErrorMessage.ErrorMessageIcon))(cboErrorIcon.SelectedIndex)
+            .Icon = [Enum].GetValues(GetType(MELVAVELErrorMessage.ErrorMessageIcon))(cboErrorIcon.SelectedIndex)
             .ManualModeTitle = txtMMTitle.Text
             .ManualModeDescription = txtMMDesc.Text
             .LinkModeTitle = txtLMTitle.Text
@@ -146,10 +146,10 @@ Public Class frmECMErrorMessagesEditor
         LoadErrorIcons()
         ' The first instance exists only to run UpdateErrorData. A fresh one is then built so the
         ' shown message is read after that update.
-        _DisplayedError = New ECMErrorMessage(FilePath)
+        _DisplayedError = New MELVAVELErrorMessage(FilePath)
         _DisplayedError.UpdateErrorData(FilePath)
 
-        _DisplayedError = New ECMErrorMessage(FilePath)
+        _DisplayedError = New MELVAVELErrorMessage(FilePath)
         LoadErrorNumbers()
         LoadErrorMessageOnScreen(_DisplayedError)
     End Sub
@@ -237,7 +237,7 @@ Public Class frmECMErrorMessagesEditor
     Private Sub btnNavFirst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNavFirst.Click
         ' This uses the same path-only constructor that Initialize uses for the first message
         ' shown.
-        _DisplayedError = New ECMErrorMessage(FilePath)
+        _DisplayedError = New MELVAVELErrorMessage(FilePath)
         LoadErrorMessageOnScreen(_DisplayedError)
     End Sub
 
@@ -273,7 +273,7 @@ Public Class frmECMErrorMessagesEditor
         txtErrorNumber.Text = Convert.ToString(Convert.ToSingle(cboErrorNumber.Items(cboErrorNumber.Items.Count - 1)) + 10)
 
         ' A new message object receives the screen values when Save is clicked.
-        _DisplayedError = New ECMErrorMessage(FilePath)
+        _DisplayedError = New MELVAVELErrorMessage(FilePath)
     End Sub
 
     Private Sub cboErrorIcon_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboErrorIcon.SelectedIndexChanged
@@ -300,7 +300,7 @@ Public Class frmECMErrorMessagesEditor
     Private Sub cboErrorNumber_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboErrorNumber.SelectedIndexChanged
         ' Setting cboErrorNumber.Text elsewhere also raises this event. The second load sets the
         ' same text, so the index is unchanged and the reload stops there.
-        _DisplayedError = New ECMErrorMessage(FilePath, Convert.ToSingle(cboErrorNumber.Text), CType(0, ECMErrorMessage.ErrorMessageCategory))
+        _DisplayedError = New MELVAVELErrorMessage(FilePath, Convert.ToSingle(cboErrorNumber.Text), CType(0, MELVAVELErrorMessage.ErrorMessageCategory))
         LoadErrorMessageOnScreen(_DisplayedError)
     End Sub
 
@@ -311,7 +311,7 @@ Public Class frmECMErrorMessagesEditor
 
     Private Sub btnRestoreAllMessages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestoreAllMessages.Click
         ' The restore runs before Initialize so the screen reloads from the restored data.
-        _DisplayedError = New ECMErrorMessage(FilePath)
+        _DisplayedError = New MELVAVELErrorMessage(FilePath)
         _DisplayedError.RestoreErrorData(FilePath)
         Me.Initialize()
     End Sub

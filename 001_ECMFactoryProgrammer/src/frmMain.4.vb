@@ -829,7 +829,7 @@ Partial Public Class frmMain
     ''' error codes and displaying error message descriptions.
     ''' </summary>
     ''' <param name="ErrorToReport">A technician-friendly ECM error message.</param>
-    Private Sub ReportError(ByVal ErrorToReport As SyvaRa.ECMErrorMessage, Optional ByVal LinkMode As Boolean = False, Optional ByVal ExtraInformation As String = "")
+    Private Sub ReportError(ByVal ErrorToReport As SyvaRa.MELVAVELErrorMessage, Optional ByVal LinkMode As Boolean = False, Optional ByVal ExtraInformation As String = "")
         ' Check the operating mode
         If Not LinkMode Then
             ' Outside link mode, errors are only shown and never written to the link mode file.

@@ -241,7 +241,7 @@ Partial Public Class frmMain
 
   End Function
 
-  Private Sub WriteLinkModeResults(ByVal Success As Boolean, ByVal Message As String, Optional ByVal ErrorMessageObject As SyvaRa.ECMErrorMessage = Nothing)
+  Private Sub WriteLinkModeResults(ByVal Success As Boolean, ByVal Message As String, Optional ByVal ErrorMessageObject As SyvaRa.MELVAVELErrorMessage = Nothing)
 
     ' NormalizePath puts exactly one backslash between folder and file name. An empty folder
     ' leaves only the file name, which resolves against the current directory.

@@ -250,7 +250,7 @@ Partial Public Class frmMain
     ''' and writes user memory, then reads back and verifies. Returns True only when verification
     ''' passes, and every False return leaves ProgrammingError set.
     ''' </summary>
-    Private Function WriteToConnectedMotor(ByRef ProgrammingError As SyvaRa.ECMErrorMessage, _
+    Private Function WriteToConnectedMotor(ByRef ProgrammingError As SyvaRa.MELVAVELErrorMessage, _
                                            ByVal Group As String, _
                                             ByVal neverProgrammed As Boolean, _
                                             ByVal ContRev As Integer, _
@@ -268,7 +268,7 @@ Partial Public Class frmMain
         If Not CM.Connected Then CM.ConnectToPI(True, False)
         If Not CM.Connected Then
             Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strUnableToConnectToTIB"))
-            ProgrammingError = New ECMErrorMessage(ErrorFilePath, 140, ECMErrorMessage.ErrorMessageCategory.RedX)
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 140, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
             Return False
         End If
 
@@ -278,7 +278,7 @@ Partial Public Class frmMain
             If Not CM.PassthroughModeActive Then
                 If Not CM.EnterPIPassthroughMode(False, True) Then
                     Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strUnableToEstablishCommunicationsWithTheMotor"))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, 150, ECMErrorMessage.ErrorMessageCategory.RedX)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 150, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
                     Return False
                 End If
             End If
@@ -286,7 +286,7 @@ Partial Public Class frmMain
             If Not CM.TestModeActive Then
                 If Not CM.EnterX13TestMode(False) Then
                     Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strUnableToEstablishCommunicationsWithTheMotor"))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, 150, ECMErrorMessage.ErrorMessageCategory.RedX)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 150, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
                     Return False
                 End If
             End If
@@ -321,10 +321,10 @@ Partial Public Class frmMain
                 If CM.EnterDataFlashMode Then
                     If Not CM.EraseDataFlashMemory(ECM_ComPort_IO_Lib.CommManager.DataMemoryBlock.UserMemory, False, False) Then
                         Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strFailedAttemptAtErasingDataFromMotor"))
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, 70, ECMErrorMessage.ErrorMessageCategory.RedX)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 70, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
                     ElseIf Not CM.WriteUserMemory(UserMemoryMotor) Then
                         Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strFailedAttemptAtWritingToMotor"))
-                        ProgrammingError = New ECMErrorMessage(ErrorFilePath, 80, ECMErrorMessage.ErrorMessageCategory.YellowTriangle)
+                        ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 80, MELVAVELErrorMessage.ErrorMessageCategory.YellowTriangle)
                     Else
                         CM.ExitDataFlashMode(False)
                         InFlashMode = True
@@ -333,7 +333,7 @@ Partial Public Class frmMain
 
                 Else
                     Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strMotorFailedToEnterDataFlashMode"))
-                    ProgrammingError = New ECMErrorMessage(ErrorFilePath, 70, ECMErrorMessage.ErrorMessageCategory.RedX)
+                    ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 70, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
 
                 End If
             Next
@@ -350,7 +350,7 @@ Partial Public Class frmMain
                 Return True
             Else
                 Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strFailedAttemptAtValidatingDataWrittenToMotor"))
-                ProgrammingError = New ECMErrorMessage(ErrorFilePath, 200, ECMErrorMessage.ErrorMessageCategory.YellowTriangle)
+                ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 200, MELVAVELErrorMessage.ErrorMessageCategory.YellowTriangle)
                 ' On a verify mismatch the TIB is reset and the attempt repeats from the mode
                 ' checks on, both secondary writes included. If the reset fails, the method ends
                 ' at once with error 200 set.

@@ -52,11 +52,13 @@ Public Class MELVAVELErrorMessage
     Private dsInitialized As Boolean = False
     Private ErrorDataFileUpdated As Boolean = False
     ''' <summary>
-    ''' Starts with a separator because it is appended to Path.GetDirectoryName output, which has
-    ''' none at the end. A missing resource key leaves just "\".
+    ''' Bare file names, joined to a folder with Path.Combine. The data file and its table are the
+    ''' ones the editor's "create dataset" writes (ECMErrorData.xml, table ECMErrorMessage).
     ''' </summary>
-    Private ErrorDataFileNameMaster As String = "\" & resManagerObjects.GetString("strMELVAVELErrorDataMaster")
-    Private ErrorDataFileName As String = "\" & resManagerObjects.GetString("strMELVAVELErrorData")
+    Private ErrorDataFileNameMaster As String = resManagerObjects.GetString("strMELVAVELErrorDataMaster")
+    Private ErrorDataFileName As String = resManagerObjects.GetString("strMELVAVELErrorData")
+    Private Const ErrorDataSetName As String = "ECMErrorData"
+    Private Const ErrorTableName As String = "ECMErrorMessage"
     Private ErrorDataFilePath As String
 
     ''' <summary>
@@ -457,13 +459,13 @@ Public Class MELVAVELErrorMessage
     Private Sub RestoreAMessage(ByVal FilePath As String, ByRef MELVAVELError As MELVAVELErrorMessage)
         ' Restores the Data for an Error Message to the information in the Master Error Messages file
 
-        Dim sSourceFileToken As String = Path.GetDirectoryName(FilePath) & ErrorDataFileNameMaster
+        Dim sSourceFileToken As String = Path.Combine(Path.GetDirectoryName(FilePath), ErrorDataFileNameMaster)
         Dim fstream As System.Xml.XmlTextReader
         Dim sFilterExpression As String
         Dim drRow() As System.Data.DataRow
 
         ' Read the error data from XML file
-        dsMaster = New Data.DataSet("MELVAVELErrorData")
+        dsMaster = New Data.DataSet(ErrorDataSetName)
 
         ' Read the XML file into a stream
         fstream = New XmlTextReader(sSourceFileToken)
@@ -487,7 +489,7 @@ Public Class MELVAVELErrorMessage
             dt.EndLoadData()
         Next
 
-        dtErrorMessagesMaster = dsMaster.Tables("MELVAVELErrorMessage")
+        dtErrorMessagesMaster = dsMaster.Tables(ErrorTableName)
 
         fstream.Close()
 
@@ -640,7 +642,7 @@ Public Class MELVAVELErrorMessage
     End Sub
 
     ''' <summary>
-    ''' Stored in the file as its integer, Communications 0 through General 3, so reordering or
+    ''' Stored in the file as its integer, Communications 0 through YellowTriangle 6, so reordering or
     ''' inserting members changes what existing files mean.
     ''' </summary>
     Public Enum ErrorMessageCategory
@@ -648,6 +650,9 @@ Public Class MELVAVELErrorMessage
         Motor
         Data
         General
+        None
+        RedX
+        YellowTriangle
     End Enum
 
     ''' <summary>
@@ -1048,7 +1053,7 @@ Public Class MELVAVELErrorMessage
     End Property
 
     ''' <summary>
-    ''' Writes the whole dataset to MELVAVELErrorData.xml inside FilePath, with the schema inline
+    ''' Writes the whole dataset to the data file inside FilePath, with the schema inline
     ''' because every loader here reads the schema from the same file before the data.
     ''' FileMode.Create empties an existing file before WriteXml runs, so a failed write leaves it
     ''' truncated.
@@ -1068,7 +1073,7 @@ Public Class MELVAVELErrorMessage
 
         ' Choose a stream to write to
         FileWriter = New FileStream( _
-                Path.Combine(FilePath, "MELVAVELErrorData.xml"), _
+                Path.Combine(FilePath, ErrorDataFileName), _
                 FileMode.Create)
 
         ' Write the xml file contents
@@ -1099,9 +1104,9 @@ Public Class MELVAVELErrorMessage
             ' Set an error handler for bad loads
             Try
                 ' Read the error data from XML file
-                sSourceFileToken = Path.Combine(FP, "MELVAVELErrorData.xml")
+                sSourceFileToken = Path.Combine(FP, ErrorDataFileName)
 
-                ds = New Data.DataSet("MELVAVELErrorData")
+                ds = New Data.DataSet(ErrorDataSetName)
 
 
                 ' Read the XML file into a stream
@@ -1128,7 +1133,7 @@ Public Class MELVAVELErrorMessage
                     dt.EndLoadData()
                 Next
 
-                dtErrorMessages = ds.Tables("MELVAVELErrorMessage")
+                dtErrorMessages = ds.Tables(ErrorTableName)
 
                 dsInitialized = True
                 fstream.Close()
@@ -1248,8 +1253,8 @@ Public Class MELVAVELErrorMessage
 
         ' Read the error data from XML file
 
-        Dim sSourceFileToken As String = Path.GetDirectoryName(FilePath) & ErrorDataFileNameMaster
-        ds = New Data.DataSet("MELVAVELErrorData")
+        Dim sSourceFileToken As String = Path.Combine(Path.GetDirectoryName(FilePath), ErrorDataFileNameMaster)
+        ds = New Data.DataSet(ErrorDataSetName)
 
         ' Read the XML file into a stream
         Dim fstream As New XmlTextReader(sSourceFileToken)
@@ -1274,7 +1279,7 @@ Public Class MELVAVELErrorMessage
         Next
 
         ' Declare Data Table
-        dtErrorMessages = ds.Tables("MELVAVELErrorMessage")
+        dtErrorMessages = ds.Tables(ErrorTableName)
 
         fstream.Close()
         ' False keeps SaveXMLFile from reloading the old file over the master rows just read when
@@ -1307,12 +1312,12 @@ Public Class MELVAVELErrorMessage
             '
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' First, load to master message structure dsMaster, dtErrorMessagesMaster
-            Dim sSourceFileTokenMaster As String = Path.GetDirectoryName(fp) & ErrorDataFileNameMaster
+            Dim sSourceFileTokenMaster As String = Path.Combine(Path.GetDirectoryName(fp), ErrorDataFileNameMaster)
             ' The current file is found like the master: by its resource name, in the parent
             ' directory of fp.
-            Dim sSourceFileToken As String = Path.GetDirectoryName(fp) & ErrorDataFileName
+            Dim sSourceFileToken As String = Path.Combine(Path.GetDirectoryName(fp), ErrorDataFileName)
 
-            dsMaster = New Data.DataSet("MELVAVELErrorData")
+            dsMaster = New Data.DataSet(ErrorDataSetName)
 
             ' Read the XML file into a stream
             Dim fstream As New XmlTextReader(sSourceFileTokenMaster)
@@ -1337,12 +1342,12 @@ Public Class MELVAVELErrorMessage
             Next
 
             ' Declare Data Table
-            dtErrorMessagesMaster = dsMaster.Tables("MELVAVELErrorMessage")
+            dtErrorMessagesMaster = dsMaster.Tables(ErrorTableName)
             fstream.Close()
 
             ' Next, load to existing data structure ds, dtErrorMessages
             ' Initialize the structures 
-            ds = New Data.DataSet("MELVAVELErrorData")
+            ds = New Data.DataSet(ErrorDataSetName)
 
             ' Read the XML file into a stream
             Dim fstreamErrors As New XmlTextReader(sSourceFileToken)
@@ -1366,7 +1371,7 @@ Public Class MELVAVELErrorMessage
             Next
 
             ' Declare Data Table
-            dtErrorMessages = ds.Tables("MELVAVELErrorMessage")
+            dtErrorMessages = ds.Tables(ErrorTableName)
 
             fstreamErrors.Close()
 
@@ -1427,7 +1432,7 @@ Public Class MELVAVELErrorMessage
 
 
             ' Save the new data
-            SaveXMLFile(sSourceFileToken, False)
+            SaveXMLFile(Path.GetDirectoryName(sSourceFileToken), False)
             ' Set only after the save completes. Any exception along the way is caught and leaves
             ' it False.
             ErrorDataFileUpdated = True
