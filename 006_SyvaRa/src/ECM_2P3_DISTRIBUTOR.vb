@@ -1657,6 +1657,16 @@ Public Class ECM_2P3_DISTRIBUTOR
         End Get
     End Property
 
+    ''' <summary>
+    ''' The OEM (customer) code of a 2.3 model file: its two customer letters, e.g. "AB" for
+    ''' "X.ab3". Empty before a load.
+    ''' </summary>
+    ReadOnly Property DistributorOEMCode2p3() As String
+        Get
+            DistributorOEMCode2p3 = m_sCustLtrs(0) & m_sCustLtrs(1)
+        End Get
+    End Property
+
 #End Region
 
 

@@ -350,6 +350,13 @@ Public MustInherit Class ECM_Model
 #Region "XML Retrieval"
     Public MustOverride Function GetXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional MotorProgramName As String = "", Optional IndentSpaces As Short = 0) As String
     Public MustOverride Sub LoadProgramNode(ByVal element As XmlElement, ByVal schemaVersion As Integer)
+
+    ''' <summary>
+    ''' The motorProgram element as an XElement: GetXML's text parsed. SYMAX_I56 builds it directly.
+    ''' </summary>
+    Public Overridable Function GetMotorProgramXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As XElement
+        Return XElement.Parse(GetXML(ID, SchemaVer, MotorProgramName, IndentSpaces))
+    End Function
 #End Region
 
 #Region "Distributor File Functions"
@@ -1283,7 +1290,7 @@ Public MustInherit Class ECM_Model
                 pName = oRow("Parameter").ToString
                 strOffset = EE.EEMap.OffsetOfParameterHex(pName)
                 ' intOffset must not be negative, because UpdateNewValue takes it as UShort.
-                intOffset = EE.EEMap.Item(pName)
+                intOffset = EE.EEMap.OffsetOfParameter(pName)
 
                 If strOffset.IndexOf(":") > -1 Then
                     newHigh = strOffset.Substring(0, strOffset.IndexOf(":")).PadLeft(2, "0"c)
@@ -1318,7 +1325,7 @@ Public MustInherit Class ECM_Model
 
                 pName = oRow("Parameter").ToString
                 strOffset = EE.EEMap.OffsetOfParameterHex(pName)
-                intOffset = EE.EEMap.Item(pName)
+                intOffset = EE.EEMap.OffsetOfParameter(pName)
 
                 If strOffset.IndexOf(":") > -1 Then
                     newHigh = strOffset.Substring(0, strOffset.IndexOf(":")).PadLeft(2, "0"c)
@@ -1365,7 +1372,7 @@ Public MustInherit Class ECM_Model
 
                 pName = oRow("Parameter").ToString
                 strOffset = EE.EEMap.OffsetOfParameterHex(pName)
-                intOffset = EE.EEMap.Item(pName)
+                intOffset = EE.EEMap.OffsetOfParameter(pName)
 
                 If strOffset.IndexOf(":") > -1 Then
                     newHigh = strOffset.Substring(0, strOffset.IndexOf(":")).PadLeft(2, "0"c)
@@ -1414,7 +1421,7 @@ Public MustInherit Class ECM_Model
 
                 pName = oRow("Parameter").ToString
                 strOffset = EE.EEMap.OffsetOfParameterHex(pName)
-                intOffset = EE.EEMap.Item(pName)
+                intOffset = EE.EEMap.OffsetOfParameter(pName)
 
                 If strOffset.IndexOf(":") > -1 Then
                     newHigh = strOffset.Substring(0, strOffset.IndexOf(":")).PadLeft(2, "0"c)
@@ -1474,7 +1481,7 @@ Public MustInherit Class ECM_Model
                     Dim intOffset As Short = -1
 
                     strOffset = EE.EEMap.OffsetOfParameterHex(pName)
-                    intOffset = EE.EEMap.Item(pName)
+                    intOffset = EE.EEMap.OffsetOfParameter(pName)
 
                     If strOffset.IndexOf(":") > -1 Then
                         newHigh = strOffset.Substring(0, strOffset.IndexOf(":")).PadLeft(2, "0"c)
@@ -1510,7 +1517,7 @@ Public MustInherit Class ECM_Model
                     Dim intOffset As Short = -1
 
                     strOffset = EE.EEMap.OffsetOfParameterHex(pName)
-                    intOffset = EE.EEMap.Item(pName)
+                    intOffset = EE.EEMap.OffsetOfParameter(pName)
 
                     If strOffset.IndexOf(":") > -1 Then
                         newHigh = strOffset.Substring(0, strOffset.IndexOf(":")).PadLeft(2, "0"c)
@@ -1806,7 +1813,7 @@ Public MustInherit Class ECM_Model
     ''' <summary>
     ''' Matching ignores case. Unknown text gives Undefined, and Nothing throws on ToLower.
     ''' </summary>
-    Protected Function GetPublicationStatus(ByVal value As String) As PubState
+    Protected Shared Function GetPublicationStatus(ByVal value As String) As PubState
 
         Select Case value.ToLower
             Case "deleted"

@@ -456,7 +456,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
         For ctr = 0 To mOverrides.Count - 1
             strValue &= strIndent & "    " & "<override>" & vbNewLine
             ' Every item must be an Override; anything else makes the cast throw.
-            thisOverride = CType(mOverrides.Item(ctr), SyvaRa.ECM_Model.Override)
+            thisOverride = CType(mOverrides.Item(ctr), SyvaRa.Override)
 
             If SchemaVer < 7 Then
                 XMLLine(strValue, "attribName", thisOverride.AttribName, IndentSpaces + 4)
@@ -648,7 +648,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
                         Select Case subchild.Name.ToLower
                             Case "override"
 
-                                Dim thisOverride As New SyvaRa.ECM_Model.Override
+                                Dim thisOverride As New SyvaRa.Override
 
                                 ' An override missing attribName or attribValue keeps that
                                 ' member's default.
@@ -719,7 +719,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
 
         Dim OvrdEnum As IDictionaryEnumerator = m_EE.ModelOverrides.GetEnumerator
         While OvrdEnum.MoveNext
-            Dim thisOvrd As New SyvaRa.ECM_Model.Override
+            Dim thisOvrd As New SyvaRa.Override
             ' Names are stored without MemoryMap.ParameterPrefix, and WriteToEE adds it back
             ' when the prefixed parameter exists. For a key of ParameterPrefix & "X", the
             ' stored name is "X".

@@ -44,7 +44,7 @@ Public Class ECM_Model_Endura : Inherits ECM_Model_X13
         Me.ID = CShort("0")
     End Sub
 
-    Public Overrides ReadOnly Property MotorProductType() As DiagCodes.UserMemory.ProductTypes
+    Public Overrides ReadOnly Property MotorProductType() As UserMemory.ProductTypes
         Get
             Return UserMemory.ProductTypes.ENDURA
         End Get

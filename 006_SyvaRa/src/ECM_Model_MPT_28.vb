@@ -8,7 +8,7 @@ Imports Logger
 ''' </summary>
 Public Class ECM_Model_MPT_28 : Inherits ECM_Model_X13
 
-    Public Overrides ReadOnly Property MotorProductType() As DiagCodes.UserMemory.ProductTypes
+    Public Overrides ReadOnly Property MotorProductType() As UserMemory.ProductTypes
         Get
             Return UserMemory.ProductTypes.MPT_28
         End Get

@@ -605,7 +605,7 @@ Public Class ECM_Model_SAMM
                         strNodeName = EV2.Name.ToLower
                         Select Case strNodeName
                             Case "override"
-                                Dim ovr As New ECM_Model.Override
+                                Dim ovr As New Override
                                 For Each EV3 As XmlNode In EV2.ChildNodes
                                     Select Case EV3.Name.ToLower
                                         Case "attribname"
@@ -671,7 +671,7 @@ Public Class ECM_Model_SAMM
         ' 3-character prefix keeps its last 9 characters.
         m_Overrides.Clear()
         For Each item As DictionaryEntry In EE.ModelOverrides
-            Dim tmpOverRide As New ECM_Model.Override()
+            Dim tmpOverRide As New Override()
             If item.Key.ToString.StartsWith(MemoryMap.ParameterPrefix) Then
                 tmpOverRide.AttribName = VB.Right(item.Key.ToString, Len(item.Key) - Len(MemoryMap.ParameterPrefix))
             Else

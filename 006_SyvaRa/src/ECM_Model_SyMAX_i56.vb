@@ -597,7 +597,7 @@ Public Class ECM_Model_SyMAX_i56
             ' Builds the names T1 to T8, so Tap must keep members with exactly those names.
             Dim T As Tap = [Enum].Parse(GetType(Tap), "T" & TN.ToString)
 
-            If EE.TapActive(T, 0) <> Tap_Mode.Disabled Then
+            If EE.TapActive(T, 0) <> TapState.inactive Then
                 EE.Demand(T) = If(xel.Element("t" & TN.ToString & "Speed") IsNot Nothing,
                                   Short.Parse(DecodeText(xel.Element("t" & TN.ToString & "Speed").Value.Trim, UseXMLEncoding)), 0)
                 CType(EE, UserMemorySyMAXi56).SlewRate(T) = If(xel.Element("t" & TN.ToString & "SlewRate") Is Nothing, Slew_Rate.S0, [Enum].Parse(GetType(Slew_Rate), DecodeText(xel.Element("t" & TN.ToString & "SlewRate").Value.Trim, UseXMLEncoding)))

@@ -109,6 +109,12 @@ Public Class ProfileSpa
     End Sub
 
     ''' <summary>
+    ''' An empty profile: no name, number 0, no commands. The caller fills it in.
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
     ''' Below schema 7 each field is written as raw text; from 7 on each field goes through
     ''' UserMemory.Encode. LoadData always runs values through UserMemory.Decode.
     ''' </summary>
