@@ -60,12 +60,13 @@ Public Class MotorProductTypes
         Try
             ' Cleared first, so a missing or unreadable file leaves the dictionary empty.
             Me.Clear()
-            ' Resolved against the application folder, not the working directory.
-            Dim FileInf As FileInfo = New FileInfo(Application.StartupPath & "\" & fileName)
+            ' A relative name is resolved against the application folder, not the working
+            ' directory; a rooted one is taken as it is.
+            Dim FileInf As FileInfo = New FileInfo(Path.Combine(Application.StartupPath, fileName))
             If FileInf.Exists() = True Then
 
                 Dim DS As DataSet = New DataSet
-                Dim XMLReader As XmlTextReader = New XmlTextReader(Application.StartupPath & "\" & fileName)
+                Dim XMLReader As XmlTextReader = New XmlTextReader(Path.Combine(Application.StartupPath, fileName))
                 ' With no resolver, external entities and DTDs are not fetched.
                 XMLReader.XmlResolver = Nothing
                 DS.ReadXml(XMLReader)
