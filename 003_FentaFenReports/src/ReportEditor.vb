@@ -2,8 +2,9 @@ Imports System.IO
 
 <CLSCompliant(True)> Public Class ReportEditor
 
-    Public Declare Function GetAsyncKeyState Lib "user32" _
-    (ByVal vKey As Int32) As Short
+    Public Shared Function GetAsyncKeyState(ByVal vKey As Int32) As Short
+        Return If((ModifierKeys And If(vKey = KeyboardCode.VK_SHIFT, Keys.Shift, Keys.Control)) <> 0, &H8000S, 0S)
+    End Function
     Private Enum KeyboardCode
         VK_SHIFT = 16
         VK_CONTROL = 17
@@ -556,7 +557,7 @@ Imports System.IO
     ''' width.
     ''' </summary>
     Public Sub SelectedAlign(ByVal Direction As DrawablePicture.AlignmentDirection)
-        Dim Px As Integer = dpi
+        Dim Px As Integer = DefaultDpiX
         Dim TruePagePixelsWidth As Integer = IIf(Me.IsLandscape, PageSizeActualPixels.Height, PageSizeActualPixels.Width)
         Dim TruePagePixelsHeight As Integer = IIf(Me.IsLandscape, PageSizeActualPixels.Width, PageSizeActualPixels.Height)
 
@@ -781,9 +782,8 @@ Imports System.IO
         Dim X As Integer = Map(e.X)
         Dim Y As Integer = Map(e.Y)
         Dim IsShift As Boolean = False
-        ' GetAsyncKeyState reads the physical key at the moment of the call. Any nonzero Short
-        ' counts as True, and that includes the low bit meaning the key was pressed since the
-        ' previous call.
+        ' GetAsyncKeyState reads the key's state at the moment of the call. Any nonzero Short
+        ' counts as True.
         If GetAsyncKeyState(KeyboardCode.VK_SHIFT) Then
             IsShift = True
         End If
