@@ -416,10 +416,10 @@ Namespace ZALVOLOR.Airflow
             '''''''''''''''''''''''''''''''''''''''''
             'Input constants
             '''''''''''''''''''''''''''''''''''''''''
-            Kfix.Ab(1).Old = CSng(Input.Constants.A1)
-            Kfix.Ab(2).Old = CSng(Input.Constants.A2)
-            Kfix.Ab(3).Old = CSng(Input.Constants.A3)
-            Kfix.Ab(4).Old = CSng(Input.Constants.A4)
+            Kfix.CoefficientLimits(1).Old = CSng(Input.Constants.A1)
+            Kfix.CoefficientLimits(2).Old = CSng(Input.Constants.A2)
+            Kfix.CoefficientLimits(3).Old = CSng(Input.Constants.A3)
+            Kfix.CoefficientLimits(4).Old = CSng(Input.Constants.A4)
 
             ' True means Manual. In Manual mode Input.CalcConstants must be set, or reading it
             ' throws NullReferenceException. In Regression mode the search starts from
@@ -429,18 +429,18 @@ Namespace ZALVOLOR.Airflow
                 '''''''''''''''''''''''''''''''''''''''''
                 'Regression Mode
                 '''''''''''''''''''''''''''''''''''''''''
-                Kfix.Ab(1).NewK = CSng(Input.Constants.A1)
-                Kfix.Ab(2).NewK = CSng(Input.Constants.A2)
-                Kfix.Ab(3).NewK = CSng(Input.Constants.A3)
-                Kfix.Ab(4).NewK = CSng(Input.Constants.A4)
+                Kfix.CoefficientLimits(1).NewK = CSng(Input.Constants.A1)
+                Kfix.CoefficientLimits(2).NewK = CSng(Input.Constants.A2)
+                Kfix.CoefficientLimits(3).NewK = CSng(Input.Constants.A3)
+                Kfix.CoefficientLimits(4).NewK = CSng(Input.Constants.A4)
             Else
                 '''''''''''''''''''''''''''''''''''''''''
                 'CalcMode
                 '''''''''''''''''''''''''''''''''''''''''
-                Kfix.Ab(1).NewK = CSng(Input.CalcConstants.A1)
-                Kfix.Ab(2).NewK = CSng(Input.CalcConstants.A2)
-                Kfix.Ab(3).NewK = CSng(Input.CalcConstants.A3)
-                Kfix.Ab(4).NewK = CSng(Input.CalcConstants.A4)
+                Kfix.CoefficientLimits(1).NewK = CSng(Input.CalcConstants.A1)
+                Kfix.CoefficientLimits(2).NewK = CSng(Input.CalcConstants.A2)
+                Kfix.CoefficientLimits(3).NewK = CSng(Input.CalcConstants.A3)
+                Kfix.CoefficientLimits(4).NewK = CSng(Input.CalcConstants.A4)
             End If
 
             ' Only RegressKs is guarded. On failure the message comes from Kfix.RegressErr rather
@@ -467,7 +467,7 @@ Namespace ZALVOLOR.Airflow
                 Me.Output.PercentErrorAmount = Kfix.ERSum
 
                 ' Only A1 to A4 come back from Kfix; this overload leaves A0, A5 and A6 at 0.0.
-                Me.Output.Constants = New AirflowConstants(Kfix.Ab(1).NewK, Kfix.Ab(2).NewK, Kfix.Ab(3).NewK, Kfix.Ab(4).NewK)
+                Me.Output.Constants = New AirflowConstants(Kfix.CoefficientLimits(1).NewK, Kfix.CoefficientLimits(2).NewK, Kfix.CoefficientLimits(3).NewK, Kfix.CoefficientLimits(4).NewK)
 
                 ' i walks the 1-based Kfix arrays and advances only on enabled points, matching
                 ' the fill loop above. index walks Input.Points, which Output.Points mirrors
@@ -523,7 +523,7 @@ Namespace ZALVOLOR.Airflow
                 Case OptimizationInput.PointsTypeOptions.Torque
                     lr2.CalculationMode = LinearRegression2.CalculationModeOptions.Torque
                 Case OptimizationInput.PointsTypeOptions.ObjectiveAirflow
-                    lr2.CalculationMode = LinearRegression2.CalculationModeOptions.ActualAirflow
+                    lr2.CalculationMode = LinearRegression2.CalculationModeOptions.Airflow
             End Select
 
             '''''''''''''''''''''''''''''''''''''''''
