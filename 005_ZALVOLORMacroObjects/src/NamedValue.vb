@@ -1,3 +1,4 @@
+<Serializable()> _
 Public Class NamedValue
     Private _name As String
     Private _value As Double

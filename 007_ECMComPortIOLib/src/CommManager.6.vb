@@ -105,8 +105,8 @@ Partial Public Class CommManager
         For Each cmdResponse As CommandResponse In cmd.CommandReponses
             If activeMacro IsNot Nothing Then
                 For Each macroCmd As Command In activeMacro.Commands
-                    If macroCmd.CommandMode = Command.CommandModes.Command Or
-                        macroCmd.CommandMode = Command.CommandModes.Response Then
+                    If macroCmd.CommandMode = Command.CommandModes.Send Or
+                        macroCmd.CommandMode = Command.CommandModes.Receive Then
 
                         If macroCmd.Name.ToLower = cmdResponse.Name.ToLower Then
                             activeCommand = macroCmd
@@ -137,7 +137,7 @@ Partial Public Class CommManager
             For Each cmdResponse As CommandResponse In cmd.CommandReponses
                 If activeMacro IsNot Nothing Then
                     For Each macroCmd As Command In activeMacro.Commands
-                        If macroCmd.CommandMode = Command.CommandModes.Response Then
+                        If macroCmd.CommandMode = Command.CommandModes.Receive Then
                             logMsg &= CheckifGoodResponse(macroCmd, MsgOK)
                             If MsgOK Then Exit For
                         End If
@@ -189,7 +189,7 @@ Partial Public Class CommManager
         For Each bd As ByteDefinition In c.ByteDefinintions
             ' Only the low nibble is compared (mask SW_KEYCONST_L), so a pattern of 0x23 also
             ' accepts 0x03 or 0x13 in that position.
-            If bd.ByteType = ByteDefinition.ByteTypes.BytePattern Then
+            If bd.ByteType = ByteDefinition.ByteTypes.Constant Then
                 'check bytes for mask match
                 If (Convert.ToInt32(bd.Value) And SW_KEYCONST_L) = (RcvBuf(rcvidx) And SW_KEYCONST_L) Then
                     'good
@@ -211,7 +211,7 @@ Partial Public Class CommManager
                         Next
                     End If
                 Next
-            ElseIf bd.ByteType = ByteDefinition.ByteTypes.FletchersByteHigh Then
+            ElseIf bd.ByteType = ByteDefinition.ByteTypes.CheckSumFletcherHigh Then
                 If chkfromidx < 0 Then
                     chkfromidx = rcvidx - 1
                 End If
@@ -219,14 +219,14 @@ Partial Public Class CommManager
                 ChksumHigh = c.ChecksumFletcherHigh(RcvBuf, chkfromidx)
                 ChksumHighidx = rcvidx
 
-            ElseIf bd.ByteType = ByteDefinition.ByteTypes.FletchersByteLow Then
+            ElseIf bd.ByteType = ByteDefinition.ByteTypes.CheckSumFletcherLow Then
                 If chkfromidx < 0 Then
                     chkfromidx = rcvidx - 1
                 End If
 
                 ChksumLow = c.ChecksumFletcherLow(RcvBuf, chkfromidx)
                 ChksumLowidx = rcvidx
-            ElseIf bd.ByteType = ByteDefinition.ByteTypes.LegacyByteHigh Then
+            ElseIf bd.ByteType = ByteDefinition.ByteTypes.CheckSumV1High Then
 
                 If chkfromidx < 0 Then
                     chkfromidx = rcvidx - 1
@@ -234,7 +234,7 @@ Partial Public Class CommManager
 
                 ChksumHigh = c.ChecksumV1High(RcvBuf, chkfromidx)
                 ChksumHighidx = rcvidx
-            ElseIf bd.ByteType = ByteDefinition.ByteTypes.LegacyByteLow Then
+            ElseIf bd.ByteType = ByteDefinition.ByteTypes.CheckSumV1Low Then
                 If chkfromidx < 0 Then
                     chkfromidx = rcvidx - 1
                 End If
