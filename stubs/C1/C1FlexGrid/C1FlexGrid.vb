@@ -131,12 +131,16 @@ Public Class RowCollection
         _grid = grid
     End Sub
 
+    ''' <summary>
+    ''' Row height in pixels. The DataGridView draws no cell text in a row too low for the text and
+    ''' its cell padding, so the height is at least that.
+    ''' </summary>
     Public Property DefaultSize() As Integer
         Get
             Return _grid.RowTemplate.Height
         End Get
         Set(ByVal value As Integer)
-            _grid.RowTemplate.Height = value
+            _grid.RowTemplate.Height = Math.Max(value, TextRenderer.MeasureText("X", _grid.Font).Height + 4)
         End Set
     End Property
 End Class
