@@ -1,7 +1,7 @@
 Imports System
 Imports Microsoft.VisualBasic
 Imports System.Data
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 
 ''' <summary>
 ''' Shared helpers over the archive table, all working through a connection supplied by the caller.
@@ -21,10 +21,10 @@ Public Class ArchiveInfoData
                                             "   where GUID=? and FIELD_ID=?"
     Const ARCHIVE_INFO_TABLE As String = "ECM_PROGRAM_TABLE_ARCHIVE_INFO"
 
-    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OdbcConnection)
         ' The connection is opened if needed and left open, so the caller still owns closing it.
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim sp As New OleDbDataAdapter(SELECT_ALL_SQL, conn)
+        Dim sp As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
         sp.Fill(ds, ARCHIVE_INFO_TABLE)
         ' The key is set after Fill because the adapter creates the table on first use. Later
         ' fills into the same dataset merge rows by (GUID, FIELD_ID) instead of adding duplicates.
@@ -32,11 +32,11 @@ Public Class ArchiveInfoData
                                                     ds.Tables(ARCHIVE_INFO_TABLE).Columns("FIELD_ID")}
     End Sub
 
-    Public Shared Sub SelectByGUID(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectByGUID(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim cmd As New OleDbCommand(SELECT_BY_GUID_SQL, conn)
+        Dim cmd As New OdbcCommand(SELECT_BY_GUID_SQL, conn)
         cmd.Parameters.AddWithValue("@GUID", guid)
-        Dim sp As New OleDbDataAdapter(cmd)
+        Dim sp As New OdbcDataAdapter(cmd)
         sp.Fill(ds, ARCHIVE_INFO_TABLE)
         ' Rows from repeated calls with different GUIDs accumulate in one table under the same
         ' composite key.
@@ -44,10 +44,10 @@ Public Class ArchiveInfoData
                                                     ds.Tables(ARCHIVE_INFO_TABLE).Columns("FIELD_ID")}
     End Sub
 
-    Public Shared Function Insert(ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+    Public Shared Function Insert(ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim cmd As New OleDbCommand(INSERT_SQL, conn)
-        ' Parameter names are ignored by OleDb. Each AddWithValue must follow the column order of
+        Dim cmd As New OdbcCommand(INSERT_SQL, conn)
+        ' Parameter names are ignored by ODBC. Each AddWithValue must follow the column order of
         ' INSERT_SQL, 23 values for 23 placeholders.
         cmd.Parameters.AddWithValue("@GUID", row("GUID"))
         cmd.Parameters.AddWithValue("@FIELD_ID", row("FIELD_ID"))
@@ -80,9 +80,9 @@ Public Class ArchiveInfoData
         Return cmd.ExecuteNonQuery()
     End Function
 
-    Public Shared Function UpdateNewGUID(ByVal oldGuid As String, ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+    Public Shared Function UpdateNewGUID(ByVal oldGuid As String, ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim cmd As New OleDbCommand(UPDATE_NEW_GUID_SQL, conn)
+        Dim cmd As New OdbcCommand(UPDATE_NEW_GUID_SQL, conn)
         cmd.Parameters.AddWithValue("@GUID", row("GUID"))
         cmd.Parameters.AddWithValue("@FIELD_LABEL", row("FIELD_LABEL"))
         cmd.Parameters.AddWithValue("@FIELD_TYPE", row("FIELD_TYPE"))
@@ -105,11 +105,11 @@ Public Class ArchiveInfoData
         cmd.Parameters.AddWithValue("@FIELD_VALUE_15", row("FIELD_VALUE_15"))
         cmd.Parameters.AddWithValue("@LAST_UPDATE_DATE", row("LAST_UPDATE_DATE"))
         cmd.Parameters.AddWithValue("@LAST_UPDATED_BY", row("LAST_UPDATED_BY"))
-        ' OleDb binds by position, not name, so these two must stay last to fill the where
+        ' ODBC binds by position, not name, so these two must stay last to fill the where
         ' clause's GUID then FIELD_ID. The new GUID is bound first, for the set clause.
         cmd.Parameters.AddWithValue("@OLD_GUID", oldGuid)
         cmd.Parameters.AddWithValue("@FIELD_ID", row("FIELD_ID"))
-        ' If a transaction is pending on conn, OleDb rejects a command whose Transaction is not
+        ' If a transaction is pending on conn, ODBC rejects a command whose Transaction is not
         ' set, so callers inside one must pass it.
         If trans IsNot Nothing Then
             cmd.Transaction = trans

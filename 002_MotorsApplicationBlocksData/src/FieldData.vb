@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 
 Public Class FieldData
     ''' <summary>
@@ -37,25 +37,25 @@ Public Class FieldData
     ''' <summary>
     ''' The caller must close the reader, and the connection stays busy until then.
     ''' </summary>
-    Public Shared Function SelectAllDistinct(ByVal conn As OleDbConnection) As OleDbDataReader
+    Public Shared Function SelectAllDistinct(ByVal conn As OdbcConnection) As OdbcDataReader
         ' Connections are opened here but never closed, so the caller owns them.
         If (Not (conn.State = ConnectionState.Open)) Then conn.Open()
 
-        Dim cmd As New OleDbCommand(SELECT_ALL_DISTINCT_SQL, conn)
+        Dim cmd As New OdbcCommand(SELECT_ALL_DISTINCT_SQL, conn)
 
         Return cmd.ExecuteReader()
     End Function
 
-    Public Shared Sub SelectAllDistinct(ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectAllDistinct(ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
-        Dim cmd As New OleDbCommand(SELECT_ALL_DISTINCT_SQL, conn)
-        Dim da As New OleDbDataAdapter(cmd)
+        Dim cmd As New OdbcCommand(SELECT_ALL_DISTINCT_SQL, conn)
+        Dim da As New OdbcDataAdapter(cmd)
 
         da.Fill(ds, FIELD_DEFS_TABLE_NAME)
     End Sub
 
-    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
         GetDataAdapter(conn).Fill(ds, FIELD_DEFS_TABLE_NAME)
@@ -65,14 +65,14 @@ Public Class FieldData
         ds.Tables(FIELD_DEFS_TABLE_NAME).PrimaryKey = New DataColumn() {ds.Tables(FIELD_DEFS_TABLE_NAME).Columns("DEFINITION_ID")}
     End Sub
 
-    Public Shared Sub SelectByMPT(ByVal ds As DataSet, ByVal mptCode As String, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectByMPT(ByVal ds As DataSet, ByVal mptCode As String, ByVal conn As OdbcConnection)
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
-        Dim cmd As New OleDbCommand(SELECT_BY_MPT_SQL, conn)
+        Dim cmd As New OdbcCommand(SELECT_BY_MPT_SQL, conn)
 
         cmd.Parameters.AddWithValue("@Code", mptCode)
 
-        Dim da As New OleDbDataAdapter(cmd)
+        Dim da As New OdbcDataAdapter(cmd)
 
         da.Fill(ds, FIELD_DEFS_TABLE_NAME)
     End Sub
@@ -81,32 +81,32 @@ Public Class FieldData
 
 #Region "Update"
 
-    Public Shared Function GetDataAdapter(ByVal conn As OleDbConnection) As OleDbDataAdapter
-        Dim da As New OleDbDataAdapter(SELECT_ALL_SQL, conn)
+    Public Shared Function GetDataAdapter(ByVal conn As OdbcConnection) As OdbcDataAdapter
+        Dim da As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
 
-        da.UpdateCommand = New OleDbCommand(UPDATE_SQL, conn)
-        da.UpdateCommand.Parameters.Add(New OleDbParameter("@MPT", OleDbType.Numeric, 4, "MOTOR_PRODUCT_TYPE"))
-        da.UpdateCommand.Parameters.Add(New OleDbParameter("@NAME", OleDbType.VarChar, 30, "DEFINITION_NAME"))
-        da.UpdateCommand.Parameters.Add(New OleDbParameter("@DESC", OleDbType.VarChar, 200, "DESCRIPTION"))
-        da.UpdateCommand.Parameters.Add(New OleDbParameter("@DATE", OleDbType.Date, 1, "LAST_TESTEDIT_UPDATE_DATE"))
-        da.UpdateCommand.Parameters.Add(New OleDbParameter("@UPDATE_BY", OleDbType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
-        ' OLE DB binds "?" markers by position, not by name, so DEFINITION_ID must stay the last
+        da.UpdateCommand = New OdbcCommand(UPDATE_SQL, conn)
+        da.UpdateCommand.Parameters.Add(New OdbcParameter("@MPT", OdbcType.Numeric, 4, "MOTOR_PRODUCT_TYPE"))
+        da.UpdateCommand.Parameters.Add(New OdbcParameter("@NAME", OdbcType.VarChar, 30, "DEFINITION_NAME"))
+        da.UpdateCommand.Parameters.Add(New OdbcParameter("@DESC", OdbcType.VarChar, 200, "DESCRIPTION"))
+        da.UpdateCommand.Parameters.Add(New OdbcParameter("@DATE", OdbcType.DateTime, 1, "LAST_TESTEDIT_UPDATE_DATE"))
+        da.UpdateCommand.Parameters.Add(New OdbcParameter("@UPDATE_BY", OdbcType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
+        ' ODBC binds "?" markers by position, not by name, so DEFINITION_ID must stay the last
         ' parameter to match the where clause of UPDATE_SQL.
-        da.UpdateCommand.Parameters.Add(New OleDbParameter("@ID", OleDbType.Decimal, 38, "DEFINITION_ID"))
+        da.UpdateCommand.Parameters.Add(New OdbcParameter("@ID", OdbcType.Decimal, 38, "DEFINITION_ID"))
 
         ' There is no DEFINITION_ID parameter because the sequence supplies it, which leaves five
         ' markers, added in the same order as the columns.
-        da.InsertCommand = New OleDbCommand(INSERT_SQL, conn)
-        da.InsertCommand.Parameters.Add(New OleDbParameter("@MPT", OleDbType.Numeric, 4, "MOTOR_PRODUCT_TYPE"))
-        da.InsertCommand.Parameters.Add(New OleDbParameter("@NAME", OleDbType.VarChar, 30, "DEFINITION_NAME"))
-        da.InsertCommand.Parameters.Add(New OleDbParameter("@DESC", OleDbType.VarChar, 200, "DESCRIPTION"))
-        da.InsertCommand.Parameters.Add(New OleDbParameter("@DATE", OleDbType.Date, 1, "LAST_TESTEDIT_UPDATE_DATE"))
-        da.InsertCommand.Parameters.Add(New OleDbParameter("@UPDATE_BY", OleDbType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
+        da.InsertCommand = New OdbcCommand(INSERT_SQL, conn)
+        da.InsertCommand.Parameters.Add(New OdbcParameter("@MPT", OdbcType.Numeric, 4, "MOTOR_PRODUCT_TYPE"))
+        da.InsertCommand.Parameters.Add(New OdbcParameter("@NAME", OdbcType.VarChar, 30, "DEFINITION_NAME"))
+        da.InsertCommand.Parameters.Add(New OdbcParameter("@DESC", OdbcType.VarChar, 200, "DESCRIPTION"))
+        da.InsertCommand.Parameters.Add(New OdbcParameter("@DATE", OdbcType.DateTime, 1, "LAST_TESTEDIT_UPDATE_DATE"))
+        da.InsertCommand.Parameters.Add(New OdbcParameter("@UPDATE_BY", OdbcType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
 
         Return da
     End Function
 
-    Public Shared Sub Update(ByVal dt As DataTable, ByVal conn As OleDbConnection)
+    Public Shared Sub Update(ByVal dt As DataTable, ByVal conn As OdbcConnection)
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
         ' Added rows go through the insert command and modified rows go through the update
@@ -114,10 +114,10 @@ Public Class FieldData
         GetDataAdapter(conn).Update(dt)
     End Sub
 
-    Public Shared Sub UpdateDescription(ByVal id As Integer, ByVal desc As String, ByVal conn As OleDbConnection)
+    Public Shared Sub UpdateDescription(ByVal id As Integer, ByVal desc As String, ByVal conn As OdbcConnection)
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
-        Dim cmd As New OleDbCommand(UPDATE_DESCRIPTION_SQL, conn)
+        Dim cmd As New OdbcCommand(UPDATE_DESCRIPTION_SQL, conn)
 
         ' Order matters here too: the description fills the first marker and the id fills the
         ' second.
@@ -131,11 +131,11 @@ Public Class FieldData
 
 #Region "Insert New Field Definitions"
 
-    Public Shared Function Insert(ByVal ds As DataSet, ByVal conn As OleDbConnection) As Integer
+    Public Shared Function Insert(ByVal ds As DataSet, ByVal conn As OdbcConnection) As Integer
 
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
-        Dim cmd As New OleDbCommand(INSERT_SQL, conn)
+        Dim cmd As New OdbcCommand(INSERT_SQL, conn)
         Dim total As Integer = 0
 
         ' Every row is inserted whatever its RowState. The total is the sum of rows affected, so 3

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 
 Public Class MPTData
 
@@ -21,28 +21,28 @@ Public Class MPTData
     Private Const UPDATE_MPT_SQL As String = "update FAN.ECM_MOTOR_PRODUCT_TYPE  " & _
                                              "set MOTOR_PRODUCT_NAME = ?, LAST_UPDATE_DATE = ?, LAST_UPDATED_BY = ?  " & _
                                              "where (MOTOR_PRODUCT_TYPE = ?)"
-    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OdbcConnection)
         ' The connection is opened if needed and left open for the caller to close.
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim adapter As New OleDbDataAdapter(SELECT_ALL_SQL, conn)
+        Dim adapter As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
         ' Fill adds rows to any existing table of this name in ds.
         adapter.Fill(ds, MPT_TABLE_NAME)
     End Sub
     Public Shared Sub SelectByMPTType(ByVal mptCode As String, ByVal ds As DataSet, _
-                                      ByVal conn As OleDbConnection)
+                                      ByVal conn As OdbcConnection)
 
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim cmd As New OleDbCommand(SELECT_BY_CODE_SQL, conn)
+        Dim cmd As New OdbcCommand(SELECT_BY_CODE_SQL, conn)
         cmd.Parameters.AddWithValue("@Code", mptCode)
-        Dim adapter As New OleDbDataAdapter(cmd)
+        Dim adapter As New OdbcDataAdapter(cmd)
         ' An unknown code adds no rows.
         adapter.Fill(ds, MPT_TABLE_NAME)
     End Sub
     Public Shared Function Insert(ByVal mptRow As DataRow, _
-                              ByVal conn As OleDbConnection) As Boolean
+                              ByVal conn As OdbcConnection) As Boolean
 
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim cmd As New OleDbCommand(INSERT_MPT_SQL, conn)
+        Dim cmd As New OdbcCommand(INSERT_MPT_SQL, conn)
         ' Parameters must follow the column order of INSERT_MPT_SQL.
         cmd.Parameters.AddWithValue("@Code", mptRow(MPT_CODE_COL))
         cmd.Parameters.AddWithValue("@Name", mptRow(MPT_NAME_COL))
@@ -59,14 +59,14 @@ Public Class MPTData
 
 
     Public Shared Function Update(ByVal mptRow As DataRow, _
-                                  ByVal conn As OleDbConnection) As Boolean
+                                  ByVal conn As OdbcConnection) As Boolean
 
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim cmd As New OleDbCommand(UPDATE_MPT_SQL, conn)
+        Dim cmd As New OdbcCommand(UPDATE_MPT_SQL, conn)
         cmd.Parameters.AddWithValue("@Name", mptRow(MPT_NAME_COL))
         cmd.Parameters.AddWithValue("@UpdateDate", mptRow(MPT_UPDATE_DATE))
         cmd.Parameters.AddWithValue("@UpdatedBy", mptRow(MPT_UPDATED_BY))
-        ' OLE DB binds each "?" by position, not by name, so the code is added last to match the
+        ' ODBC binds each "?" by position, not by name, so the code is added last to match the
         ' WHERE clause; the "@" names are ignored.
         cmd.Parameters.AddWithValue("@Code", mptRow(MPT_CODE_COL))
 

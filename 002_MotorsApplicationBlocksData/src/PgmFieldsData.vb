@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 Imports System.Collections.Generic
 
 ''' <summary>
@@ -46,9 +46,9 @@ Public Class PgmFieldsData
 
   Private Const PROGRAM_FIELDS_TABLE_NAME As String = "ECM_PROGRAM_FIELDS_TABLE"
 
-  Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OleDbConnection)
+  Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OdbcConnection)
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim da As New OleDbDataAdapter(SELECT_ALL_SQL, conn)
+    Dim da As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
     da.Fill(ds, PROGRAM_FIELDS_TABLE_NAME)
     ' The two-column key lets callers find a row with Rows.Find(New Object() {guid,
     ' definitionId}).
@@ -57,11 +57,11 @@ Public Class PgmFieldsData
                          ds.Tables(PROGRAM_FIELDS_TABLE_NAME).Columns("DEFINITION_ID")}
   End Sub
 
-  Public Shared Sub SelectFieldsByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+  Public Shared Sub SelectFieldsByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim cmd As New OleDbCommand(SELECT_FIELDS_BY_GUID_SQL, conn)
+    Dim cmd As New OdbcCommand(SELECT_FIELDS_BY_GUID_SQL, conn)
     cmd.Parameters.AddWithValue("@GUID", guid)
-    Dim da As OleDbDataAdapter = New OleDbDataAdapter(cmd)
+    Dim da As OdbcDataAdapter = New OdbcDataAdapter(cmd)
     ' Fill adds to an existing PROGRAM_FIELDS table, and with no primary key set, a second call
     ' for the same GUID adds the rows again.
     da.Fill(ds, "PROGRAM_FIELDS")
@@ -72,10 +72,10 @@ Public Class PgmFieldsData
   ''' The row must have a VALUE column; UpdateValue reads DEFINITION_VALUE instead. There is no
   ''' transaction parameter, so this must not run while a transaction is pending on conn.
   ''' </summary>
-  Public Shared Sub Insert(ByVal row As DataRow, ByVal conn As OleDbConnection)
+  Public Shared Sub Insert(ByVal row As DataRow, ByVal conn As OdbcConnection)
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim cmd As New OleDbCommand(INSERT_SQL, conn)
-    ' OLE DB binds parameters by position, not by name, so they must be added in the order of the
+    Dim cmd As New OdbcCommand(INSERT_SQL, conn)
+    ' ODBC binds parameters by position, not by name, so they must be added in the order of the
     ' placeholders in INSERT_SQL.
     cmd.Parameters.AddWithValue("@GUID", row("GUID"))
     cmd.Parameters.AddWithValue("@FIELD_ID", row("DEFINITION_ID"))
@@ -85,9 +85,9 @@ Public Class PgmFieldsData
     cmd.ExecuteNonQuery()
   End Sub
 
-  Public Shared Sub InsertFieldDef(ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing)
+  Public Shared Sub InsertFieldDef(ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing)
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim cmd As New OleDbCommand(INSERT_FIELD_DEF_SQL, conn)
+    Dim cmd As New OdbcCommand(INSERT_FIELD_DEF_SQL, conn)
     cmd.Parameters.AddWithValue("@DEFINITION_ID", row("DEFINITION_ID"))
     cmd.Parameters.AddWithValue("@MOTOR_PRODUCT_TYPE", row("MPT"))
     ' The name is stored in upper case and also used as the description; DefinitionIDExists and
@@ -96,7 +96,7 @@ Public Class PgmFieldsData
     cmd.Parameters.AddWithValue("@DESCRIPTION", row("FIELD_NAME").ToString.ToUpper())
     cmd.Parameters.AddWithValue("@LAST_TESTEDIT_UPDATE_DATE", row("LAST_TESTEDIT_UPDATE_DATE"))
     cmd.Parameters.AddWithValue("@LAST_TESTEDIT_UPDATED_BY", row("LAST_TESTEDIT_UPDATED_BY"))
-    ' When a transaction is pending on the connection, OLE DB rejects a command that is not
+    ' When a transaction is pending on the connection, ODBC rejects a command that is not
     ' enlisted in it.
     If Not trans Is Nothing Then
       cmd.Transaction = trans
@@ -107,7 +107,7 @@ Public Class PgmFieldsData
   ''' <summary>
   ''' The return value is the number of rows inserted, not the definition ID.
   ''' </summary>
-  Public Shared Function InsertByFieldNameAndMPT(ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+  Public Shared Function InsertByFieldNameAndMPT(ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
     Dim id As Integer = -1
     ' The existence check, the new ID, the definition insert and the value insert all use the same
     ' transaction, so the value insert can see a definition created earlier in this call.
@@ -141,7 +141,7 @@ Public Class PgmFieldsData
     If row("VALUE") IsNot String.Empty Then
 
       If conn.State <> ConnectionState.Open Then conn.Open()
-      Dim cmd As New OleDbCommand(INSERT_BY_FIELD_NAME_AND_MPT_SQL, conn)
+      Dim cmd As New OdbcCommand(INSERT_BY_FIELD_NAME_AND_MPT_SQL, conn)
       cmd.Parameters.AddWithValue("@GUID", row("GUID"))
       cmd.Parameters.AddWithValue("@MPT", row("MPT"))
       cmd.Parameters.AddWithValue("@FIELD_NAME", row("FIELD_NAME").ToString.ToUpper())
@@ -163,9 +163,9 @@ Public Class PgmFieldsData
   ''' <summary>
   ''' The next ID is one above the current maximum; for example, a maximum of 57 gives 58.
   ''' </summary>
-  Private Shared Function GetNextID(ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+  Private Shared Function GetNextID(ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim cmd As New OleDbCommand(SELECT_MAX_ID_SQL, conn)
+    Dim cmd As New OdbcCommand(SELECT_MAX_ID_SQL, conn)
     If Not trans Is Nothing Then
       cmd.Transaction = trans
     End If
@@ -317,9 +317,9 @@ Public Class PgmFieldsData
 
   End Function
 
-  Private Shared Function DefinitionIDExists(ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Boolean
+  Private Shared Function DefinitionIDExists(ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Boolean
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim cmd As New OleDbCommand(DEFINITION_ID_EXISTS_SQL, conn)
+    Dim cmd As New OdbcCommand(DEFINITION_ID_EXISTS_SQL, conn)
     cmd.Parameters.AddWithValue("@MPT", row("MPT"))
     cmd.Parameters.AddWithValue("@FIELD_NAME", row("FIELD_NAME").ToString.ToUpper())
     If Not trans Is Nothing Then
@@ -327,7 +327,7 @@ Public Class PgmFieldsData
     End If
     ' Only whether a row exists is checked, and the reader is closed before returning so that the
     ' connection is free for the next command.
-    Dim reader As OleDbDataReader = cmd.ExecuteReader()
+    Dim reader As OdbcDataReader = cmd.ExecuteReader()
     Dim hasRows As Boolean = reader.HasRows
     reader.Close()
     Return hasRows
@@ -338,12 +338,12 @@ Public Class PgmFieldsData
   ''' Returns the number of rows updated. 0 means no value row for the old GUID matched this product
   ''' type and field name.
   ''' </summary>
-  Public Shared Function UpdateNewGuidByFieldNameAndMPT(ByVal oldGuid As String, ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+  Public Shared Function UpdateNewGuidByFieldNameAndMPT(ByVal oldGuid As String, ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
 
     If row("VALUE") IsNot String.Empty Then
 
       If conn.State <> ConnectionState.Open Then conn.Open()
-      Dim cmd As New OleDbCommand(UPDATE_VALUE_BY_FIELD_NAME_SQL, conn)
+      Dim cmd As New OdbcCommand(UPDATE_VALUE_BY_FIELD_NAME_SQL, conn)
       cmd.Parameters.AddWithValue("@GUID", row("GUID"))
       cmd.Parameters.AddWithValue("@VALUE", row("VALUE"))
       cmd.Parameters.AddWithValue("@DATE", row("LAST_TESTEDIT_UPDATE_DATE"))
@@ -368,9 +368,9 @@ Public Class PgmFieldsData
   ''' The row supplies DEFINITION_VALUE, not VALUE, and there is no transaction parameter. The value
   ''' is added first because SET comes before WHERE in UPDATE_VALUE_SQL.
   ''' </summary>
-  Public Shared Sub UpdateValue(ByVal row As DataRow, ByVal conn As OleDbConnection)
+  Public Shared Sub UpdateValue(ByVal row As DataRow, ByVal conn As OdbcConnection)
     If conn.State <> ConnectionState.Open Then conn.Open()
-    Dim cmd As New OleDbCommand(UPDATE_VALUE_SQL, conn)
+    Dim cmd As New OdbcCommand(UPDATE_VALUE_SQL, conn)
     cmd.Parameters.AddWithValue("@VALUE", row("DEFINITION_VALUE"))
     cmd.Parameters.AddWithValue("@DATE", row("LAST_TESTEDIT_UPDATE_DATE"))
     cmd.Parameters.AddWithValue("@UPDATED_BY", row("LAST_TESTEDIT_UPDATED_BY"))

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 Imports System.Data.SqlClient
 ''' <summary>
 ''' Data access for program records. Every member opens the connection if it is not already open and
@@ -69,50 +69,50 @@ Public Class ProgramData
 
     Private Const PROGRAM_TABLE_NAME As String = "ECM_PROGRAM_TABLE"
 
-    Public Shared Function GetDataAdapter(conn As OleDbConnection) As OleDbDataAdapter
-        Dim adapter As New OleDbDataAdapter(SELECT_ALL_SQL, conn)
+    Public Shared Function GetDataAdapter(conn As OdbcConnection) As OdbcDataAdapter
+        Dim adapter As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
 
-        ' OLE DB binds "?" placeholders by position and ignores parameter names, so these must be
+        ' ODBC binds "?" placeholders by position and ignores parameter names, so these must be
         ' added in the same order as the placeholders in UPDATE_SQL, with GUID last for the where
         ' clause.
-        adapter.UpdateCommand = New OleDbCommand(UPDATE_SQL, conn)
+        adapter.UpdateCommand = New OdbcCommand(UPDATE_SQL, conn)
         ' Each parameter takes the row's current value from the named source column when the
         ' adapter runs the update.
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@PGM_ID", OleDbType.Decimal, 2, "PROGRAM_ID"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@PGM_NAME", OleDbType.VarChar, 30, "PROGRAM_NAME"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@STATUS", OleDbType.VarChar, 9, "STATUS"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@EDITED_BY", OleDbType.VarChar, 30, "EDITED_BY"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@LAST_EDITED", OleDbType.Date, 1, "LAST_EDITED"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@NOTE", OleDbType.VarChar, 200, "PROGRAM_NOTE"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@HORSEPOWER", OleDbType.VarChar, 19, "PROGRAM_HORSEPOWER"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@VOLTAGE", OleDbType.Decimal, 3, "PROGRAM_VOLTAGE"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@UPDATE_DATE", OleDbType.Date, 1, "LAST_TESTEDIT_UPDATE_DATE"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@UPDATED_BY", OleDbType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@GUID", OleDbType.VarChar, 30, "GUID"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@PGM_ID", OdbcType.Decimal, 2, "PROGRAM_ID"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@PGM_NAME", OdbcType.VarChar, 30, "PROGRAM_NAME"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@STATUS", OdbcType.VarChar, 9, "STATUS"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@EDITED_BY", OdbcType.VarChar, 30, "EDITED_BY"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@LAST_EDITED", OdbcType.DateTime, 1, "LAST_EDITED"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@NOTE", OdbcType.VarChar, 200, "PROGRAM_NOTE"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@HORSEPOWER", OdbcType.VarChar, 19, "PROGRAM_HORSEPOWER"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@VOLTAGE", OdbcType.Decimal, 3, "PROGRAM_VOLTAGE"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@UPDATE_DATE", OdbcType.DateTime, 1, "LAST_TESTEDIT_UPDATE_DATE"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@UPDATED_BY", OdbcType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
+        adapter.UpdateCommand.Parameters.Add(New OdbcParameter("@GUID", OdbcType.VarChar, 36, "GUID"))
 
-        adapter.InsertCommand = New OleDbCommand(INSERT_SQL, conn)
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@APP_ID", OleDbType.Decimal, 38, "APPLICATION_ID"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@PGM_ID", OleDbType.Decimal, 2, "PROGRAM_ID"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@PGM_NAME", OleDbType.VarChar, 30, "PROGRAM_NAME"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@STATUS", OleDbType.VarChar, 9, "STATUS"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@EDITED_BY", OleDbType.VarChar, 30, "EDITED_BY"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@LAST_EDITED", OleDbType.Date, 1, "LAST_EDITED"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@NOTE", OleDbType.VarChar, 200, "PROGRAM_NOTE"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@HORSEPOWER", OleDbType.VarChar, 19, "PROGRAM_HORSEPOWER"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@VOLTAGE", OleDbType.Decimal, 3, "PROGRAM_VOLTAGE"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@UPDATE_DATE", OleDbType.Date, 1, "LAST_TESTEDIT_UPDATE_DATE"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@UPDATED_BY", OleDbType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
-        adapter.UpdateCommand.Parameters.Add(New OleDbParameter("@GUID", OleDbType.VarChar, 30, "GUID"))
+        adapter.InsertCommand = New OdbcCommand(INSERT_SQL, conn)
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@GUID", OdbcType.VarChar, 36, "GUID"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@APP_ID", OdbcType.Decimal, 38, "APPLICATION_ID"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@PGM_ID", OdbcType.Decimal, 2, "PROGRAM_ID"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@PGM_NAME", OdbcType.VarChar, 30, "PROGRAM_NAME"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@STATUS", OdbcType.VarChar, 9, "STATUS"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@EDITED_BY", OdbcType.VarChar, 30, "EDITED_BY"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@LAST_EDITED", OdbcType.DateTime, 1, "LAST_EDITED"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@NOTE", OdbcType.VarChar, 200, "PROGRAM_NOTE"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@HORSEPOWER", OdbcType.VarChar, 19, "PROGRAM_HORSEPOWER"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@VOLTAGE", OdbcType.Decimal, 3, "PROGRAM_VOLTAGE"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@UPDATE_DATE", OdbcType.DateTime, 1, "LAST_TESTEDIT_UPDATE_DATE"))
+        adapter.InsertCommand.Parameters.Add(New OdbcParameter("@UPDATED_BY", OdbcType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
         Return adapter
 
     End Function
 
 
-    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OdbcConnection)
         ' The connection is opened only when it is not already open, and it is left open on
         ' return.
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim adapter As OleDbDataAdapter = GetDataAdapter(conn)
+        Dim adapter As OdbcDataAdapter = GetDataAdapter(conn)
         ' Fill adds rows to the named table, creating it if the DataSet does not have it yet.
         adapter.Fill(ds, PROGRAM_TABLE_NAME)
 
@@ -120,9 +120,9 @@ Public Class ProgramData
         ds.Tables(PROGRAM_TABLE_NAME).PrimaryKey = New DataColumn() {ds.Tables(PROGRAM_TABLE_NAME).Columns("GUID")}
     End Sub
 
-    Public Shared Function DoesGUIDExist(ByVal guid As String, ByVal conn As OleDbConnection) As Boolean
+    Public Shared Function DoesGUIDExist(ByVal guid As String, ByVal conn As OdbcConnection) As Boolean
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(CHECK_GUID_EXISTS_SQL, conn)
+        Dim command As New OdbcCommand(CHECK_GUID_EXISTS_SQL, conn)
         command.Parameters.AddWithValue("@GUID", guid)
         ' ExecuteScalar returns Nothing when no row matches and DBNull when the GUID column is
         ' null, and both give False here.
@@ -138,11 +138,11 @@ Public Class ProgramData
     End Function
 
 
-    Public Shared Sub SelectByAppID(ByVal appID As Integer, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectByAppID(ByVal appID As Integer, ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(SELECT_BY_APP_ID_SQL, conn)
+        Dim command As New OdbcCommand(SELECT_BY_APP_ID_SQL, conn)
         command.Parameters.AddWithValue("@APP_ID", appID)
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         adapter.Fill(ds, PROGRAM_TABLE_NAME)
 
         'Set the primary key (in the DataSet)
@@ -153,10 +153,10 @@ Public Class ProgramData
                                              ByVal cust As String, _
                                              ByVal progId As Int16, _
                                              ByVal progName As String, _
-                                             ByVal conn As OleDbConnection) As String
+                                             ByVal conn As OdbcConnection) As String
 
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(SELECT_PROG_APP_GUID_SQL, conn)
+        Dim command As New OdbcCommand(SELECT_PROG_APP_GUID_SQL, conn)
         command.Parameters.AddWithValue("@APPLICATION_NAME", appName)
         command.Parameters.AddWithValue("@CUSTOMER", cust)
         ' PROGRAM_ID is taken as Int16, so an ID outside -32768 to 32767 cannot be passed here.
@@ -164,7 +164,7 @@ Public Class ProgramData
         command.Parameters.AddWithValue("@PROGRAM_NAME", progName)
 
 
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         Dim ds As New DataSet
         adapter.Fill(ds, "GUID")
         ' Only the first returned row is used. The values are compared again here, and Nothing is
@@ -180,12 +180,12 @@ Public Class ProgramData
         Return Nothing
     End Function
 
-    Public Shared Function GetAffectedModels(ByVal appName As String, ByVal customer As String, ByVal conn As OleDbConnection) As DataSet
+    Public Shared Function GetAffectedModels(ByVal appName As String, ByVal customer As String, ByVal conn As OdbcConnection) As DataSet
 
         If (conn.State <> ConnectionState.Open) Then conn.Open()
 
 
-        Dim comand As New OleDbCommand("SELECT m.MODEL_NUMBER " & _
+        Dim comand As New OdbcCommand("SELECT m.MODEL_NUMBER " & _
         "FROM FAN.MOTOR_TABLE_29_39 m, FAN.ECM_PROGRAM_TABLE p WHERE p.GUID=m.GUID AND p.APPLICATION_ID " & _
         "IN (SELECT APPLICATION_ID FROM FAN.ECM_APPLICATION_TABLE WHERE APPLICATION_NAME=? AND CUSTOMER=?)", conn)
         ' A Nothing argument is replaced with an empty string so the parameter always carries a
@@ -194,7 +194,7 @@ Public Class ProgramData
         comand.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
 
 
-        Dim adapter As New OleDbDataAdapter(comand)
+        Dim adapter As New OdbcDataAdapter(comand)
         Dim ds As New DataSet
         ' The result holds one MODEL_NUMBER column, with one row for each motor row whose GUID
         ' belongs to a program of any application with this name and customer.
@@ -202,9 +202,9 @@ Public Class ProgramData
         Return ds
     End Function
 
-    Public Shared Function GetProgram(ByVal appName As String, ByVal programName As String, ByVal programID As Integer, ByVal category As Integer, ByVal conn As OleDbConnection) As DataSet
+    Public Shared Function GetProgram(ByVal appName As String, ByVal programName As String, ByVal programID As Integer, ByVal category As Integer, ByVal conn As OdbcConnection) As DataSet
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand
+        Dim command As New OdbcCommand
 
         ' Categories 1, 3 and 4 all look up by application name and program name, and category 2
         ' looks up by application name and program ID. Any other category leaves the command text
@@ -230,58 +230,58 @@ Public Class ProgramData
         End Select
 
         command.Connection = conn
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         Dim ds As New DataSet
         adapter.Fill(ds)
         Return ds
 
     End Function
 
-    Public Shared Function ProgramNameExists(ByVal name As String, ByVal conn As OleDbConnection) As Boolean
+    Public Shared Function ProgramNameExists(ByVal name As String, ByVal conn As OdbcConnection) As Boolean
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand("SELECT * FROM FAN.ECM_PROGRAM_TABLE WHERE PROGRAM_NAME=?", conn)
+        Dim command As New OdbcCommand("SELECT * FROM FAN.ECM_PROGRAM_TABLE WHERE PROGRAM_NAME=?", conn)
         command.Parameters.AddWithValue("@PROGRAM_NAME", If(name, String.Empty))
-        Dim reader As OleDbDataReader = command.ExecuteReader
+        Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when at least one program, under any application, already has this name.
         Return reader.HasRows
     End Function
 
-    Public Shared Function DifferentCustomersSameAppName(ByVal name As String, ByVal customer As String, ByVal conn As OleDbConnection) As Boolean
+    Public Shared Function DifferentCustomersSameAppName(ByVal name As String, ByVal customer As String, ByVal conn As OdbcConnection) As Boolean
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE WHERE APPLICATION_NAME=? AND CUSTOMER<>?", conn)
+        Dim command As New OdbcCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE WHERE APPLICATION_NAME=? AND CUSTOMER<>?", conn)
         command.Parameters.AddWithValue("@APPLICATION_NAME", If(name, String.Empty))
         command.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
-        Dim reader As OleDbDataReader = command.ExecuteReader
+        Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when the application name is already used by at least one customer other than the
         ' one given.
         Return reader.HasRows
     End Function
 
-    Public Shared Function DifferentFiles(ByVal programName As String, ByVal programID As Integer, ByVal programGUID As String, ByVal customer As String, ByVal appName As String, ByVal conn As OleDbConnection) As Boolean
+    Public Shared Function DifferentFiles(ByVal programName As String, ByVal programID As Integer, ByVal programGUID As String, ByVal customer As String, ByVal appName As String, ByVal conn As OdbcConnection) As Boolean
         If (conn.State <> ConnectionState.Open) Then conn.Open()
         ' Finds another program of the same customer and application that has the same program ID
         ' but a different name and GUID.
-        Dim command As New OleDbCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE a, FAN.ECM_PROGRAM_TABLE p WHERE p.PROGRAM_NAME <> ? AND p.PROGRAM_ID=? AND p.GUID <> ? AND a.CUSTOMER=? AND a.APPLICATION_NAME=? AND a.APPLICATION_ID=p.APPLICATION_ID", conn)
+        Dim command As New OdbcCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE a, FAN.ECM_PROGRAM_TABLE p WHERE p.PROGRAM_NAME <> ? AND p.PROGRAM_ID=? AND p.GUID <> ? AND a.CUSTOMER=? AND a.APPLICATION_NAME=? AND a.APPLICATION_ID=p.APPLICATION_ID", conn)
         command.Parameters.AddWithValue("@PROGRAM_NAME", If(programName, String.Empty))
         command.Parameters.AddWithValue("@PROGRAM_ID", CStr(programID))
         command.Parameters.AddWithValue("@GUID", If(programGUID, String.Empty))
         command.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
         command.Parameters.AddWithValue("@APPLICATION_NAME", If(appName, String.Empty))
-        Dim reader As OleDbDataReader = command.ExecuteReader
+        Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when such a conflicting program exists.
         Return reader.HasRows
     End Function
 
-    Public Shared Function RetrieveOldProgram(ByVal programName As String, ByVal programID As Integer, ByVal programGUID As String, ByVal customer As String, ByVal appName As String, ByVal conn As OleDbConnection) As DataSet
+    Public Shared Function RetrieveOldProgram(ByVal programName As String, ByVal programID As Integer, ByVal programGUID As String, ByVal customer As String, ByVal appName As String, ByVal conn As OdbcConnection) As DataSet
         If (conn.State <> ConnectionState.Open) Then conn.Open()
         ' Returns the same-named programs of this customer and application that have a GUID other
         ' than the given one.
-        Dim command As New OleDbCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE a, FAN.ECM_PROGRAM_TABLE p WHERE p.PROGRAM_NAME = ? AND p.GUID <> ? AND a.CUSTOMER=? AND a.APPLICATION_NAME=? AND a.APPLICATION_ID=p.APPLICATION_ID", conn)
+        Dim command As New OdbcCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE a, FAN.ECM_PROGRAM_TABLE p WHERE p.PROGRAM_NAME = ? AND p.GUID <> ? AND a.CUSTOMER=? AND a.APPLICATION_NAME=? AND a.APPLICATION_ID=p.APPLICATION_ID", conn)
         command.Parameters.AddWithValue("@PROGRAM_NAME", If(programName, String.Empty))
         command.Parameters.AddWithValue("@GUID", If(programGUID, String.Empty))
         command.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
         command.Parameters.AddWithValue("@APPLICATION_NAME", If(appName, String.Empty))
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         Dim ds As New DataSet
         adapter.Fill(ds, "OldApps")
         Return ds
@@ -289,71 +289,71 @@ Public Class ProgramData
     End Function
 
 
-    Public Shared Function GUIDExists(ByVal guid As String, ByVal conn As OleDbConnection) As Boolean
+    Public Shared Function GUIDExists(ByVal guid As String, ByVal conn As OdbcConnection) As Boolean
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand("SELECT * FROM FAN.ECM_PROGRAM_TABLE WHERE GUID=?", conn)
+        Dim command As New OdbcCommand("SELECT * FROM FAN.ECM_PROGRAM_TABLE WHERE GUID=?", conn)
         command.Parameters.AddWithValue("@GUID", If(guid, String.Empty))
-        Dim reader As OleDbDataReader = command.ExecuteReader
+        Dim reader As OdbcDataReader = command.ExecuteReader
 
         ' True when any program row has this GUID.
         Return reader.HasRows
 
     End Function
 
-    Public Shared Function GUIDIsDifferent(ByVal appName As String, ByVal customer As String, ByVal programID As Integer, ByVal programName As String, ByVal GUID As String, ByVal conn As OleDbConnection) As Boolean
+    Public Shared Function GUIDIsDifferent(ByVal appName As String, ByVal customer As String, ByVal programID As Integer, ByVal programName As String, ByVal GUID As String, ByVal conn As OdbcConnection) As Boolean
         If (conn.State <> ConnectionState.Open) Then conn.Open()
         ' Finds a program with the same application, customer, ID and name whose GUID differs from
         ' the given one.
-        Dim command As New OleDbCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE a, FAN.ECM_PROGRAM_TABLE p WHERE a.APPLICATION_ID=p.APPLICATION_ID AND a.APPLICATION_NAME=? AND a.CUSTOMER=? AND p.PROGRAM_ID=? AND p.PROGRAM_NAME=? AND p.GUID<>?", conn)
+        Dim command As New OdbcCommand("SELECT * FROM FAN.ECM_APPLICATION_TABLE a, FAN.ECM_PROGRAM_TABLE p WHERE a.APPLICATION_ID=p.APPLICATION_ID AND a.APPLICATION_NAME=? AND a.CUSTOMER=? AND p.PROGRAM_ID=? AND p.PROGRAM_NAME=? AND p.GUID<>?", conn)
         command.Parameters.AddWithValue("@APPLICATION_NAME", If(appName, String.Empty))
         command.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
         command.Parameters.AddWithValue("@PROGRAM_ID", programID.ToString())
         command.Parameters.AddWithValue("@PROGRAM_NAME", If(programName, String.Empty))
         command.Parameters.AddWithValue("@GUID", If(GUID, String.Empty))
-        Dim reader As OleDbDataReader = command.ExecuteReader
+        Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when that combination is already stored under another GUID.
         Return reader.HasRows
     End Function
 
-    Public Shared Sub SelectProgramByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectProgramByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(SELECT_BY_GUID_SQL, conn)
+        Dim command As New OdbcCommand(SELECT_BY_GUID_SQL, conn)
         command.Parameters.AddWithValue("@GUID", guid)
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         adapter.Fill(ds, PROGRAM_TABLE_NAME)
 
         'Set the primary key (in the DataSet)
         ds.Tables(PROGRAM_TABLE_NAME).PrimaryKey = New DataColumn() {ds.Tables(PROGRAM_TABLE_NAME).Columns("GUID")}
     End Sub
 
-    Public Shared Sub SelectProgramSummaryByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectProgramSummaryByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(SELECT_SUMMARY_BY_GUID_SQL, conn)
+        Dim command As New OdbcCommand(SELECT_SUMMARY_BY_GUID_SQL, conn)
         command.Parameters.AddWithValue("@GUID", guid)
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         ' Results go into a "SUMMARY" table with no primary key, so each call adds its rows to
         ' those already there.
         adapter.Fill(ds, "SUMMARY")
     End Sub
 
-    Public Shared Sub SelectProgramSummaryByAppAndProg(ByVal appName As String, ByVal progName As String, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectProgramSummaryByAppAndProg(ByVal appName As String, ByVal progName As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
         ' The inner join to the motor product type table drops programs whose application type has
         ' no row there.
-        Dim command As New OleDbCommand(SELECT_SUMMARY_BY_APP_PGM_SQL, conn)
+        Dim command As New OdbcCommand(SELECT_SUMMARY_BY_APP_PGM_SQL, conn)
         command.Parameters.AddWithValue("@APP_NAME", appName)
         command.Parameters.AddWithValue("@PROGRAM_NAME", progName)
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         adapter.Fill(ds, "SUMMARY")
     End Sub
 
-    Public Shared Sub SelectGuidsByMPT(ByVal mpt As String, ByVal ds As DataSet, ByVal conn As OleDbConnection)
+    Public Shared Sub SelectGuidsByMPT(ByVal mpt As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
         ' Programs whose application type is in the excluded list in the query never appear,
         ' whatever group is given.
-        Dim command As New OleDbCommand(SELECT_GUIDS_BY_MPT_SQL, conn)
+        Dim command As New OdbcCommand(SELECT_GUIDS_BY_MPT_SQL, conn)
         command.Parameters.AddWithValue("@MPT", mpt)
-        Dim adapter As New OleDbDataAdapter(command)
+        Dim adapter As New OdbcDataAdapter(command)
         adapter.Fill(ds, "GUIDS")
     End Sub
 
@@ -362,9 +362,9 @@ Public Class ProgramData
     ''' from the row. The return value is the number of rows changed, and it is 0 when no row has
     ''' oldGUID.
     ''' </summary>
-    Public Shared Function UpdateNewGUID(ByVal oldGUID As String, ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+    Public Shared Function UpdateNewGUID(ByVal oldGUID As String, ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(UPDATE_NEW_GUID_SQL, conn)
+        Dim command As New OdbcCommand(UPDATE_NEW_GUID_SQL, conn)
         ' The new GUID fills the first placeholder and oldGUID the last one, so the order of these
         ' Add calls must follow UPDATE_NEW_GUID_SQL.
         command.Parameters.AddWithValue("@GUID", row("GUID"))
@@ -392,9 +392,9 @@ Public Class ProgramData
     ''' column's current value. A row whose GUID was changed in the table matches nothing and raises
     ''' a concurrency error, which is why UpdateNewGUID takes the old GUID separately.
     ''' </summary>
-    Public Shared Sub Update(ByVal dt As DataTable, ByVal conn As OleDbConnection)
+    Public Shared Sub Update(ByVal dt As DataTable, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim adapter As OleDbDataAdapter = GetDataAdapter(conn)
+        Dim adapter As OdbcDataAdapter = GetDataAdapter(conn)
 
         adapter.Update(dt)
     End Sub
@@ -403,9 +403,9 @@ Public Class ProgramData
     ''' Writes one row to the program table and returns the number of rows inserted. The row must
     ''' hold all twelve columns named below.
     ''' </summary>
-    Public Shared Function Insert(ByVal row As DataRow, ByVal conn As OleDbConnection, Optional ByVal trans As OleDbTransaction = Nothing) As Integer
+    Public Shared Function Insert(ByVal row As DataRow, ByVal conn As OdbcConnection, Optional ByVal trans As OdbcTransaction = Nothing) As Integer
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim command As New OleDbCommand(INSERT_SQL, conn)
+        Dim command As New OdbcCommand(INSERT_SQL, conn)
         ' These twelve values must follow the column order in INSERT_SQL, because the placeholders
         ' are bound by position.
         command.Parameters.AddWithValue("@GUID", row("GUID"))
