@@ -921,8 +921,10 @@ Partial Public Class ReportBase
 
         Dim g As Graphics = e.Graphics
 
-        ' Create the resized image to be printed
-        Dim rImg As New Bitmap(CInt(g.VisibleClipBounds.Width * (g.DpiX / 100)), CInt(g.VisibleClipBounds.Height * (g.DpiY / 100)), g)
+        ' Create the resized image to be printed. A printer graphics under Mono has an empty
+        ' visible clip; the page bounds (also in hundredths of an inch) stand in for it there.
+        Dim printArea As RectangleF = If(g.VisibleClipBounds.IsEmpty, e.PageBounds, g.VisibleClipBounds)
+        Dim rImg As New Bitmap(CInt(printArea.Width * (g.DpiX / 100)), CInt(printArea.Height * (g.DpiY / 100)), g)
 
         ' Create a Graphics object based on the resized image. 
         ' This allows to draw on the resized image.
@@ -1018,7 +1020,6 @@ Partial Public Class ReportBase
         e.HasMorePages = False
 
         ' Dispose of the Graphics added resources
-        g.Dispose()
         rImg.Dispose()
         g2.Dispose()
         hFact = 0.0!

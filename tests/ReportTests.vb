@@ -1,0 +1,105 @@
+Imports System.Data
+Imports System.Drawing
+Imports System.Drawing.Printing
+Imports System.IO
+Imports System.Windows.Forms
+Imports FentaFen.Reports
+Imports Xunit
+
+Public Class ReportTests
+
+    ' The Font blob 001 writes into its error label (frmMain.5.vb), as the designer saves fonts.
+    Private Const FontBlob As String = "AAEAAAD/////AQAAAAAAAAAMAgAAAFFTeXN0ZW0uRHJhd2luZywgVmVyc2lvbj00LjAuMC4wLCBDdWx0dXJlPW5ldXRyYWwsIFB1YmxpY0tleVRva2VuPWIwM2Y1ZjdmMTFkNTBhM2EFAQAAABNTeXN0ZW0uRHJhd2luZy5Gb250BAAAAAROYW1lBFNpemUFU3R5bGUEVW5pdAEABAQLGFN5c3RlbS5EcmF3aW5nLkZvbnRTdHlsZQIAAAAbU3lzdGVtLkRyYXdpbmcuR3JhcGhpY3NVbml0AgAAAAIAAAAGAwAAAAdWZXJkYW5hAAB8QQX8////GFN5c3RlbS5EcmF3aW5nLkZvbnRTdHlsZQEAAAAHdmFsdWVfXwAIAgAAAAEAAAAF+////xtTeXN0ZW0uRHJhd2luZy5HcmFwaGljc1VuaXQBAAAAB3ZhbHVlX18ACAIAAAADAAAACw=="
+
+    ' A 4 x 2 inch label in the DrawablePicture form: a data-bound text, a Code 128 barcode of the
+    ' serial number, a blue line, a green rectangle and an image read from the file named in the data.
+    Private Shared ReadOnly Definition As String =
+        "<?xml version=""1.0"" encoding=""utf-8""?>" &
+        "<DrawablePicture BackColor=""-1"" PageSettings_Landscape=""false"" PageSettings_Height=""2"" PageSettings_Width=""4"">" &
+        "<DrawableText LineWidth=""0"" X1=""10"" Y1=""5"" X2=""10"" Y2=""5"" ContentType=""TextFromFile1"" Text="""" FontColor=""-16777216"" Font=""" & FontBlob & """ WordWrap=""false"" />" &
+        "<DrawableBarcode X1=""10"" Y1=""40"" X2=""330"" Y2=""110"" ContentType=""SerialNumber"" Code=""""><Symbology>Code128</Symbology></DrawableBarcode>" &
+        "<DrawableLine LineWidth=""3"" X1=""10"" Y1=""130"" X2=""200"" Y2=""130"" ForeColor=""-16776961"" />" &
+        "<DrawableRectangle LineWidth=""1"" X1=""220"" Y1=""125"" X2=""280"" Y2=""180"" ForeColor=""-16777216"" BackColor=""-16744448"" />" &
+        "<DrawableImage X1=""300"" Y1=""125"" X2=""360"" Y2=""180"" ContentType=""PictureFromFile1"" SizeMode=""StretchImage"" />" &
+        "</DrawablePicture>"
+
+    Private Shared Function Values() As DataTable
+        Dim picture As String = Path.Combine(Path.GetTempPath(), "report-test-red.png")
+        Using red As New Bitmap(20, 20)
+            Using g As Graphics = Graphics.FromImage(red)
+                g.Clear(Color.Red)
+            End Using
+            red.Save(picture, Imaging.ImageFormat.Png)
+        End Using
+        Dim table As New DataTable("CalcValues")
+        table.Columns.Add("TextFromFile1")
+        table.Columns.Add("SerialNumber")
+        table.Columns.Add("PictureFromFile1")
+        table.Rows.Add("MOTOR 123", "SN48151623", picture)
+        Return table
+    End Function
+
+    Private Shared Function DecodeBarcode(ByVal image As Bitmap) As String
+        Dim reader As New ZXing.BarcodeReader()
+        reader.Options.TryHarder = True
+        Dim result As ZXing.Result = reader.Decode(image)
+        Return If(result Is Nothing, Nothing, result.Text)
+    End Function
+
+    <Fact>
+    Public Sub LoadedDefinitionRendersTheValuesToABitmap()
+        Dim dwg As DrawablePicture = Report.Load(Definition, Nothing)
+        dwg.ReportData = Values().Rows(0)
+        Dim file As String = Path.Combine(Path.GetTempPath(), "report-test.bmp")
+        Using view As New ReportBase()
+            view.Drawing = dwg
+            view.PersistToFile(file, "False", ReportBase.SaveToFileTypeOptions.BMP)
+        End Using
+
+        Using page As New Bitmap(file)
+            Assert.Equal(384, page.Width)
+            Assert.Equal("SN48151623", DecodeBarcode(page))
+            Assert.Equal(Color.Blue.ToArgb(), page.GetPixel(100, 130).ToArgb())
+            Assert.Equal(Color.Green.ToArgb(), page.GetPixel(250, 150).ToArgb())
+            Assert.Equal(Color.Red.ToArgb(), page.GetPixel(330, 150).ToArgb())
+            Dim text As DrawableText = CType(dwg.Drawables(0), DrawableText)
+            Assert.Equal("MOTOR 123", text.Text)
+            Assert.True(CountDark(page, text.GetBounds()) > 20)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintReportPrintsTheLabel()
+        Dim printer As New ReportPrinter()
+        Dim controller As New PreviewPrintController()
+        printer.PrintController = controller
+        printer.PrintReport(Definition, Values(), False, 1, "", False, True, False)
+
+        Dim pages() As PreviewPageInfo = controller.GetPreviewPageInfo()
+        Assert.Equal(1, pages.Length)
+        Using page As New Bitmap(pages(0).Image)
+            Assert.Equal("SN48151623", DecodeBarcode(page))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DefinitionThatIsNotXmlFails()
+        Dim printer As New ReportPrinter()
+        printer.PrintController = New PreviewPrintController()
+        Assert.Throws(Of Xml.XmlException)(Sub() printer.PrintReport("label text", Values(), False, 1, "", False, False, False))
+        ' XML that is neither a report layout nor a page fails in DrawablePicture.Deserialize.
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() Report.Load("<Label/>", Nothing))
+        Assert.IsType(Of InvalidOperationException)(ex.InnerException)
+    End Sub
+
+    Private Shared Function CountDark(ByVal page As Bitmap, ByVal area As Rectangle) As Integer
+        Dim dark As Integer = 0
+        For x As Integer = area.Left To area.Right - 1
+            For y As Integer = area.Top To area.Bottom - 1
+                If page.GetPixel(x, y).GetBrightness() < 0.5 Then dark += 1
+            Next
+        Next
+        Return dark
+    End Function
+
+End Class
