@@ -620,7 +620,7 @@ Public MustInherit Class ECM_Model
         Dim strTable As String = "300" '"GroupLookup.xml"
 
         If IncludeCustLtrs Then
-            For Each letter In EE.CustLetters
+            For Each letter In EE.CustomerLetters
                 If Not letter.CompareTo(ControlChars.NullChar) = 0 Then
                     sRow = letter.ToString & ";" & strTable
                     If strData <> String.Empty Then

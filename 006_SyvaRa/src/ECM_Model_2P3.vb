@@ -2400,7 +2400,7 @@ Public Class ECM_Model_2P3
 
         If schemaVersion < 3 Then
             'schema version 3 added support for reading the LABELDESIGN as well as saving it
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             'also, set EE Label's report design to blank to avoid corruption
             EE.Label.ReportDefinition = ""
         End If
@@ -2462,7 +2462,7 @@ Public Class ECM_Model_2P3
                     ' exception leaves LoadProgramNode.
                     EE.GUID_ee = New System.Guid(node.InnerText)
                 Case "pgmvolts"
-                    EE(True, "") = node.InnerText
+                    EE.ProgramExpectedVoltage(True, "") = node.InnerText
                 Case "inputfrequency"
                     InputFrequency = DecodeText(node.InnerText, lastEditedFound)
                 Case "outputstate"

@@ -511,8 +511,8 @@ Public Class ECM_Model_3P0
         End If
 
         If schemaVersion < 3 Then
-            ' The same EE(True, "") slot that the pgmvolts element fills.
-            Me.EE(True, String.Empty) = "any"
+            ' The same EE.ProgramExpectedVoltage(True, "") slot that the pgmvolts element fills.
+            Me.EE.ProgramExpectedVoltage(True, String.Empty) = "any"
             Me.EE.Label.ReportDefinition = ""
         End If
 
@@ -608,7 +608,7 @@ Public Class ECM_Model_3P0
                     ' aborts the rest of the load.
                     EE.GUID_ee = New System.Guid(node.InnerText)
                 Case "pgmvolts"
-                    Me.EE(True, "") = node.InnerText
+                    Me.EE.ProgramExpectedVoltage(True, "") = node.InnerText
                 Case "pulses"
                     Pulses = UserMemory.Decode(node.InnerText)
                 Case "outputstate"
@@ -788,7 +788,7 @@ Public Class ECM_Model_3P0
             xb.AppendXMLElement("controlMode", UserMemory.Encode(ContMode))
         End If
         xb.AppendXMLElement("guid", EE.GUID_ee.ToString)
-        xb.AppendXMLElement("pgmvolts", EE(True, ""))
+        xb.AppendXMLElement("pgmvolts", EE.ProgramExpectedVoltage(True, ""))
         If SchemaVer < 7 Then
             xb.AppendXMLElement("pulses", Pulses)
             xb.AppendXMLElement("outputState", OutputState)

@@ -759,7 +759,7 @@ Public Class ECM_Model_42fr
         ' LoadProgramNode parses this back with New Guid, so the text has to stay in Guid.ToString
         ' form.
         XMLLine(_xml, "guid", Me.EE.GUID_ee.ToString, IndentSpaces + 2)
-        XMLLine(_xml, "pgmvolts", Me.EE(True, ""), IndentSpaces + 2)
+        XMLLine(_xml, "pgmvolts", Me.EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
 
         If SchemaVer < 7 Then
             XMLLine(_xml, "braking", Me.BrakingOption, IndentSpaces + 2)
@@ -930,7 +930,7 @@ Public Class ECM_Model_42fr
         End If
 
         If schemaVersion < 3 Then
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
         End If
 
@@ -1006,7 +1006,7 @@ Public Class ECM_Model_42fr
                 ' New Guid throws a FormatException when the text is not a GUID. The load then
                 ' stops, and the fields already read stay set.
                 Case "guid" : EE.GUID_ee = New System.Guid(cfgNode.InnerText)
-                Case "pgmvolts" : Me.EE(True, "") = cfgNode.InnerText
+                Case "pgmvolts" : Me.EE.ProgramExpectedVoltage(True, "") = cfgNode.InnerText
                 Case "braking" : Me.BrakingOption = DecodeText(cfgNode.InnerText, b64Enc)
                 Case "speedrange" : Me.SpeedRange = DecodeText(cfgNode.InnerText, b64Enc)
                 Case "input" : Me.Input = DecodeText(cfgNode.InnerText, b64Enc)

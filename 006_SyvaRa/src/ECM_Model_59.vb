@@ -225,15 +225,15 @@ Public Class ECM_Model_59
     Private Function GetOpMode(ByVal strOpMode As String) As Short
         Select Case strOpMode
             Case "TSTAT"
-                Return UserMemory.OperatingMode.ThermoMode
+                Return UserMemory.OperatingMode.TSTAT
             Case "PWM"
-                Return UserMemory.OperatingMode.PWMMode
+                Return UserMemory.OperatingMode.PWM
             Case "SERIAL"
-                Return UserMemory.OperatingMode.SerialMode
+                Return UserMemory.OperatingMode.SERIAL
             Case "AUTOSWITCH"
-                Return UserMemory.OperatingMode.AutoSwitchMode
+                Return UserMemory.OperatingMode.AUTOSWITCH
             Case Else
-                Return UserMemory.OperatingMode.ThermoMode
+                Return UserMemory.OperatingMode.TSTAT
         End Select
     End Function
 
@@ -346,7 +346,7 @@ Public Class ECM_Model_59
                     ' Malformed GUID text throws FormatException.
                     EE.GUID_ee = New Guid(node.InnerText)
                 Case "pgmvolts"
-                    EE.Voltage = node.InnerText
+                    EE.ProgramExpectedVoltage = node.InnerText
                 Case "pulses"
                     Pulses = DecodeText(node.InnerText, doDecode)
                 Case "outputstate"
@@ -476,7 +476,7 @@ Public Class ECM_Model_59
 
     Public Overrides ReadOnly Property MemoryMapType() As Integer
         Get
-            Return MemoryMap.MemoryMapTypes.MemoryMapType_59
+            Return UserMemory.MemoryMapTypes.MemoryMapType_59
         End Get
     End Property
 
@@ -532,7 +532,7 @@ Public Class ECM_Model_59
             xmlBuilder.AppendXMLElement("controlMode", UserMemory.Encode(ContMode))
         End If
         xmlBuilder.AppendXMLElement("guid", EE.GUID_ee.ToString())
-        xmlBuilder.AppendXMLElement("pgmvolts", EE.Voltage)
+        xmlBuilder.AppendXMLElement("pgmvolts", EE.ProgramExpectedVoltage)
         If SchemaVer < 7 Then
             xmlBuilder.AppendXMLElement("pulses", Pulses)
             xmlBuilder.AppendXMLElement("outputState", OutputState)

@@ -1516,7 +1516,7 @@ Public Class ECM_Model_5P0
         End If
 
         If schemaVersion < 3 Then
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
         End If
 
@@ -1592,7 +1592,7 @@ Public Class ECM_Model_5P0
                 Case "guid"
                     EE.GUID_ee = New System.Guid(node.InnerText)
                 Case "pgmvolts"
-                    EE(True, "") = node.InnerText
+                    EE.ProgramExpectedVoltage(True, "") = node.InnerText
                 Case "pulses"
                     Pulses = DecodeText(node.InnerText, b64)
                 Case "inputfrequency"
@@ -2009,7 +2009,7 @@ Public Class ECM_Model_5P0
         xmlBuilder.AppendXMLElement("guid", EE.GUID_ee.ToString)
 
         '  Motor Program Voltage
-        xmlBuilder.AppendXMLElement("pgmvolts", EE(True, ""))
+        xmlBuilder.AppendXMLElement("pgmvolts", EE.ProgramExpectedVoltage(True, ""))
 
         'I am embedding 2 schemas in one code loading branch, inline ifs are done, where the two diverge, then the code is collapsed for easy reading
         If SchemaVer < 7 Then

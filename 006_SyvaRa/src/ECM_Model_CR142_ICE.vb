@@ -704,7 +704,7 @@ Public Class ECM_Model_CR142_ICE
         ' The GUID, programming voltage, horsepower, notes and part numbers are written
         ' unencoded in every schema version, and LoadProgramNode reads them raw.
         XMLLine(strXML, "guid", EE.GUID_ee.ToString, IndentSpaces + 2)
-        XMLLine(strXML, "pgmvolts", EE.Programming_Voltage(True, ""), IndentSpaces + 2)
+        XMLLine(strXML, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
 
 
         If SchemaVer < 7 Then
@@ -858,7 +858,7 @@ Public Class ECM_Model_CR142_ICE
         End If
         If schemaVersion < 3 Then
             'added MP Type but left it out of the editor (hidden) so set only a generic type
-            EE.Programming_Voltage(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
         End If
         If schemaVersion < 4 Then
@@ -939,7 +939,7 @@ Public Class ECM_Model_CR142_ICE
                     EE.GUID_ee = New Guid(DirectCast(ChiledNode, XmlElement).InnerText)
 
                 Case "pgmvolts"
-                    EE.Programming_Voltage(True, "") = DirectCast(ChiledNode, XmlElement).InnerText
+                    EE.ProgramExpectedVoltage(True, "") = DirectCast(ChiledNode, XmlElement).InnerText
 
                 Case "braking"
                     BrakingOption = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)

@@ -797,7 +797,7 @@ Public Class ECM_Model_CR142_Lorrovex
         XMLLine(strRtn, "guid", EE.GUID_ee.ToString, IndentSpaces + 2)
         ' pgmvolts is written without encoding. WriteToEE derives the expected input voltage
         ' from this same text.
-        XMLLine(strRtn, "pgmvolts", EE(True, ""), IndentSpaces + 2)
+        XMLLine(strRtn, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
         If SchemaVer < 7 Then 'Encoding was changed with Schema ver 7
             XMLLine(strRtn, "braking", BrakingOption, IndentSpaces + 2)
             XMLLine(strRtn, "speedRange", SpeedRange, IndentSpaces + 2)
@@ -944,7 +944,7 @@ Public Class ECM_Model_CR142_Lorrovex
         'Clear label design for schema version less than 3
         If schemaVersion < 3 Then
             ' The pgmvolts default "any" is replaced if the file has a pgmvolts element.
-            Me.EE(True, "") = "any"
+            Me.EE.ProgramExpectedVoltage(True, "") = "any"
             Me.EE.Label.ReportDefinition = ""
         End If
 
@@ -1038,7 +1038,7 @@ Public Class ECM_Model_CR142_Lorrovex
                     Me.EE.GUID_ee = New Guid(child.InnerText)
                 Case "pgmvolts"
                     ' pgmvolts is taken as stored, never decoded.
-                    Me.EE(True, "") = child.InnerText
+                    Me.EE.ProgramExpectedVoltage(True, "") = child.InnerText
                 Case "braking"
                     Me.BrakingOption = DecodeText(child.InnerText, encoded)
                 Case "speedrange"
@@ -1409,7 +1409,7 @@ Public Class ECM_Model_CR142_Lorrovex
 
 
         'Assign nominal voltage
-        If (EE(True, "").Contains("460") = True) Then
+        If (EE.ProgramExpectedVoltage(True, "").Contains("460") = True) Then
             ' The nominal voltage comes from the pgmvolts text, not from the InputVoltage
             ' field. Text containing "460" gives Low, and anything else, including the "any"
             ' set during upgrade, gives High. For example, "230" gives High.

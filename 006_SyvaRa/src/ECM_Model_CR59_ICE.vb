@@ -222,9 +222,9 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
         Dim Tmp As Int16
         Select Case strRot
             Case "CW"
-                Tmp = CInt(UserMemory.RotationDirection.CW)
+                Tmp = CInt(UserMemory.Rotation_Direction.CW)
             Case "CCW"
-                Tmp = CInt(UserMemory.RotationDirection.CCW)
+                Tmp = CInt(UserMemory.Rotation_Direction.CCW)
             Case Else
                 Throw New System.ComponentModel.InvalidEnumArgumentException()
         End Select
@@ -288,13 +288,13 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
         ' Unknown or empty text falls back to constant speed.
         Select Case strContMode
             Case "TORQUE"
-                Tmp = CInt(UserMemory.RegulationMode.CON_TORQUE)
+                Tmp = CInt(UserMemory.RegulationMode.TORQUE)
             Case "SPEED"
-                Tmp = CInt(UserMemory.RegulationMode.CON_SPEED)
+                Tmp = CInt(UserMemory.RegulationMode.SPEED)
             Case "CFM"
-                Tmp = CInt(UserMemory.RegulationMode.CON_CFM)
+                Tmp = CInt(UserMemory.RegulationMode.CFM)
             Case Else
-                Tmp = CInt(UserMemory.RegulationMode.CON_SPEED)
+                Tmp = CInt(UserMemory.RegulationMode.SPEED)
         End Select
         Return Tmp
     End Function
@@ -409,7 +409,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
 
         XMLLine(strValue, "guid", EE.GUID_ee.ToString, IndentSpaces + 2)
 
-        XMLLine(strValue, "pgmvolts", EE(True, ""), IndentSpaces + 2)
+        XMLLine(strValue, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
         If SchemaVer < 7 Then
             XMLLine(strValue, "rescuemode", RescueMode, IndentSpaces + 2)
             XMLLine(strValue, "rescuemodespeed", RescueModeSpeed, IndentSpaces + 2)
@@ -570,7 +570,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
                     ' load.
                     EE.GUID_ee = New System.Guid(child.InnerText)
                 Case "pgmvolts"
-                    EE(True, "") = child.InnerText
+                    EE.ProgramExpectedVoltage(True, "") = child.InnerText
                 Case "rescuemode"
                     Me.RescueMode = DecodeText(child.InnerText, IsEncoded)
                 Case "rescuemodespeed"
@@ -745,16 +745,16 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
 
         Select Case strValue
             ' Constant torque requires both the speed flag and the CFM flag to be cleared.
-            Case UserMemory.RegulationMode.CON_TORQUE
+            Case UserMemory.RegulationMode.TORQUE
                 'Constant Torque
                 m_EE.Constant_Speed_Mode() = False
                 m_EE.Constant_CFM_Mode = False
 
-            Case UserMemory.RegulationMode.CON_SPEED
+            Case UserMemory.RegulationMode.SPEED
                 'constant speed
                 m_EE.Constant_Speed_Mode() = True
 
-            Case UserMemory.RegulationMode.CON_CFM
+            Case UserMemory.RegulationMode.CFM
                 'constant CFM
                 If m_EE.Constant_CFM_Mode_Allowed Then
                     m_EE.Constant_CFM_Mode = True

@@ -225,7 +225,7 @@ Public Class ECM_Model_CR59_Lorrovex
     End Sub
     Public Overrides ReadOnly Property MemoryMapType As Integer
         Get
-            Return MemoryMap.MapType.ECM_CR59_Lorrovex
+            Return UserMemory.MemoryMapTypes.MemoryMapType_59
         End Get
     End Property
     Public Overrides Function GetXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As String
@@ -298,7 +298,7 @@ Public Class ECM_Model_CR59_Lorrovex
             XMLLine(retStr, "operatingMode", UserMemory.Encode(OpMode), IndentSpaces + 2)
         End If
         XMLLine(retStr, "guid", EE.GUID_ee.ToString, IndentSpaces + 2)
-        XMLLine(retStr, "pgmvolts", EE(True, ""), IndentSpaces + 2)
+        XMLLine(retStr, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
         If SchemaVer < 7 Then
             XMLLine(retStr, "t0Demand", t0Demand, IndentSpaces + 2)
             XMLLine(retStr, "t0RotDir", t0RotDir, IndentSpaces + 2)
@@ -350,7 +350,7 @@ Public Class ECM_Model_CR59_Lorrovex
         End If
 
         If schemaVersion < 3 Then
-            EE(True, "") = "any" 'Set PGM Volts to "ANY" since this is a default map.
+            EE.ProgramExpectedVoltage(True, "") = "any" 'Set PGM Volts to "ANY" since this is a default map.
             EE.Label.ReportDefinition = "" 'Set label to a blank label.
         End If
 
@@ -399,7 +399,7 @@ Public Class ECM_Model_CR59_Lorrovex
                     ' Malformed GUID text throws and stops the load at this node.
                     EE.GUID_ee = New System.Guid(node.InnerText)
                 Case "pgmvolts"
-                    EE(True, "") = node.InnerText
+                    EE.ProgramExpectedVoltage(True, "") = node.InnerText
                 Case "t0demand"
                     t0Demand = DecodeText(node.InnerText, isDefaultEncoding)
                 Case "t0rotdir"

@@ -864,7 +864,7 @@ Public Class ECM_Model_DEC_Star_DSI
             EE.GUID_ee = Guid.NewGuid()
         End If
         If schemaVersion < 3 Then
-            EE.PgmVolt = String.Empty
+            EE.ProgramExpectedVoltage = String.Empty
             EE.Label.ReportDefinition = "" 'Init the label
         End If
         If schemaVersion < 4 Then
@@ -910,7 +910,7 @@ Public Class ECM_Model_DEC_Star_DSI
                 Case "controlmode" : ContMode = DecodeText(node.InnerText, encodingOn)
                 ' New Guid throws FormatException when the text is not a valid GUID.
                 Case "guid" : EE.GUID_ee = New System.Guid(node.InnerText)
-                Case "pgmvolts" : EE.PgmVolt = node.InnerText
+                Case "pgmvolts" : EE.ProgramExpectedVoltage = node.InnerText
                 Case "pulses" : Pulses = DecodeText(node.InnerText, encodingOn)
                 Case "inputfrequency" : InputFrequency = DecodeText(node.InnerText, encodingOn)
                 Case "outputstate" : OutputState = DecodeText(node.InnerText, encodingOn)
@@ -1074,7 +1074,7 @@ Public Class ECM_Model_DEC_Star_DSI
         xmlBuilder.AppendXMLElement("controlMode", UserMemory.Encode(ContMode))
         xmlBuilder.AppendXMLElement("guid", EE.GUID_ee.ToString)
 
-        xmlBuilder.AppendXMLElement("pgmvolts", EE.PgmVolt)
+        xmlBuilder.AppendXMLElement("pgmvolts", EE.ProgramExpectedVoltage)
         xmlBuilder.AppendXMLElement("pulses", UserMemory.Encode(Pulses))
         xmlBuilder.AppendXMLElement("outputState", UserMemory.Encode(OutputState))
 

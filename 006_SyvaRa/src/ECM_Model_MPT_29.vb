@@ -1032,7 +1032,7 @@ Public Class ECM_Model_MPT_29
         program.Add(NewElementNode("operatingMode", Me.OpMode, SchemaVer))
         program.Add(NewElementNode("controlMode", Me.ContMode, SchemaVer))
         program.Add(NewElementNode("guid", EE.GUID_ee.ToString))
-        program.Add(NewElementNode("pgmvolts", EE(True, "")))
+        program.Add(NewElementNode("pgmvolts", EE.ProgramExpectedVoltage(True, "")))
         program.Add(NewElementNode("speedRange", Me.SpeedRange, SchemaVer))
         program.Add(NewElementNode("input", Me.Input, SchemaVer))
         program.Add(NewElementNode("inputVoltage", Me.InputVoltage, SchemaVer))
@@ -1124,7 +1124,7 @@ Public Class ECM_Model_MPT_29
             EE.GUID_ee = Guid.NewGuid
         End If
         If schemaVersion < 3 Then  'ee(true, "") did not exist until 3
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
         End If
 
@@ -1178,7 +1178,7 @@ Public Class ECM_Model_MPT_29
                 Case "controlmode" : ContMode = DecodeText(node.InnerText, DriveMotor)
                 ' New Guid throws FormatException on malformed text.
                 Case "guid" : EE.GUID_ee = New Guid(node.InnerText)
-                Case "pgmvolts" : EE(True, "") = node.InnerText
+                Case "pgmvolts" : EE.ProgramExpectedVoltage(True, "") = node.InnerText
                 Case "speedrange" : SpeedRange = DecodeText(node.InnerText, DriveMotor)
                 Case "input" : Me.Input = DecodeText(node.InnerText, DriveMotor)
                 Case "inputvoltage" : Me.InputVoltage = DecodeText(node.InnerText, DriveMotor)

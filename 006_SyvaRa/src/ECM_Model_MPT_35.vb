@@ -290,7 +290,7 @@ Public Class ECM_Model_MPT_35
         End If
 
         If schemaVersion < 3 Then
-            EE.PWMVoltage() = "any"
+            EE.ProgramExpectedVoltage() = "any"
             EE.Label.ReportDefinition = String.Empty
         End If
 
@@ -362,7 +362,7 @@ Public Class ECM_Model_MPT_35
                 Case "guid"
                     Me.EE.GUID_ee = New Guid(N.InnerText)
                 Case "pgmvolts"
-                    Me.EE.PWMVoltage() = N.InnerText
+                    Me.EE.ProgramExpectedVoltage() = N.InnerText
                 Case "vspdrotdir"
                     VSpdRotDir = UserMemory.Decode(N.InnerText)
                 Case "vspdmindemand"
@@ -522,7 +522,7 @@ Public Class ECM_Model_MPT_35
             xmlBuilder.AppendXMLElement("controlMode", UserMemory.Encode(ContMode))
         End If
         xmlBuilder.AppendXMLElement("guid", EE.GUID_ee.ToString)
-        xmlBuilder.AppendXMLElement("pgmvolts", EE.PWMVoltage())
+        xmlBuilder.AppendXMLElement("pgmvolts", EE.ProgramExpectedVoltage())
         ' Both branches call AppendOverrides, which chooses plain or encoded text from SchemaVer
         ' itself.
         If SchemaVer < 7 Then

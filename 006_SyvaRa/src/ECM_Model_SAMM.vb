@@ -345,7 +345,7 @@ Public Class ECM_Model_SAMM
         End If
 
         XMLLine(strXML, "guid", EE.GUID_ee.ToString, IndentSpaces + 2)
-        XMLLine(strXML, "pgmvolts", EE(True, ""), IndentSpaces + 2)
+        XMLLine(strXML, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
 
         If SchemaVer < 7 Then
             XMLLine(strXML, "RegulationMode", ContMode, IndentSpaces + 2)
@@ -439,7 +439,7 @@ Public Class ECM_Model_SAMM
             EE.GUID_ee = System.Guid.NewGuid
         End If
         If schemaVersion < 3 Then
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
 
         End If
@@ -507,7 +507,7 @@ Public Class ECM_Model_SAMM
                     ' elements stay set.
                     EE.GUID_ee = New System.Guid(EV.InnerText)
                 Case "pgmvolts"
-                    EE(True, "") = EV.InnerText
+                    EE.ProgramExpectedVoltage(True, "") = EV.InnerText
                 Case "speedrange"
                     SpeedRange = DecodeText(EV.InnerText, ConvertCharsToUTF16)
                 Case "output"

@@ -106,15 +106,15 @@ Public Class ECM_Model_SpaECM
     ''' </summary>
     Private Function GetHorsePower(ByVal strHP As String) As Short
         Select Case strHP.ToUpper
-            Case "ONEQUARTER" : Return UserMemory.HP.ONE_QUARTER
-            Case "ONETHIRD" : Return UserMemory.HP.ONE_THIRD
-            Case "ONEHALF" : Return UserMemory.HP.ONE_HALF
-            Case "THREEQUARTER" : Return UserMemory.HP.THREE_QUARTER
+            Case "ONEQUARTER" : Return UserMemory.HP.OneQuarter
+            Case "ONETHIRD" : Return UserMemory.HP.OneThird
+            Case "ONEHALF" : Return UserMemory.HP.OneHalf
+            Case "THREEQUARTER" : Return UserMemory.HP.ThreeQuarter
             Case "ONE" : Return UserMemory.HP.ONE
-            Case "ONEPOINTEIGHT" : Return UserMemory.HP.TWO
-            Case "ONETWENTIETH" : Return UserMemory.HP.ONE_TWENTIETH
-            Case "ONEFIFTEENTH" : Return UserMemory.HP.ONE_FIFTEENTH
-            Case "ONETENTH" : Return UserMemory.HP.ONE_TENTH
+            Case "ONEPOINTEIGHT" : Return UserMemory.HP.OnePointEight
+            Case "ONETWENTIETH" : Return UserMemory.HP.OneTwentieth
+            Case "ONEFIFTEENTH" : Return UserMemory.HP.OneFifteenth
+            Case "ONETENTH" : Return UserMemory.HP.OneTenth
             Case Else : Throw New System.ComponentModel.InvalidEnumArgumentException()
         End Select
     End Function
@@ -125,7 +125,7 @@ Public Class ECM_Model_SpaECM
         Select Case strOpMode
             Case "TSTAT" : Return UserMemory.OperatingMode.TSTAT
             Case "PWM" : Return UserMemory.OperatingMode.PWM
-            Case "SERIAL" : Return UserMemory.OperatingMode.SERIAL_CONTROLLED
+            Case "SERIAL" : Return UserMemory.OperatingMode.SERIAL
             Case Else : Return UserMemory.OperatingMode.TSTAT
         End Select
     End Function
@@ -213,7 +213,7 @@ Public Class ECM_Model_SpaECM
         End If
 
         XMLLine(strXML, "guid", EE.GUID_ee.ToString(), IndentSpaces + 2)
-        XMLLine(strXML, "pgmvolts", EE(True, ""), IndentSpaces + 2)
+        XMLLine(strXML, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
         XMLLine(strXML, "labelDesign", EE.Label.EncodedReportDefinition, IndentSpaces + 2)
         XMLLine(strXML, "labelDistDesign", EE.LabelDistributor.EncodedReportDefinition, IndentSpaces + 2)
         '// GeneralOverrides
@@ -266,7 +266,7 @@ Public Class ECM_Model_SpaECM
             EE.GUID_ee = Guid.NewGuid()
         End If
         If schemaVersion < 3 Then
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
         End If
         If schemaVersion < 4 Then
@@ -301,7 +301,7 @@ Public Class ECM_Model_SpaECM
                 Case "operatingmode" : OpMode = DecodeText(n.InnerText, UseLegacy)
                 ' New Guid throws FormatException on malformed text.
                 Case "guid" : EE.GUID_ee = New Guid(n.InnerText)
-                Case "pgmvolts" : EE(True, "") = n.InnerText
+                Case "pgmvolts" : EE.ProgramExpectedVoltage(True, "") = n.InnerText
                 ' Only "true", in any case, enables braking; any other text disables it.
                 Case "braking" : EE.BrakingOption = n.InnerText.ToLower = "true"
 

@@ -561,7 +561,7 @@ Public Class ECM_Model_SyMAX_i56
         ' FormatException.
         EE.GUID_ee = New Guid(If(xel.Element("guid") Is Nothing, String.Empty, xel.Element("guid").Value.Trim))
 
-        EE(True, "") = If(xel.Element("pgmvolts") Is Nothing, String.Empty, xel.Element("pgmvolts").Value.Trim)
+        EE.ProgramExpectedVoltage(True, "") = If(xel.Element("pgmvolts") Is Nothing, String.Empty, xel.Element("pgmvolts").Value.Trim)
 
         'Output State
         OutputState = If(xel.Element("outputState") Is Nothing, String.Empty, DecodeText(xel.Element("outputState").Value.Trim, UseXMLEncoding))
@@ -664,7 +664,7 @@ Public Class ECM_Model_SyMAX_i56
                               New XElement("controlMode", UserMemory.Encode(ContMode)),
                               New XElement("invert0_10VdcSignal", UserMemory.Encode(CStr(CType(EE, UserMemorySyMAXi56).AnalogInverted))),
                               New XElement("guid", EE.GUID_ee.ToString),
-                              New XElement("pgmvolts", EE(True, "")),
+                              New XElement("pgmvolts", EE.ProgramExpectedVoltage(True, "")),
                               New XElement("outputState", UserMemory.Encode(OutputState)),
                               New XElement("SpeedRange", UserMemory.Encode(SpeedRange)),
                               New XElement("vspdrotdir", UserMemory.Encode(VSpdRotDir)),

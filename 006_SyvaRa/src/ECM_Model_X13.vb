@@ -635,7 +635,7 @@ Public Class ECM_Model_X13
         End If
         ' guid and pgmvolts are written unencoded for every schema version.
         XMLLine(myXML, "guid", EE.GUID_ee.ToString, IndentSpaces + 2)
-        XMLLine(myXML, "pgmvolts", EE(True, ""), IndentSpaces + 2)
+        XMLLine(myXML, "pgmvolts", EE.ProgramExpectedVoltage(True, ""), IndentSpaces + 2)
         If SchemaVer < 7 Then
             XMLLine(myXML, "braking", Me.BrakingOption, IndentSpaces + 2)
             XMLLine(myXML, "input", Input, IndentSpaces + 2)
@@ -767,7 +767,7 @@ Public Class ECM_Model_X13
         End If
 
         If schemaVersion < 3 Then
-            EE(True, "") = "any"
+            EE.ProgramExpectedVoltage(True, "") = "any"
             EE.Label.ReportDefinition = ""
         End If
 
@@ -806,7 +806,7 @@ Public Class ECM_Model_X13
         ' pgmvolts is read up front with a descendant search. If the element is absent, Item(0) is
         ' Nothing and this line throws. That makes pgmvolts required, and it is why its Case below
         ' does nothing.
-        EE(True, "") = element.GetElementsByTagName("pgmvolts").Item(0).InnerText
+        EE.ProgramExpectedVoltage(True, "") = element.GetElementsByTagName("pgmvolts").Item(0).InnerText
 
         For Each en As Xml.XmlNode In element.ChildNodes
             ' Element names are compared lower-cased, so tag case doesn't matter. Unknown elements

@@ -767,7 +767,7 @@ Public Class ECM_Model_Xterior
         XMLLine(Result, "operatingMode", OpMode, CShort(IndentSpaces + 2), SchemaVer)
         XMLLine(Result, "controlMode", ContMode, CShort(IndentSpaces + 2), SchemaVer)
         XMLLine(Result, "guid", m_EE.GUID_ee.ToString, CShort(IndentSpaces + 2), 1)
-        XMLLine(Result, "pgmvolts", m_EE.ProductVoltageEE, CShort(IndentsPaces + 2), 1)
+        XMLLine(Result, "pgmvolts", m_EE.ProgramExpectedVoltage, CShort(IndentsPaces + 2), 1)
         XMLLine(Result, "braking", BrakingOption, CShort(IndentSpaces + 2), SchemaVer)
         XMLLine(Result, "speedRange", SpeedRange, CShort(IndentSpaces + 2), SchemaVer)
         XMLLine(Result, "input", Input, CShort(IndentSpaces + 2), SchemaVer)
@@ -848,7 +848,7 @@ Public Class ECM_Model_Xterior
             m_EE.GUID_ee = Guid.NewGuid
         End If
         If schemaVersion < 3 Then
-            m_EE.ProductVoltageEE(True, "") = "any"
+            m_EE.ProgramExpectedVoltage(True, "") = "any"
             m_EE.Label.ReportDefinition = ""
         End If
         If schemaVersion < 4 Then
@@ -928,7 +928,7 @@ Public Class ECM_Model_Xterior
                 Case "controlmode" : ContMode = DecodeText(iNode.InnerText, firstImportedEE)
                 ' New Guid throws FormatException on text that is not a GUID.
                 Case "guid" : m_EE.GUID_ee = New Guid(iNode.InnerText)
-                Case "pgmvolts" : m_EE.ProductVoltageEE(True, "") = iNode.InnerText
+                Case "pgmvolts" : m_EE.ProgramExpectedVoltage(True, "") = iNode.InnerText
                 Case "braking" : BrakingOption = DecodeText(iNode.InnerText, firstImportedEE)
                 Case "speedrange" : SpeedRange = DecodeText(iNode.InnerText, firstImportedEE)
                 Case "input" : Input = DecodeText(iNode.InnerText, firstImportedEE)

@@ -132,7 +132,7 @@ Public Class MemoryMap
         End Get
     End Property
 
-    Public ReadOnly Property OffsetOfParameter(ByVal strParameterName As String) As Short
+    Default Public ReadOnly Property OffsetOfParameter(ByVal strParameterName As String) As Short
         Get
             Dim rowArray() As DataRow = Tables("vEEDef").Select("Parameter = '" & strParameterName & "'")
             If rowArray.GetLength(0) Then

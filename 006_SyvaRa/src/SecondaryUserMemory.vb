@@ -559,10 +559,10 @@ Public MustInherit Class SecondaryUserMemory
 
     Default Public Property ByteValueAt(ByVal ParameterName As String) As Byte
         Get
-            Return Me.ByteValueAt(Me.Map.Item(ParameterName))
+            Return Me.ByteValueAt(Me.Map.OffsetOfParameter(ParameterName))
         End Get
         Set(ByVal Value As Byte)
-            Me.ByteValueAt(Me.Map.Item(ParameterName)) = Value
+            Me.ByteValueAt(Me.Map.OffsetOfParameter(ParameterName)) = Value
         End Set
     End Property
 
@@ -581,13 +581,13 @@ Public MustInherit Class SecondaryUserMemory
                 ' stored 0, the error condition, reads as 1, and a stored 1 reads as 0.
                 If ParameterName.Contains("eeUL_fault") Then
                     'Special case for code inversion of 0 = error condition
-                    Return CByte((Me.LongWordValueAt(Me.Map.Item(ParameterName)) >> bit And 1) Xor 1)
+                    Return CByte((Me.LongWordValueAt(Me.Map.OffsetOfParameter(ParameterName)) >> bit And 1) Xor 1)
                 Else
                     'for eeUser_Byte_bit
-                    Return CByte((Me.ByteValueAt(Me.Map.Item(ParameterName)) >> (bit And &H7)) And 1)
+                    Return CByte((Me.ByteValueAt(Me.Map.OffsetOfParameter(ParameterName)) >> (bit And &H7)) And 1)
                 End If
             Else
-                Return Me.ByteValueAt(Me.Map.Item(ParameterName))
+                Return Me.ByteValueAt(Me.Map.OffsetOfParameter(ParameterName))
             End If
         End Get
     End Property
@@ -611,10 +611,10 @@ Public MustInherit Class SecondaryUserMemory
     End Property
     Public Property AsciiValueAt(ByVal ParameterName As String) As Char
         Get
-            Return Me.AsciiValueAt(Me.Map.Item(ParameterName))
+            Return Me.AsciiValueAt(Me.Map.OffsetOfParameter(ParameterName))
         End Get
         Set(ByVal Value As Char)
-            Me.AsciiValueAt(Me.Map.Item(ParameterName)) = Value
+            Me.AsciiValueAt(Me.Map.OffsetOfParameter(ParameterName)) = Value
         End Set
     End Property
     ''' <summary>
@@ -640,10 +640,10 @@ Public MustInherit Class SecondaryUserMemory
     End Property
     Public Property WordValueAt(ByVal ParameterName As String) As Integer
         Get
-            Return Me.WordValueAt(Me.Map.Item(ParameterName))
+            Return Me.WordValueAt(Me.Map.OffsetOfParameter(ParameterName))
         End Get
         Set(ByVal Value As Integer)
-            Me.WordValueAt(Me.Map.Item(ParameterName)) = Value
+            Me.WordValueAt(Me.Map.OffsetOfParameter(ParameterName)) = Value
         End Set
     End Property
     ''' <summary>
@@ -669,10 +669,10 @@ Public MustInherit Class SecondaryUserMemory
     End Property
     Public Property LongWordValueAt(ByVal ParameterName As String) As Long
         Get
-            Return Me.LongWordValueAt(Me.Map.Item(ParameterName))
+            Return Me.LongWordValueAt(Me.Map.OffsetOfParameter(ParameterName))
         End Get
         Set(ByVal Value As Long)
-            Me.LongWordValueAt(Me.Map.Item(ParameterName)) = Value
+            Me.LongWordValueAt(Me.Map.OffsetOfParameter(ParameterName)) = Value
         End Set
     End Property
     ''' <summary>
@@ -696,10 +696,10 @@ Public MustInherit Class SecondaryUserMemory
     End Property
     Public Property ThreeByteValueAt(ByVal ParameterName As String) As Long
         Get
-            Return Me.ThreeByteValueAt(Me.Map.Item(ParameterName))
+            Return Me.ThreeByteValueAt(Me.Map.OffsetOfParameter(ParameterName))
         End Get
         Set(ByVal Value As Long)
-            Me.ThreeByteValueAt(Me.Map.Item(ParameterName)) = Value
+            Me.ThreeByteValueAt(Me.Map.OffsetOfParameter(ParameterName)) = Value
         End Set
     End Property
     Public ReadOnly Property GetParameterSize(ByVal ParameterName As String) As String
@@ -939,7 +939,7 @@ Public MustInherit Class SecondaryUserMemory
                 Case "3"
                     Return DataPointSlots.Slot3
                 Case Else
-                    Throw New IO.InvalidDataException("eeLast_indx (offset: " & Map.Item("eeLast_indx") & ") has invalid value: " & Me("eeLast_indx"))
+                    Throw New IO.InvalidDataException("eeLast_indx (offset: " & Map.OffsetOfParameter("eeLast_indx") & ") has invalid value: " & Me("eeLast_indx"))
             End Select
         End Get
     End Property

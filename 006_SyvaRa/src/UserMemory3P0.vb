@@ -27,7 +27,7 @@ Public Class UserMemory3P0
         GUID_ee = System.Guid.NewGuid
         m_PgmVolts = "120v"
         m_secondaryUserMemory = NewSecondaryMemory(UserMemory.ProductTypes.ECM_3_0, SecondaryUserMemory.ReadType.Full)
-        _archiveInfo = New ECM_Archive_Info()
+        m_archiveInfo = New ECM_Archive_Info()
         blnAllowGUIDUpdate = True
 
         'Set various parameter data on the memory map
@@ -195,8 +195,6 @@ Public Class UserMemory3P0
         End Select
     End Function
 
-    Private _spdShift As Short = 2
-    Private _spdScale As Short = 3
     Private _spdDemandMaxHi As Short = 1800
     Private _spdDemandMaxLow As Short = 1200
 
@@ -1058,6 +1056,39 @@ Public Class UserMemory3P0
 
 
     ' Gets or sets the UserAreaPageKey bytes.
+    Public Property ArchiveInfo() As ECM_Archive_Info
+        Get
+            Return m_archiveInfo
+        End Get
+        Set(value As ECM_Archive_Info)
+            m_archiveInfo = value
+        End Set
+    End Property
+
+    Public Property ArchiveInfoFieldKey(Index As Short) As String
+        Get
+            Return m_archiveInfo.FieldKey(Index)
+        End Get
+        Set(value As String)
+            m_archiveInfo.FieldKey(Index) = value
+        End Set
+    End Property
+
+    Public Property ArchiveInfoFieldValue(FieldIndex As Short, ValueIndex As Short) As String
+        Get
+            Return m_archiveInfo.FieldValue(FieldIndex, ValueIndex)
+        End Get
+        Set(value As String)
+            m_archiveInfo.FieldValue(FieldIndex, ValueIndex) = value
+        End Set
+    End Property
+
+    Public ReadOnly Property ArchiveInfoFieldType(Index As Short) As ECM_Archive_Field.ArchiveFieldValueTypes
+        Get
+            Return m_archiveInfo.FieldType(Index)
+        End Get
+    End Property
+
     Public Overloads Property UserAreaPageKey(PageNumber As Short) As Short
         Get
             Return DirectCast(SecondaryUserMemory, SecondaryUserMemory3P0).PageKey(PageNumber)

@@ -681,7 +681,7 @@ Public Class UserMemory42fr
 
       If NumTaps < 0 Then
          Return TapState.inactive
-      ElseIf Me(True, "").StartsWith("460") Then
+      ElseIf ProgramExpectedVoltage(True, "").StartsWith("460") Then
          '* DetVolts count is evaluated per application conditions in this command
          '* There is one table in the UM for both control types
 
@@ -803,7 +803,7 @@ Public Class UserMemory42fr
    Public Overrides ReadOnly Property Taps() As Short
       Get
          Dim TapsCount As Short
-         If Me(True, "").StartsWith("460") Then
+         If ProgramExpectedVoltage(True, "").StartsWith("460") Then
             '* There is one table in the UM for both control types
 
             If ProgramExpectedInputVoltage = Ctl_Voltage_Level.High Then

@@ -633,7 +633,7 @@ Public Class UserMemory59
 
         With Me
             AddMotorInfoRow(dt, "Horsepower:", Me.RptHorsepower)
-            AddMotorInfoRow(dt, "Voltage:", Me.Voltage())
+            AddMotorInfoRow(dt, "Voltage:", Me.ProgramExpectedVoltage())
 
             Select Case Me.RegMode
                 Case RegulationMode.CFM
@@ -769,11 +769,11 @@ Public Class UserMemory59
     ''' </summary>
     Public Overrides ReadOnly Property DisplayExpectedVoltage() As String
         Get
-            Select Case Me.Voltage
+            Select Case Me.ProgramExpectedVoltage
                 Case "230v"
                     Return "208-230v"
                 Case Else
-                    Return Me.Voltage
+                    Return Me.ProgramExpectedVoltage
             End Select
         End Get
     End Property

@@ -27,11 +27,6 @@ Public Class UserMemory5P0
     ''' so any other index throws IndexOutOfRangeException.
     ''' </summary>
     Private ZoneControls() As String = {"0.13", "0.25", "0.38", "0.50", "0.63", "0.75", "0.88", "1.00", "1.13", "1.25", "1.38", "1.50", "1.63", "1.75", "1.88", "2.00"}
-    ''' <summary>
-    ''' Stays False until the constructor has assigned GUID_ee, so only later profile replacements
-    ''' issue a new GUID.
-    ''' </summary>
-    Private blnAllowGUIDUpdate As Boolean = False
 
     Public Sub New(Optional Path As String = "")
         MyBase.New("")
@@ -454,13 +449,13 @@ Public Class UserMemory5P0
 
     Public Overrides ReadOnly Property DisplayExpectedVoltage() As String
         Get
-            Select Case Me.ExpectedVoltage
+            Select Case Me.ProgramExpectedVoltage
                 Case "115v"
                     Return "120v/240v"
                 Case "277v"
                     Return "120v/240v/277v"
                 Case Else
-                    Return Me.ExpectedVoltage
+                    Return Me.ProgramExpectedVoltage
             End Select
         End Get
     End Property

@@ -671,7 +671,7 @@ Partial Public Class UserMemoryCR142ICE
             Return TapState.inactive
         End If
 
-        If Me(True, "").StartsWith("460") Then
+        If ProgramExpectedVoltage(True, "").StartsWith("460") Then
 
             If NumTaps < 0 Then Return TapState.inactive
 
@@ -843,7 +843,7 @@ Partial Public Class UserMemoryCR142ICE
     ''' </summary>
     Public Overrides ReadOnly Property Taps() As Short
         Get
-            If Me(True, "").StartsWith("460") Then
+            If ProgramExpectedVoltage(True, "").StartsWith("460") Then
 
                 If ProgramExpectedInputVoltage = Ctl_Voltage_Level.Low Then
                     'Expected value is 460V
@@ -964,11 +964,11 @@ Partial Public Class UserMemoryCR142ICE
     Public Overrides ReadOnly Property DisplayExpectedVoltage As String
         Get
             ' Only the exact string "230v" is widened. Any other string is returned unchanged.
-            Select Case Me(True, "")
+            Select Case ProgramExpectedVoltage(True, "")
                 Case "230v"
                     Return "208-230v"
                 Case Else
-                    Return Me(True, "")
+                    Return ProgramExpectedVoltage(True, "")
             End Select
         End Get
     End Property

@@ -509,10 +509,10 @@ Public Class UserMemoryCR142Lorrovex
             NumTaps = Me.Taps
         End If
 
-        ' When Me(True, "") starts with "460", the active taps are T1, T3 and T4 as the count
+        ' When ProgramExpectedVoltage(True, "") starts with "460", the active taps are T1, T3 and T4 as the count
         ' rises; otherwise they are T0, T6 and T7. A count outside 1 to 3 makes every tap
         ' inactive.
-        If Me(True, "").StartsWith("460") Then
+        If ProgramExpectedVoltage(True, "").StartsWith("460") Then
             If NumTaps < 0 Then
                 Return UserMemory.TapState.inactive
             ElseIf NumTaps < 0 Then
@@ -598,7 +598,7 @@ Public Class UserMemoryCR142Lorrovex
             ' Comparing a Byte to Nothing compares it to 0. The count comes from which of the
             ' second and third active taps holds a non-zero demand. It is never below 1, and a
             ' non-zero third tap counts 3 even when the second is zero.
-            If Me(True, "").StartsWith("460") Then
+            If ProgramExpectedVoltage(True, "").StartsWith("460") Then
                 If ByteValueAt("_nvSpd7") <> Nothing Then
                     Return 3
                 ElseIf ByteValueAt("_nvSpd6") <> Nothing Then
@@ -669,10 +669,10 @@ Public Class UserMemoryCR142Lorrovex
 
     Public Overrides ReadOnly Property DisplayExpectedVoltage() As String
         Get
-            Select Case Me(True, "")
+            Select Case ProgramExpectedVoltage(True, "")
                 ' "230v" is shown as "208-230v"; any other value is shown unchanged.
                 Case "230v" : Return "208-230v"
-                Case Else : Return Me(True, "")
+                Case Else : Return ProgramExpectedVoltage(True, "")
             End Select
         End Get
     End Property

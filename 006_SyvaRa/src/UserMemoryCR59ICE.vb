@@ -612,10 +612,10 @@ Public Class UserMemoryCR59ICE
     Public Overrides ReadOnly Property DisplayExpectedVoltage() As String
         Get
             ' A stored "230v" is displayed as a range, and other voltages are shown as stored.
-            If Me.Voltage(True) = "230v" Then
+            If Me.ProgramExpectedVoltage(True) = "230v" Then
                 Return "208-230v"
             Else
-                Return Me.Voltage(True)
+                Return Me.ProgramExpectedVoltage(True)
             End If
         End Get
     End Property

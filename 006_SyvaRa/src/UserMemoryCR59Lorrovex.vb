@@ -462,10 +462,10 @@ Public Class UserMemoryCR59Lorrovex
             Dim v As String
             ' Only the exact text "230v" is widened to the range label; any other string is
             ' returned as is.
-            v = Me.ProgrammedVoltage(True)
+            v = Me.ProgramExpectedVoltage(True)
 
             ' // instead of '230 Volts'
-            If v = "230v" Then Return "208-230v" Else Return ProgrammedVoltage(True)
+            If v = "230v" Then Return "208-230v" Else Return ProgramExpectedVoltage(True)
         End Get
     End Property
 #Region "CR59 Properties"

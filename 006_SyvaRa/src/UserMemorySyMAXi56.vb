@@ -62,7 +62,7 @@ Public Class UserMemorySyMAXi56
 
         m_secondaryUserMemory = NewSecondaryMemory(ProductTypes.SYMAX_I56, SecondaryUserMemory.ReadType.Full)
         ' The voltage default is written while GUID updates are still disabled.
-        Me(True, "") = "460v"
+        ProgramExpectedVoltage(True, "") = "460v"
         blnAllowGUIDUpdate = True
     End Sub
 

@@ -18,7 +18,7 @@ Public Class UserMemoryX13_HV
 
         ' The base got an empty path; this motor type's map loads here.
         Map = New MemoryMap(ProductTypes.X13HV, Path)
-        DirectCast(Me, UserMemory).InitDefaults()
+        MyBase.InitDefaults()
         GUID_ee = System.Guid.NewGuid()
         m_PgmVolts = "460v"
         Me.m_secondaryUserMemory = Globals.NewSecondaryMemory(ProductTypes.X13HV, SyvaRa.SecondaryUserMemory.ReadType.Full)

@@ -76,7 +76,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
         ' for any positive byte.
         If (demandInByte > 0) Then
             'Valid demand byte value
-            If (DemandUnits = ApplicationUnitsType.Percent) Then
+            If (DemandUnits = UnitsType.Percent) Then
                 'Demands are expressed as Percent of Maximum Torque
                 'Replace 255 with 100(%).
                 DemandInTorqueUnits = (demandInByte * 100) / 255
@@ -100,7 +100,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
         ' Percent does not consult RegMode. Example: 50% gives 50 * 255 / 100 = 127.5, which
         ' Math.Round (ties to even) makes 128.
-        If DemandUnits = ApplicationUnitsType.Percent Then
+        If DemandUnits = UnitsType.Percent Then
             'Demands are expressed as Percent of Maximum Torque
             Return Math.Round(Dmnd * 255 / 100)
         Else
@@ -223,14 +223,14 @@ Public Class UserMemoryXterior : Inherits UserMemory
             If Me.Constant_CFM_Mode_Allowed Then
                 If Value Then
                     'Set CFM Feature: _nvFlg1 bit 3
-                    set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 231) Or 8) 'Set CFM; Clear Const Torque, Const Speed bits
+                    ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 231) Or 8 'Set CFM; Clear Const Torque, Const Speed bits
                 Else
                     'Clear CFM Feature: _nvFlg1 bit 3
-                    set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 247)) 'Clear CFM bit
+                    ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 247) 'Clear CFM bit
                 End If
             Else
                 'Clear CFM Feature: _nvFlg1 bit 3
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 247)) 'Clear CFM bit
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 247) 'Clear CFM bit
             End If
         End Set
     End Property
@@ -259,7 +259,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 'to set EEs for CONSTANT_TORQUE
 
                 'For torque:
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 231)) 'Reset Const_Cfm, Const_Speed bits (bits 3 and 4)
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 231) 'Reset Const_Cfm, Const_Speed bits (bits 3 and 4)
             End If
         End Set
     End Property
@@ -280,14 +280,14 @@ Public Class UserMemoryXterior : Inherits UserMemory
             If Me.Constant_Speed_Mode_Allowed Then
                 If Value Then
                     'Set Constant_Speed Feature
-                    set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 231) Or 16) 'Set SPD; Clear Const CFM, Const Speed bits
+                    ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 231) Or 16 'Set SPD; Clear Const CFM, Const Speed bits
                 Else
                     'Clear Constant_Speed Feature
-                    set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 239)) 'Clear SPD bit
+                    ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 239) 'Clear SPD bit
                 End If
             Else
                 'Clear Constant_Speed Feature
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 239)) 'Clear SPD bit
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 239) 'Clear SPD bit
             End If
         End Set
     End Property
@@ -320,23 +320,23 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 ' T3 to T8 are stored at _nvSpd6 to _nvSpd11, so _nvSpd3 to _nvSpd5 are never
                 ' reached through a tap. Rotation and the slew rates use the same slot numbering.
                 Case Tap.T0
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd0"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd0"))
                 Case Tap.T1
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd1"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd1"))
                 Case Tap.T2
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd2"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd2"))
                 Case Tap.T3
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd6"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd6"))
                 Case Tap.T4
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd7"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd7"))
                 Case Tap.T5
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd8"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd8"))
                 Case Tap.T6
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd9"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd9"))
                 Case Tap.T7
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd10"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd10"))
                 Case Tap.T8
-                    s = Convert.ToInt16(get_ByteValueAt("_nvSpd11"))
+                    s = Convert.ToInt16(ByteValueAt("_nvSpd11"))
                 Case Else
                     Throw New InvalidEnumArgumentException()
             End Select
@@ -353,23 +353,23 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 ' Unlike the getter, this Select has no Case Else: an unrecognised tap is passed
                 ' over without a write or an exception.
                 Case Tap.T0
-                    set_ByteValueAt("_nvSpd0", Value)
+                    ByteValueAt("_nvSpd0") = Value
                 Case Tap.T1
-                    set_ByteValueAt("_nvSpd1", Value)
+                    ByteValueAt("_nvSpd1") = Value
                 Case Tap.T2
-                    set_ByteValueAt("_nvSpd2", Value)
+                    ByteValueAt("_nvSpd2") = Value
                 Case Tap.T3
-                    set_ByteValueAt("_nvSpd6", Value)
+                    ByteValueAt("_nvSpd6") = Value
                 Case Tap.T4
-                    set_ByteValueAt("_nvSpd7", Value)
+                    ByteValueAt("_nvSpd7") = Value
                 Case Tap.T5
-                    set_ByteValueAt("_nvSpd8", Value)
+                    ByteValueAt("_nvSpd8") = Value
                 Case Tap.T6
-                    set_ByteValueAt("_nvSpd9", Value)
+                    ByteValueAt("_nvSpd9") = Value
                 Case Tap.T7
-                    set_ByteValueAt("_nvSpd10", Value)
+                    ByteValueAt("_nvSpd10") = Value
                 Case Tap.T8
-                    set_ByteValueAt("_nvSpd11", Value)
+                    ByteValueAt("_nvSpd11") = Value
             End Select
 
         End Set
@@ -385,8 +385,8 @@ Public Class UserMemoryXterior : Inherits UserMemory
             ' x = (x Or 2) holds only when bit 1 is already set. Discrete means bit 1 set with bit
             ' 0 clear; both bits set reads as neither Discrete nor PWM. When bit 1 is clear the
             ' Get ends without a Return and yields False.
-            If get_ByteValueAt("_nvFlg1") = (get_ByteValueAt("_nvFlg1") Or 2) Then
-                If get_ByteValueAt("_nvFlg1") = (get_ByteValueAt("_nvFlg1") Or 1) Then
+            If ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 2) Then
+                If ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 1) Then
                     Return False
                 Else
                     Return True
@@ -398,12 +398,12 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 ' Bits 0 to 2 of _nvFlg1 and bit 0 of _nvFlg2 are cleared before bit 1 is set, so
                 ' only one of the input bits in _nvFlg1 stays on. Each step re-reads _nvFlg1 and
                 ' builds on the previous write.
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 248))
-                set_ByteValueAt("_nvFlg2", (get_ByteValueAt("_nvFlg2") And 254))
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") Or 2))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 248)
+                ByteValueAt("_nvFlg2") = (ByteValueAt("_nvFlg2") And 254)
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 2)
             Else
                 ' Only bit 1 is cleared; no other input mode is selected in its place.
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 253))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 253)
             End If
         End Set
     End Property
@@ -482,8 +482,8 @@ Public Class UserMemoryXterior : Inherits UserMemory
             'If neither of the bits are set then we have all three taps (should never happen)
             'If bit 2 is set we have one low input tap (tap 6)
             'If only bit 3 is set we have two low input taps (tap 6 and tap 7)
-            b40VFeatureSet = (get_ByteValueAt("_nvFeatureSet2") And 4) > 0
-            b24VFeatureSet = (get_ByteValueAt("_nvFeatureSet2") And 8) > 0
+            b40VFeatureSet = (ByteValueAt("_nvFeatureSet2") And 4) > 0
+            b24VFeatureSet = (ByteValueAt("_nvFeatureSet2") And 8) > 0
 
             If (b40VFeatureSet = True) Then
                 Return 1S
@@ -691,8 +691,8 @@ Public Class UserMemoryXterior : Inherits UserMemory
     Protected Overrides Property PWM_Mode As Boolean
         Get
             'PWM Mode flag is Bit 0 of _nvFlg1
-            If get_ByteValueAt("_nvFlg1") = (get_ByteValueAt("_nvFlg1") Or 1) Then
-                If get_ByteValueAt("_nvFlg1") = (get_ByteValueAt("_nvFlg1") Or 2) Then
+            If ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 1) Then
+                If ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 2) Then
                     Return False
                 Else
                     Return True
@@ -702,11 +702,11 @@ Public Class UserMemoryXterior : Inherits UserMemory
         Set(Value As Boolean)
             If Value Then
                 ' The same clearing as Discrete_Mode runs before bit 0 is set.
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 248))
-                set_ByteValueAt("_nvFlg2", (get_ByteValueAt("_nvFlg2") And 254))
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") Or 1))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 248)
+                ByteValueAt("_nvFlg2") = (ByteValueAt("_nvFlg2") And 254)
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 1)
             Else
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 254))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 254)
             End If
         End Set
     End Property
@@ -723,31 +723,31 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
                 ' T3 to T8 read _nvDelFlg6 to _nvDelFlg11, the same slot numbering as Demand.
                 Case Tap.T0
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg0"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg0"))
 
                 Case Tap.T1
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg1"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg1"))
 
                 Case Tap.T2
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg2"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg2"))
 
                 Case Tap.T3
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg6"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg6"))
 
                 Case Tap.T4
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg7"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg7"))
 
                 Case Tap.T5
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg8"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg8"))
 
                 Case Tap.T6
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg9"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg9"))
 
                 Case Tap.T7
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg10"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg10"))
 
                 Case Tap.T8
-                    Return GetRotation(get_ByteValueAt("_nvDelFlg11"))
+                    Return GetRotation(ByteValueAt("_nvDelFlg11"))
 
                 Case Else
                     Throw New InvalidEnumArgumentException()
@@ -761,33 +761,33 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 Case Tap.T0
                     ' T0 and T1 both write _nvVspFlgs, so it holds the direction of whichever of
                     ' the two was set last.
-                    set_ByteValueAt("_nvDelFlg0", SetRotation(get_ByteValueAt("_nvDelFlg0"), Value))
-                    set_ByteValueAt("_nvVspFlgs", SetRotation(get_ByteValueAt("_nvVspFlgs"), Value))
+                    ByteValueAt("_nvDelFlg0") = SetRotation(ByteValueAt("_nvDelFlg0"), Value)
+                    ByteValueAt("_nvVspFlgs") = SetRotation(ByteValueAt("_nvVspFlgs"), Value)
 
                 Case Tap.T1
-                    set_ByteValueAt("_nvDelFlg1", SetRotation(get_ByteValueAt("_nvDelFlg1"), Value))
-                    set_ByteValueAt("_nvVspFlgs", SetRotation(get_ByteValueAt("_nvVspFlgs"), Value))
+                    ByteValueAt("_nvDelFlg1") = SetRotation(ByteValueAt("_nvDelFlg1"), Value)
+                    ByteValueAt("_nvVspFlgs") = SetRotation(ByteValueAt("_nvVspFlgs"), Value)
 
                 Case Tap.T2
-                    set_ByteValueAt("_nvDelFlg2", SetRotation(get_ByteValueAt("_nvDelFlg2"), Value))
+                    ByteValueAt("_nvDelFlg2") = SetRotation(ByteValueAt("_nvDelFlg2"), Value)
 
                 Case Tap.T3
-                    set_ByteValueAt("_nvDelFlg6", SetRotation(get_ByteValueAt("_nvDelFlg6"), Value))
+                    ByteValueAt("_nvDelFlg6") = SetRotation(ByteValueAt("_nvDelFlg6"), Value)
 
                 Case Tap.T4
-                    set_ByteValueAt("_nvDelFlg7", SetRotation(get_ByteValueAt("_nvDelFlg7"), Value))
+                    ByteValueAt("_nvDelFlg7") = SetRotation(ByteValueAt("_nvDelFlg7"), Value)
 
                 Case Tap.T5
-                    set_ByteValueAt("_nvDelFlg8", SetRotation(get_ByteValueAt("_nvDelFlg8"), Value))
+                    ByteValueAt("_nvDelFlg8") = SetRotation(ByteValueAt("_nvDelFlg8"), Value)
 
                 Case Tap.T6
-                    set_ByteValueAt("_nvDelFlg9", SetRotation(get_ByteValueAt("_nvDelFlg9"), Value))
+                    ByteValueAt("_nvDelFlg9") = SetRotation(ByteValueAt("_nvDelFlg9"), Value)
 
                 Case Tap.T7
-                    set_ByteValueAt("_nvDelFlg10", SetRotation(get_ByteValueAt("_nvDelFlg10"), Value))
+                    ByteValueAt("_nvDelFlg10") = SetRotation(ByteValueAt("_nvDelFlg10"), Value)
 
                 Case Tap.T8
-                    set_ByteValueAt("_nvDelFlg11", SetRotation(get_ByteValueAt("_nvDelFlg11"), Value))
+                    ByteValueAt("_nvDelFlg11") = SetRotation(ByteValueAt("_nvDelFlg11"), Value)
 
             End Select
         End Set
@@ -829,7 +829,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
     Protected Overrides Property Serial_Input_Mode As Boolean
         Get
             ' Only bit 2 is tested; bits 0 and 1 are not looked at here.
-            If get_ByteValueAt("_nvFlg1") = (get_ByteValueAt("_nvFlg1") Or 4) Then
+            If ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 4) Then
                 Return True
             Else
                 Return False
@@ -839,10 +839,10 @@ Public Class UserMemoryXterior : Inherits UserMemory
             If Value Then
                 ' Bits 0 to 2 are cleared before bit 2 is set. Unlike PWM and Discrete, _nvFlg2 is
                 ' left as it is.
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 248))
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") Or 4))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 248)
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 4)
             Else
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 251))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 251)
             End If
         End Set
     End Property
@@ -866,31 +866,31 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
                 Case Tap.T0
                     ' The Off rate is the low nibble of _nvSr; for example, &H5A gives &HA.
-                    Return GetSlewRate(get_ByteValueAt("_nvSr0") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr0") And &HFS)
 
                 Case Tap.T1
-                    Return GetSlewRate(get_ByteValueAt("_nvSr1") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr1") And &HFS)
 
                 Case Tap.T2
-                    Return GetSlewRate(get_ByteValueAt("_nvSr2") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr2") And &HFS)
 
                 Case Tap.T3
-                    Return GetSlewRate(get_ByteValueAt("_nvSr6") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr6") And &HFS)
 
                 Case Tap.T4
-                    Return GetSlewRate(get_ByteValueAt("_nvSr7") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr7") And &HFS)
 
                 Case Tap.T5
-                    Return GetSlewRate(get_ByteValueAt("_nvSr8") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr8") And &HFS)
 
                 Case Tap.T6
-                    Return GetSlewRate(get_ByteValueAt("_nvSr9") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr9") And &HFS)
 
                 Case Tap.T7
-                    Return GetSlewRate(get_ByteValueAt("_nvSr10") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr10") And &HFS)
 
                 Case Tap.T8
-                    Return GetSlewRate(get_ByteValueAt("_nvSr11") And &HFS)
+                    Return GetSlewRate(ByteValueAt("_nvSr11") And &HFS)
 
                 Case Else
                     Throw New InvalidEnumArgumentException()
@@ -906,31 +906,31 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 Case Tap.T0
                     ' And binds tighter than Or, so this is lowValue Or (old And &HF0), and the On
                     ' rate in the high nibble is kept. Example: 3 written into &H5A gives &H53.
-                    set_ByteValueAt("_nvSr0", (lowValue Or get_ByteValueAt("_nvSr0") And &HF0%))
+                    ByteValueAt("_nvSr0") = (lowValue Or ByteValueAt("_nvSr0") And &HF0%)
 
                 Case Tap.T1
-                    set_ByteValueAt("_nvSr1", (lowValue Or get_ByteValueAt("_nvSr1") And &HF0%))
+                    ByteValueAt("_nvSr1") = (lowValue Or ByteValueAt("_nvSr1") And &HF0%)
 
                 Case Tap.T2
-                    set_ByteValueAt("_nvSr2", (lowValue Or get_ByteValueAt("_nvSr2") And &HF0%))
+                    ByteValueAt("_nvSr2") = (lowValue Or ByteValueAt("_nvSr2") And &HF0%)
 
                 Case Tap.T3
-                    set_ByteValueAt("_nvSr6", (lowValue Or get_ByteValueAt("_nvSr6") And &HF0%))
+                    ByteValueAt("_nvSr6") = (lowValue Or ByteValueAt("_nvSr6") And &HF0%)
 
                 Case Tap.T4
-                    set_ByteValueAt("_nvSr7", (lowValue Or get_ByteValueAt("_nvSr7") And &HF0%))
+                    ByteValueAt("_nvSr7") = (lowValue Or ByteValueAt("_nvSr7") And &HF0%)
 
                 Case Tap.T5
-                    set_ByteValueAt("_nvSr8", (lowValue Or get_ByteValueAt("_nvSr8") And &HF0%))
+                    ByteValueAt("_nvSr8") = (lowValue Or ByteValueAt("_nvSr8") And &HF0%)
 
                 Case Tap.T6
-                    set_ByteValueAt("_nvSr9", (lowValue Or get_ByteValueAt("_nvSr9") And &HF0%))
+                    ByteValueAt("_nvSr9") = (lowValue Or ByteValueAt("_nvSr9") And &HF0%)
 
                 Case Tap.T7
-                    set_ByteValueAt("_nvSr10", (lowValue Or get_ByteValueAt("_nvSr10") And &HF0%))
+                    ByteValueAt("_nvSr10") = (lowValue Or ByteValueAt("_nvSr10") And &HF0%)
 
                 Case Tap.T8
-                    set_ByteValueAt("_nvSr11", (lowValue Or get_ByteValueAt("_nvSr11") And &HF0%))
+                    ByteValueAt("_nvSr11") = (lowValue Or ByteValueAt("_nvSr11") And &HF0%)
 
             End Select
         End Set
@@ -955,31 +955,31 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
                 Case Tap.T0
                     ' The On rate is the high nibble; for example, &H5A >> 4 gives 5.
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr0") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr0") >> 4, Byte) And &HF%))
 
                 Case Tap.T1
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr1") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr1") >> 4, Byte) And &HF%))
 
                 Case Tap.T2
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr2") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr2") >> 4, Byte) And &HF%))
 
                 Case Tap.T3
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr6") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr6") >> 4, Byte) And &HF%))
 
                 Case Tap.T4
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr7") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr7") >> 4, Byte) And &HF%))
 
                 Case Tap.T5
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr8") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr8") >> 4, Byte) And &HF%))
 
                 Case Tap.T6
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr9") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr9") >> 4, Byte) And &HF%))
 
                 Case Tap.T7
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr10") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr10") >> 4, Byte) And &HF%))
 
                 Case Tap.T8
-                    Return GetSlewRate(Convert.ToByte(CType(get_ByteValueAt("_nvSr11") >> 4, Byte) And &HF%))
+                    Return GetSlewRate(Convert.ToByte(CType(ByteValueAt("_nvSr11") >> 4, Byte) And &HF%))
 
                 Case Else
                     Throw New InvalidEnumArgumentException()
@@ -998,39 +998,39 @@ Public Class UserMemoryXterior : Inherits UserMemory
                     ' This parses as (Value << 4) Or (old And &HF), so the Off nibble is kept.
                     ' Example: 3 written into &H5A gives &H3A. Values up to 15 shift to at most
                     ' &HF0, so no bits fall off the byte.
-                    set_ByteValueAt("_nvSr0", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr0") And &HF%)))
+                    ByteValueAt("_nvSr0") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr0") And &HF%))
 
                 Case Tap.T1
 
-                    set_ByteValueAt("_nvSr1", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr1") And &HF%)))
+                    ByteValueAt("_nvSr1") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr1") And &HF%))
 
                 Case Tap.T2
 
-                    set_ByteValueAt("_nvSr2", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr2") And &HF%)))
+                    ByteValueAt("_nvSr2") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr2") And &HF%))
 
                 Case Tap.T3
 
-                    set_ByteValueAt("_nvSr6", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr6") And &HF%)))
+                    ByteValueAt("_nvSr6") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr6") And &HF%))
 
                 Case Tap.T4
 
-                    set_ByteValueAt("_nvSr7", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr7") And &HF%)))
+                    ByteValueAt("_nvSr7") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr7") And &HF%))
 
                 Case Tap.T5
 
-                    set_ByteValueAt("_nvSr8", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr8") And &HF%)))
+                    ByteValueAt("_nvSr8") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr8") And &HF%))
 
                 Case Tap.T6
 
-                    set_ByteValueAt("_nvSr9", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr9") And &HF%)))
+                    ByteValueAt("_nvSr9") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr9") And &HF%))
 
                 Case Tap.T7
 
-                    set_ByteValueAt("_nvSr10", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr10") And &HF%)))
+                    ByteValueAt("_nvSr10") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr10") And &HF%))
 
                 Case Tap.T8
 
-                    set_ByteValueAt("_nvSr11", (((Convert.ToByte(Value) << 4) Or get_ByteValueAt("_nvSr11") And &HF%)))
+                    ByteValueAt("_nvSr11") = (((Convert.ToByte(Value) << 4) Or ByteValueAt("_nvSr11") And &HF%))
 
                 Case Else
 
@@ -1158,7 +1158,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
     ''' <seealso cref="TorqueAsByte(Double, Int16)">TorqueAsByte(Double, Int16)</seealso>
     Public Overrides Function TorqueAsByte(ByVal Torque As Double) As Integer
 
-        If DemandUnits = ApplicationUnitsType.Percent Then
+        If DemandUnits = UnitsType.Percent Then
             ' Example: 50 / 100 * 255 = 127.5, rounded to 128.
             TorqueAsByte = Math.Round(Torque / 100 * 255)
         Else
@@ -1263,7 +1263,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
         ' Models starting with "460" take this branch whatever ProgramExpectedInputVoltage is. The
         ' result is T1 up to T(NumTaps), the same as the non-Low branch below.
-        If Me.Model.StartsWith("460") Then
+        If Me.ProgramExpectedVoltage.StartsWith("460") Then
 
             If (NumTaps < 1) Or (NumTaps > 5) Then
                 Return TapState.inactive ' New Disabled ' not a conceivable tap count
@@ -1384,24 +1384,24 @@ Public Class UserMemoryXterior : Inherits UserMemory
         Get
             ' The 460 block is identical to the Else block below, so the Model test only changes
             ' the result when ProgramExpectedInputVoltage is Low.
-            If Me.Model.StartsWith("460") Then 'redundant
+            If Me.ProgramExpectedVoltage.StartsWith("460") Then 'redundant
                 ' Each byte is used as a condition, so any non-zero demand counts as set. The
                 ' highest non-zero slot decides, and gaps are ignored: _nvSpd7 set with _nvSpd6
                 ' zero still gives 4.
-                If get_ByteValueAt("_nvSpd8") Then
+                If ByteValueAt("_nvSpd8") Then
                     Return 5S ' New 5 Taps
                 End If
-                If get_ByteValueAt("_nvSpd7") Then
+                If ByteValueAt("_nvSpd7") Then
                     Return 4S ' New 4 Taps
                 End If
-                If get_ByteValueAt("_nvSpd6") Then
+                If ByteValueAt("_nvSpd6") Then
                     Return 3S ' New 3 Taps
                 End If
-                If get_ByteValueAt("_nvSpd2") Then
+                If ByteValueAt("_nvSpd2") Then
                     Return 2S ' New 2 Taps
                 End If
 
-                If get_ByteValueAt("_nvSpd1") Then
+                If ByteValueAt("_nvSpd1") Then
                     Return 1S ' New 1 Tap
                 End If
                 ' With every slot zero this path still reports 1 tap, while the Low path reports
@@ -1412,31 +1412,31 @@ Public Class UserMemoryXterior : Inherits UserMemory
             If Me.ProgramExpectedInputVoltage = Ctl_Voltage_Level.Low Then 'redundant
                 ' Low input counts the slots behind T6 to T8 (_nvSpd9 to _nvSpd11), the same taps
                 ' TapActive enables for Low.
-                If get_ByteValueAt("_nvSpd11") Then
+                If ByteValueAt("_nvSpd11") Then
                     Return 3S
                 End If
-                If get_ByteValueAt("_nvSpd10") Then
+                If ByteValueAt("_nvSpd10") Then
                     Return 2S
                 End If
-                If get_ByteValueAt("_nvSpd9") Then
+                If ByteValueAt("_nvSpd9") Then
                     Return 1S
                 End If
                 Return 0S
             Else 'redundant
-                If get_ByteValueAt("_nvSpd8") Then
+                If ByteValueAt("_nvSpd8") Then
                     Return 5S ' New 5 Taps
                 End If
-                If get_ByteValueAt("_nvSpd7") Then
+                If ByteValueAt("_nvSpd7") Then
                     Return 4S ' New 4 Taps
                 End If
-                If get_ByteValueAt("_nvSpd6") Then
+                If ByteValueAt("_nvSpd6") Then
                     Return 3S ' New 3 Taps
                 End If
-                If get_ByteValueAt("_nvSpd2") Then
+                If ByteValueAt("_nvSpd2") Then
                     Return 2S ' New 2 Taps
                 End If
 
-                If get_ByteValueAt("_nvSpd1") Then
+                If ByteValueAt("_nvSpd1") Then
                     Return 1S ' New 1 Tap
                 End If
                 Return 1S
@@ -1534,10 +1534,10 @@ Public Class UserMemoryXterior : Inherits UserMemory
             Case Ctl_Voltage.AC
                 'Set the Control Voltage Type as AC; clear the bit.
                 'Special Condition ==> reset demand high flag
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") And 127))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") And 127)
             Case Ctl_Voltage.DC
                 'Set the Control Voltage Type as DC; set the bit.
-                set_ByteValueAt("_nvFlg1", (get_ByteValueAt("_nvFlg1") Or 128))
+                ByteValueAt("_nvFlg1") = (ByteValueAt("_nvFlg1") Or 128)
         End Select
     End Sub
 
@@ -1573,12 +1573,12 @@ Public Class UserMemoryXterior : Inherits UserMemory
     ''' <remarks></remarks>
     Public Overrides ReadOnly Property DisplayExpectedVoltage() As String
         Get
-            Select Case cVoltage
+            Select Case ProgramExpectedVoltage
                 ' Only the exact text "230v" is widened; any other value is shown unchanged.
                 Case "230v"
                     Return "208-230v"
                 Case Else
-                    Return cVoltage
+                    Return ProgramExpectedVoltage
             End Select
         End Get
     End Property
@@ -1795,11 +1795,11 @@ Public Class UserMemoryXterior : Inherits UserMemory
         Get
             ' The setter clamps only the upper bound to 255; a negative Value reaches the Byte
             ' conversion unchanged.
-            Return get_ByteValueAt("_nvFbkKp")
+            Return ByteValueAt("_nvFbkKp")
         End Get
         Set(Value As Short)
             'hard limit the value of the prop gain to 255
-            set_ByteValueAt("_nvFbkKp", CType(Math.Min(255S, Value), Byte))
+            ByteValueAt("_nvFbkKp") = CType(Math.Min(255S, Value), Byte)
         End Set
     End Property
     ''' <summary>
@@ -1810,11 +1810,11 @@ Public Class UserMemoryXterior : Inherits UserMemory
     ''' <remarks></remarks>
     Public Property FeedbackCoeffI() As Short
         Get
-            Return get_ByteValueAt("_nvFbkKi")
+            Return ByteValueAt("_nvFbkKi")
         End Get
         Set(Value As Short)
             'hard limit the value of the integral gain to 255
-            set_ByteValueAt("_nvFbkKi", CType(Math.Min(255S, Value), Byte))
+            ByteValueAt("_nvFbkKi") = CType(Math.Min(255S, Value), Byte)
         End Set
     End Property
     ''' <summary>
@@ -1825,11 +1825,11 @@ Public Class UserMemoryXterior : Inherits UserMemory
     ''' <remarks></remarks>
     Public Property FeedbackCoeffD() As Short
         Get
-            Return get_ByteValueAt("_nvFbkKd")
+            Return ByteValueAt("_nvFbkKd")
         End Get
         Set(Value As Short)
             'hard limit the value of the derivative gain to 255
-            set_ByteValueAt("_nvFbkKd", CType(Math.Min(255S, Value), Byte))
+            ByteValueAt("_nvFbkKd") = CType(Math.Min(255S, Value), Byte)
         End Set
     End Property
 
@@ -1848,7 +1848,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
         Get
             ' x = ClearBit(x, 1) holds only when bit 1 is already clear. The same test reads bits
             ' 3, 5 and 6 of _nvMFlg1 further down.
-            If (get_ByteValueAt("_nvMFlg1") = ClearBit(get_ByteValueAt("_nvMFlg1"), 1)) Then
+            If (ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 1)) Then
                 Return False
             End If
 
@@ -1857,9 +1857,9 @@ Public Class UserMemoryXterior : Inherits UserMemory
         Set(Value As Boolean)
 
             If Value Then
-                set_ByteValueAt("_nvMFlg1", SetBit(get_ByteValueAt("_nvMFlg1"), 1))    'RESCUE_MODE=1
+                ByteValueAt("_nvMFlg1") = SetBit(ByteValueAt("_nvMFlg1"), 1)    'RESCUE_MODE=1
             Else
-                set_ByteValueAt("_nvMFlg1", ClearBit(get_ByteValueAt("_nvMFlg1"), 1)) 'RESCUE_MODE=0
+                ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 1) 'RESCUE_MODE=0
             End If
 
         End Set
@@ -1883,7 +1883,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
     Public Property RescueModeSpeed() As Short
 
         Get
-            Return Convert.ToInt16(get_ByteValueAt("_nvDefDmnd"))
+            Return Convert.ToInt16(ByteValueAt("_nvDefDmnd"))
         End Get
 
         Set(Value As Short)
@@ -1891,7 +1891,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
             If Value < 0 Or Value > 255 Then
                 Throw New ECM_Toolbox_Exception_Lib.UserMemoryException("Demand value out of range.")
             End If
-            set_ByteValueAt("_nvDefDmnd", Convert.ToByte(Value))
+            ByteValueAt("_nvDefDmnd") = Convert.ToByte(Value)
         End Set
 
     End Property
@@ -1906,7 +1906,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
     ''' <remarks></remarks>
     Private Function GetMotorOffAtZeroDC() As Boolean
         'Default is always on at 0 dc 
-        If (get_ByteValueAt("_nvMFlg1") = ClearBit(get_ByteValueAt("_nvMFlg1"), 3)) Then
+        If (ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 3)) Then
             Return False
         End If
 
@@ -1921,9 +1921,9 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
         'Set _nvMFlg1 bit 3 as follows - 
         If isMotorOffAtZeroPercent Then
-            set_ByteValueAt("_nvMFlg1", SetBit(get_ByteValueAt("_nvMFlg1"), 3)) 'Set off at 0%
+            ByteValueAt("_nvMFlg1") = SetBit(ByteValueAt("_nvMFlg1"), 3) 'Set off at 0%
         Else
-            set_ByteValueAt("_nvMFlg1", ClearBit(get_ByteValueAt("_nvMFlg1"), 3)) 'Set on at 0%
+            ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 3) 'Set on at 0%
         End If
 
     End Sub
@@ -1936,7 +1936,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
 
         'If bits 0 and 1 are reset then its set to output as OFF
         'If any bit is set then output state is set to as MODE (tach)
-        If ((get_ByteValueAt("_nvFlg3") And &H3) = 0) Then
+        If ((ByteValueAt("_nvFlg3") And &H3) = 0) Then
             ' Either of bits 0 and 1 being set is read as Tach.
             Return Output_Mode.Output_OFF
         Else
@@ -1953,10 +1953,10 @@ Public Class UserMemoryXterior : Inherits UserMemory
         ' Tach sets both bits and Off clears both. Any other Output_Mode value writes nothing.
         Select Case mode
             Case Output_Mode.Output_OFF
-                set_ByteValueAt("_nvFlg3", (get_ByteValueAt("_nvFlg3") And &HFC%)) ' Clear COUT Bits
+                ByteValueAt("_nvFlg3") = (ByteValueAt("_nvFlg3") And &HFC%) ' Clear COUT Bits
 
             Case Output_Mode.Output_Tach
-                set_ByteValueAt("_nvFlg3", (get_ByteValueAt("_nvFlg3") Or &H3%)) 'HVSEL or TACH setting
+                ByteValueAt("_nvFlg3") = (ByteValueAt("_nvFlg3") Or &H3%) 'HVSEL or TACH setting
         End Select
     End Sub
 
@@ -1970,7 +1970,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
         ' 
         ' bit 5 = SPEED_RANGE set = High Speed, cleared - Low Speed
         ' 
-        If (get_ByteValueAt("_nvMFlg1") = ClearBit(get_ByteValueAt("_nvMFlg1"), 5)) Then
+        If (ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 5)) Then
             ' Bit 5 clear is Low (factor 44, up to 1484 RPM); set is High (factor 22, up to 2967
             ' RPM).
             Return Speed_Range.Low
@@ -1991,13 +1991,13 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 ' 
                 ' bit 5 = SPEED_RANGE set = High Speed, cleared = Low Speed
                 ' 
-                set_ByteValueAt("_nvMFlg1", ClearBit(get_ByteValueAt("_nvMFlg1"), 5))
+                ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 5)
 
             Case Speed_Range.High
                 ' 
                 ' bit 5 = SPEED_RANGE set = High Speed, cleared = Low Speed
                 ' 
-                set_ByteValueAt("_nvMFlg1", SetBit(get_ByteValueAt("_nvMFlg1"), 5))
+                ByteValueAt("_nvMFlg1") = SetBit(ByteValueAt("_nvMFlg1"), 5)
 
         End Select
 
@@ -2011,7 +2011,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
         ' 
         ' bit 6  
         ' 
-        If (get_ByteValueAt("_nvMFlg1") = ClearBit(get_ByteValueAt("_nvMFlg1"), 6)) Then
+        If (ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 6)) Then
             Return PWM_Frequency_Range.Low
         Else
             Return PWM_Frequency_Range.High
@@ -2030,13 +2030,13 @@ Public Class UserMemoryXterior : Inherits UserMemory
                 ' 
                 ' bit 6 = PWM_FREQUENCY_RANGE; set = High Speed, cleared - Low Speed 
                 ' 
-                set_ByteValueAt("_nvMFlg1", ClearBit(get_ByteValueAt("_nvMFlg1"), 6))
+                ByteValueAt("_nvMFlg1") = ClearBit(ByteValueAt("_nvMFlg1"), 6)
 
             Case PWM_Frequency_Range.High
                 ' 
                 ' bit 6 = PWM_FREQUENCY_RANGE; set = High Speed, cleared - Low Speed 
                 ' 
-                set_ByteValueAt("_nvMFlg1", SetBit(get_ByteValueAt("_nvMFlg1"), 6))
+                ByteValueAt("_nvMFlg1") = SetBit(ByteValueAt("_nvMFlg1"), 6)
 
         End Select
 

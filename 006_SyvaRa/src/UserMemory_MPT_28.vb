@@ -17,10 +17,6 @@ Public Class UserMemory_MPT_28
     ''' always means a longer delay.
     ''' </summary>
     Private arrOffDelayScale() As Byte = {0, 5, 7, 9, 12, 15, 20, 27, 36, 47, 63, 83, 110, 145, 193, 255}
-    ''' <summary>
-    ''' Stays False until every other constructor step has finished.
-    ''' </summary>
-    Private blnAllowGUIDUpdate As Boolean = False
 
     ''' <summary>
     ''' Identifies this class as the MPT_28 memory layout.
@@ -58,7 +54,7 @@ Public Class UserMemory_MPT_28
         Me.m_profiles = New ProfileCollection5P0()
 
         'setup which memory map is used in the program
-        MemoryMapType = UserMemoryClassType.MemoryMap5P0
+        MemoryMapType = 5
         ' Set last, after the map, defaults and profiles are all in place.
         Me.blnAllowGUIDUpdate = True
     End Sub

@@ -28,7 +28,6 @@ Partial Public Class UserMemory_MPT_29
     Private _DemandAdjusted2 As Boolean = False
     Private _DemandAdjusted3 As Boolean = False
     Private _origAFConstants(3) As Double
-    Private blnAllowGUIDUpdate As Boolean = False
 
     ''' <summary>
     ''' Max Demand value; used with Torque Regulation
@@ -257,7 +256,7 @@ Partial Public Class UserMemory_MPT_29
             If tapNo = Tap.T4 Then
                 'Byte and High limits are unchanged, but since there is no speed value for TAP4, 
                 'SpeedLimit is always zero for TAP4.
-                If limit = TapLimit.Low Then
+                If limit = TapLimit.Lower Then
                     ' Tap 4 has no limit bytes. Reads give the full range 0..255, and the setter
                     ' drops writes for it.
                     Return 0
@@ -268,7 +267,7 @@ Partial Public Class UserMemory_MPT_29
 
             ' Builds tags like "_nvSpd2_LL" from the second character of the enum name, so it
             ' relies on Tap names of the form T0..T3.
-            Dim tagName As String = String.Format("_nvSpd{0}{1}", tapNo.ToString.Substring(1, 1), If(limit = TapLimit.Low, "_LL", "_HL"))
+            Dim tagName As String = String.Format("_nvSpd{0}{1}", tapNo.ToString.Substring(1, 1), If(limit = TapLimit.Lower, "_LL", "_HL"))
             ' The lowest demand allowed when RegMode = Speed is 155. 
             ' If the default low limit of cnfgclock screen is differ from 32, so we have to adjust it.
             If Me.RegMode = RegulationMode.SPEED AndAlso Me.ByteValueAt(tagName) > 155 Then
@@ -282,7 +281,7 @@ Partial Public Class UserMemory_MPT_29
 
             If tapNo <> Tap.T4 Then
                 ' not applicable for tap4
-                Dim tagName As String = String.Format("_nvSpd{0}{1}", tapNo.ToString.Substring(1, 1), If(limit = TapLimit.Low, "_LL", "_HL"))
+                Dim tagName As String = String.Format("_nvSpd{0}{1}", tapNo.ToString.Substring(1, 1), If(limit = TapLimit.Lower, "_LL", "_HL"))
                 Me.ByteValueAt(tagName) = Value
             End If
         End Set
@@ -970,7 +969,7 @@ Partial Public Class UserMemory_MPT_29
     Public Function ProperPWMDemandInByte(ByVal Dmnd As Double) As Short
         ' Percent is scaled to 0..255 whatever the RegMode: 50 gives 127.5, which CInt rounds to
         ' 128.
-        If DemandUnits = DemandUnitsType.Percent Then
+        If DemandUnits = UnitsType.Percent Then
             'Percent
             Return CInt((Dmnd * 255) / 100)
         Else
@@ -1001,7 +1000,7 @@ Partial Public Class UserMemory_MPT_29
     ''' <param name="demand">The limit value that should be scaled</param>
     ''' <returns>The scaled limit value</returns>
     Public Function ProperLimitInByte(ByVal demand As Double) As Short
-        If DemandUnits = DemandUnitsType.Percent Then
+        If DemandUnits = UnitsType.Percent Then
             'Percent
             Return CInt((demand * 255) / 100)
         Else
@@ -1029,7 +1028,7 @@ Partial Public Class UserMemory_MPT_29
     Public Function DemandFromByteValueByRegMode(ByVal Dmnd As Short) As Double
         Dim newDemand As Double
 
-        If Me.DemandUnits = DemandUnitsType.Percent Then
+        If Me.DemandUnits = UnitsType.Percent Then
             'Percent
             newDemand = (Dmnd * 100) / 255
         Else
@@ -1058,7 +1057,7 @@ Partial Public Class UserMemory_MPT_29
     Public Function LimitFromByteValueByRegMode(ByVal Dmnd As Short) As Double
         Dim newLimit As Double
 
-        If Me.DemandUnits = DemandUnitsType.Percent Then
+        If Me.DemandUnits = UnitsType.Percent Then
             'Percent
             newLimit = (Dmnd * 100) / 255
         Else

@@ -22,7 +22,7 @@ Public Class UserMemory_MPT_35
 
         m_PgmVolts = "277v"
         m_secondaryUserMemory = SyvaRa.Globals.NewSecondaryMemory(UserMemory.ProductTypes.MPT_35, SecondaryUserMemory.ReadType.Full)
-        _archiveInfo = New ECM_Archive_Info
+        m_archiveInfo = New ECM_Archive_Info
         blnAllowGUIDUpdate = True
     End Sub
 
