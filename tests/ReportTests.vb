@@ -92,6 +92,39 @@ Public Class ReportTests
         Assert.IsType(Of InvalidOperationException)(ex.InnerException)
     End Sub
 
+    <Fact>
+    Public Sub EditorAddsMovesAndDeletesShapesAndSavesTheDesign()
+        Using form As New Form(), editor As New ReportEditor()
+            editor.Dock = DockStyle.Fill
+            form.Controls.Add(editor)
+            form.Show()
+            Dim canvas As Control = editor.Controls.Find("pbCanvas", True)(0)
+
+            editor.ToolMode = ReportEditor.ToolModeOptions.Rectangle
+            Drag(canvas, 10, 10, 60, 50)
+            editor.ToolMode = ReportEditor.ToolModeOptions.BarCode
+            Drag(canvas, 100, 20, 300, 80)
+            Assert.Equal(ReportEditor.ToolModeOptions.Pointer, editor.ToolMode)
+            Drag(canvas, 200, 50, 240, 80)
+            Drag(canvas, 30, 30, 30, 30)
+            editor.SelectedDelete()
+
+            Dim barcode As DrawableBarcode = Assert.IsType(Of DrawableBarcode)(Assert.Single(editor.Drawing.Drawables))
+            Assert.Equal(New RectangleF(140, 50, 200, 60), barcode.GetBoundsF())
+            Dim saved As String = editor.Drawing.Serialize()
+            editor.LoadDrawing(Report.Load(saved, Nothing))
+            Assert.Equal(saved, editor.Drawing.Serialize())
+            Assert.True(editor.AllowUndo)
+        End Using
+    End Sub
+
+    ' Presses the left button at one point of the canvas, moves to another and lets go there.
+    Private Shared Sub Drag(ByVal canvas As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+        For Each [step] As Object() In {New Object() {"OnMouseDown", x1, y1}, New Object() {"OnMouseMove", x2, y2}, New Object() {"OnMouseUp", x2, y2}}
+            GetType(Control).GetMethod(CStr([step](0)), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(canvas, {New MouseEventArgs(MouseButtons.Left, 1, CInt([step](1)), CInt([step](2)), 0)})
+        Next
+    End Sub
+
     Private Shared Function CountDark(ByVal page As Bitmap, ByVal area As Rectangle) As Integer
         Dim dark As Integer = 0
         For x As Integer = area.Left To area.Right - 1

@@ -414,6 +414,9 @@ Public Class DrawableBarcode
             End If
 
             BarCodeImage = New Bitmap(BCImage, Convert.ToInt32(BCImage.Width), Convert.ToInt32(BCImage.Height))
+            ' The sizes below divide by the image resolution, so it is the item's own DPI (a new
+            ' bitmap under Mono has none, 0).
+            BarCodeImage.SetResolution(DPI, DPI)
             ' Not sure if this will work with barcode images.
             Select Case BarcodeRotation
                 ' Only 0, 90, 180 and 270 rotate the image; any other value leaves it unrotated. A
