@@ -140,7 +140,7 @@ Partial Public Class frmMain
 			' X13_HV. The second read replaces the first object entirely, and GUID auto-update is
 			' turned off on the new one.
 			If CurrentMotorType = UserMemory.ProductTypes.Legacy AndAlso contRev = 20 Then
-				CurrentMotorType = UserMemory.ProductTypes.X13_HV
+				CurrentMotorType = UserMemory.ProductTypes.X13HV
 				UserMemoryMotor = New UserMemoryX13_HV("")
 				UserMemoryMotor.GUIDAutoUpdateAllowed = False
 				If Not C1.ReadUserMemory(UserMemoryMotor) Then
@@ -594,7 +594,7 @@ Partial Public Class frmMain
 
 		'Insure the modes are allowed
 		Select Case MtrPgm.EE.OpMode
-			Case SyvaRa.UserMemory.OperatingMode.Variable_Speed
+			Case SyvaRa.UserMemory.OperatingMode.PWM
 				' The motor's allowed modes come from the form field UserMemoryMotor, which must
 				' be loaded before this call. The required modes come from the selected program
 				' MtrPgm.EE.
@@ -602,12 +602,12 @@ Partial Public Class frmMain
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInVariableSpeed") + vbLf + _
 							resManager.GetString("strWriteMotorOperationHasBeenAborted")
 				End If
-			Case SyvaRa.UserMemory.OperatingMode.Serial_Input
+			Case SyvaRa.UserMemory.OperatingMode.SERIAL
 				If (Not Me.UserMemoryMotor.Serial_Input_Mode_Allowed) Then
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInSerialInput") + vbLf + _
 							resManager.GetString("strWriteMotorOperationHasBeenAborted")
 				End If
-			Case SyvaRa.UserMemory.OperatingMode.Discrete_Speed
+			Case SyvaRa.UserMemory.OperatingMode.TSTAT
 				If (Not Me.UserMemoryMotor.Discrete_Mode_Allowed) Then
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInDiscreteInput") + vbLf + _
 							resManager.GetString("strWriteMotorOperationHasBeenAborted")
@@ -615,13 +615,13 @@ Partial Public Class frmMain
 		End Select
 
 		Select Case MtrPgm.EE.RegMode
-			Case SyvaRa.UserMemory.RegulationMode.Constant_CFM
+			Case SyvaRa.UserMemory.RegulationMode.CFM
 				If (Not Me.UserMemoryMotor.Constant_CFM_Mode_Allowed) Then
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInConstantCFM") + vbLf + _
 							resManager.GetString("strWriteMotorOperationHasBeenAborted")
 				End If
 
-			Case SyvaRa.UserMemory.RegulationMode.Constant_Speed
+			Case SyvaRa.UserMemory.RegulationMode.SPEED
 				If (Not Me.UserMemoryMotor.Constant_Speed_Mode_Allowed) Then
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInConstantSpeed") + vbLf + _
 							resManager.GetString("strWriteMotorOperationHasBeenAborted")
@@ -629,8 +629,8 @@ Partial Public Class frmMain
 
 		End Select
 
-		If MtrPgm.MotorProductType = SyvaRa.UserMemory.ProductTypes.ECM_3 Then
-			' For ECM_3 programs, EE must be a UserMemory_MPT_29, or this cast throws.
+		If MtrPgm.MotorProductType = SyvaRa.UserMemory.ProductTypes.MPT_29 Then
+			' For MPT_29 programs, EE is a UserMemory_MPT_29.
 			If CType(Me.MtrPgm.EE, SyvaRa.UserMemory_MPT_29).GetFieldAdjustableTaps Then
 				If Not Me.MtrPgm.EE.Field_Adjust_Mode_Allowed Then
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInAdjustMode") + vbLf + _

@@ -368,9 +368,9 @@ Partial Public Class CommManager
         ' when this changes the byte.
         nRegConfig = strSubRegConfig And &HE7
         Select Case regMode
-            Case SyvaRa.UserMemory.RegulationMode.CONTROL_SPEED
+            Case SyvaRa.UserMemory.RegulationMode.SPEED
                 nRegConfig = nRegConfig Or &H8
-            Case SyvaRa.UserMemory.RegulationMode.CONTROL_TORQUE
+            Case SyvaRa.UserMemory.RegulationMode.TORQUE
                 nRegConfig = nRegConfig Or &H10
             Case Else
                 'Any other mode is not supported

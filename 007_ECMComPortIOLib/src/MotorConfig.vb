@@ -412,10 +412,10 @@ Public Class MotorConfig
                 End If     ' If MessageBox.Show("Checksum error in data read from connected motor." & vbCrLf & vbCrLf & "Continue with this read operation?", "Checksum Error", MessageBoxButtons.YesNo) <> Windows.Forms.DialogResult.Yes Then
             End If
 
-            ' AndAlso keeps the UserMemory5P0 cast from running for any type other than ECM3.
-            If Memory.MotorProductType = SyvaRa.UserMemory.ProductTypes.ECM3 AndAlso CType(Memory, SyvaRa.UserMemory5P0).Emulate2P3Airflow = True Then
+            ' AndAlso keeps the UserMemory5P0 cast from running for any type other than ECM_5_0.
+            If Memory.MotorProductType = SyvaRa.UserMemory.ProductTypes.ECM_5_0 AndAlso CType(Memory, SyvaRa.UserMemory5P0).Emulate2P3Airflow = True Then
                 CType(Memory, SyvaRa.UserMemory5P0).ImportedFrom2P3 = True
-            End If     ' If Memory.MotorProductType = SyvaRa.UserMemory.ProductTypes.ECM3 AndAlso CType(Memory, SyvaRa.UserMemory5P0).Emulate2P3Airflow = True Then
+            End If     ' If Memory.MotorProductType = SyvaRa.UserMemory.ProductTypes.ECM_5_0 AndAlso CType(Memory, SyvaRa.UserMemory5P0).Emulate2P3Airflow = True Then
         Catch ex As Exception
             ' The message shows both ComManager's error text and the exception text.
             ComManager.Disconnect(False)

@@ -152,8 +152,8 @@ Public Class MotorControl
             retVal._motorProductType = .DetermineMPTFromRev(contRev)
 
             ' ECM5 is reported as ECM1.
-            If retVal._motorProductType = SyvaRa.UserMemory.ProductTypes.ECM5 Then
-                retVal._motorProductType = SyvaRa.UserMemory.ProductTypes.ECM1
+            If retVal._motorProductType = SyvaRa.UserMemory.ProductTypes.ECM_5_0 Then
+                retVal._motorProductType = SyvaRa.UserMemory.ProductTypes.ECM_1_0
             End If
 
             ' Identified means the revision mapped to a type other than NONE.

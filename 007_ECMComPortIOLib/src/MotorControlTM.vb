@@ -126,9 +126,9 @@ Public Class MotorControlTM
     End Function
     Public Overrides Function SetAirFlowDemand(CFMValue As Short) As Boolean
         '1. Put the motor in airflow regulation mode.
-        If _regMode <> SyvaRa.UserMemory.RegulationMode.Airflow Then
-            If Not CommMgr.SetRegModeTM(SyvaRa.UserMemory.RegulationMode.Airflow) Then Return False
-            _regMode = SyvaRa.UserMemory.RegulationMode.Airflow
+        If _regMode <> SyvaRa.UserMemory.RegulationMode.CFM Then
+            If Not CommMgr.SetRegModeTM(SyvaRa.UserMemory.RegulationMode.CFM) Then Return False
+            _regMode = SyvaRa.UserMemory.RegulationMode.CFM
         End If
 
         '2. Convert CFM to a percent of the max cfm value.

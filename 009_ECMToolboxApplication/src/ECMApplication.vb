@@ -243,13 +243,13 @@ Public Class ECMApplication
     End Property
 
     ''' <summary>
-    ''' Write-only default indexer used by SetSchemaVersions. Product types without a Case here,
+    ''' Write-only indexed property used by SetSchemaVersions. Product types without a Case here,
     ''' such as MPT_004, MPT_015 to MPT_018, MPT_020 and MPT_023, all write into the single
     ''' m_schema_version field, so the last such write wins. SetSchemaVersions gives all of them
     ''' MODEL_COMPILER_VERSION, which keeps that field consistent. The Case list must match the one
     ''' in SchemaVersion, or a type would be written to one field and read from another.
     ''' </summary>
-    Private Default WriteOnly Property SchemaVer(ByVal MPT As SyvaRa.UserMemory.ProductTypes) As String
+    Private WriteOnly Property SchemaVer(ByVal MPT As SyvaRa.UserMemory.ProductTypes) As String
         Set(ByVal value As String)
             Select Case MPT
                 Case UserMemory.ProductTypes.MPT_009
@@ -702,7 +702,7 @@ Public Class ECMApplication
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
                     Return False
                 End If
-            Case UserMemory.OperatingMode.Discrete
+            Case UserMemory.OperatingMode.TSTAT
                 If objUserMemoryMotor.Discrete_Mode_Allowed = False Then
                     strErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInDiscreteInput") & vbLf & _
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
@@ -711,13 +711,13 @@ Public Class ECMApplication
         End Select
 
         Select Case objMtrPgm.EE.RegMode
-            Case UserMemory.RegulationMode.ConstantCFM
+            Case UserMemory.RegulationMode.CFM
                 If objUserMemoryMotor.Constant_CFM_Mode_Allowed = False Then
                     strErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInConstantCFM") & vbLf & _
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
                     Return False
                 End If
-            Case UserMemory.RegulationMode.ConstantSpeed
+            Case UserMemory.RegulationMode.SPEED
                 If objUserMemoryMotor.Constant_Speed_Mode_Allowed = False Then
                     strErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInConstantSpeed") & vbLf & _
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
@@ -765,7 +765,7 @@ Public Class ECMApplication
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
                     Return False
                 End If
-            Case UserMemory.OperatingMode.Discrete
+            Case UserMemory.OperatingMode.TSTAT
                 If objUserMemoryMotor.Discrete_Mode_Allowed = False Then
                     strErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInDiscreteInput") & vbLf & _
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
@@ -774,13 +774,13 @@ Public Class ECMApplication
         End Select
 
         Select Case objMtrPgmMemory.RegMode
-            Case UserMemory.RegulationMode.ConstantCFM
+            Case UserMemory.RegulationMode.CFM
                 If objUserMemoryMotor.Constant_CFM_Mode_Allowed = False Then
                     strErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInConstantCFM") & vbLf & _
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
                     Return False
                 End If
-            Case UserMemory.RegulationMode.ConstantSpeed
+            Case UserMemory.RegulationMode.SPEED
                 If objUserMemoryMotor.Constant_Speed_Mode_Allowed = False Then
                     strErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInConstantSpeed") & vbLf & _
                                          resManager.GetString("strWriteMotorOperationHasBeenAborted")
