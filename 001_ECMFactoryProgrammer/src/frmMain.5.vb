@@ -363,7 +363,7 @@ Partial Public Class frmMain
     Dim rVal As Boolean
 
     'Attempt to write a byte to the higher 2-byte
-    LocalSecondaryByteObject = SyvaRa.Globals.NewSecondaryMemory(MotorProductType, SecondaryUserMemory.ReadType.CustomOptionsOnly)
+    LocalSecondaryByteObject = SyvaRa.Globals.NewSecondaryMemory(MotorProductType, SecondaryUserMemory.ReadType.DiagnosticInfo)
 
     Try
       ' When NewSecondaryMemory returns Nothing, the size cannot be determined, so the port is

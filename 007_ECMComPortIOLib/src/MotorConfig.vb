@@ -76,12 +76,12 @@ Public Class MotorConfig
                 ' The probe makes its own connection and test write before the main connection
                 ' below. Only SpaPack runs this probe.
                 If SecondaryMemoryIsSmall(mpt) Then
-                    Memory.SecondaryUserMemory = New SyvaRa.SecondaryUserMemory3P0(SyvaRa.SecondaryUserMemory.ReadType.ReadSmallSpaMemory, "")
+                    Memory.SecondaryUserMemory = New SyvaRa.SecondaryUserMemory3P0(SyvaRa.SecondaryUserMemory.ReadType.UserAreaSmallChip, "")
                 Else
-                    Memory.SecondaryUserMemory = New SyvaRa.SecondaryUserMemory3P0(SyvaRa.SecondaryUserMemory.ReadType.ReadSpaMemory, "")
+                    Memory.SecondaryUserMemory = New SyvaRa.SecondaryUserMemory3P0(SyvaRa.SecondaryUserMemory.ReadType.UserArea, "")
                 End If     ' If SecondaryMemoryIsSmall(mpt) Then
             ElseIf mpt = ProductTypes.TM4 Then
-                Memory.SecondaryUserMemory = New SyvaRa.SecondaryUserMemory3P0(SyvaRa.SecondaryUserMemory.ReadType.ReadSpaMemory, "")
+                Memory.SecondaryUserMemory = New SyvaRa.SecondaryUserMemory3P0(SyvaRa.SecondaryUserMemory.ReadType.UserArea, "")
             End If     ' If mpt = ProductTypes.SpaPack Then
 
             With ComManager
@@ -431,7 +431,7 @@ Public Class MotorConfig
     ''' passthrough mode.
     ''' </summary>
     Private Function SecondaryMemoryIsSmall(ByVal MotorProductType As SyvaRa.UserMemory.ProductTypes) As Boolean
-        Dim secondaryMemory As SyvaRa.SecondaryUserMemory = SyvaRa.Globals.NewSecondaryMemory(MotorProductType, SyvaRa.SecondaryUserMemory.ReadType.ReadMinimumMemory)
+        Dim secondaryMemory As SyvaRa.SecondaryUserMemory = SyvaRa.Globals.NewSecondaryMemory(MotorProductType, SyvaRa.SecondaryUserMemory.ReadType.DiagnosticInfo)
 
         Try
             With Me.ComManager
