@@ -238,7 +238,7 @@ Public Class ECM_Model_SpaECM
         'Profiles
         strXML &= strIndent & "<profiles>" & vbCrLf
         For Each p As Profile In Profiles
-            strXML &= p.GetXML(IndentSpaces + 2, 0)
+            strXML &= p.GetXML(SchemaVer, IndentSpaces + 2)
         Next
         strXML &= strIndent & "</profiles>" & vbCrLf
 

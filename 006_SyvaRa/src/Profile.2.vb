@@ -175,7 +175,7 @@ Public Class Profile5P0
 
             Doc.AppendXMLElement("motorProductType", UserMemory.Encode(UserMemory.ProductTypes.ECM_5_0.ToString))
 
-            Doc.AppendPlainText(GetXML(Doc.Indent))
+            Doc.AppendPlainText(GetXML(IndentSpaces:=Doc.Indent))
 
             Doc.AppendXMLCloseElement("motorProfile")
 
@@ -467,7 +467,7 @@ Partial Public Class ProfileCollection5P0
 
         ' for each profile, write XML 
         For Each prof As Profile In Me
-            Doc.AppendPlainText(prof.GetXML(Doc.Indent))
+            Doc.AppendPlainText(prof.GetXML(IndentSpaces:=Doc.Indent))
         Next prof
 
         Doc.AppendXMLCloseElement("profiles")
