@@ -57,6 +57,13 @@ Public Class Encryption
     End Function
 
     ''' <summary>
+    ''' Reverses EncryptString: Base64 of IV and cipher text back to the string (UTF-8).
+    ''' </summary>
+    Public Shared Function DecryptString(ByVal cipherText As String) As String
+        Return Encoding.UTF8.GetString(DecryptBytes(Convert.FromBase64String(cipherText)))
+    End Function
+
+    ''' <summary>
     ''' Encrypts a plain text file into a binary file (IV, then cipher text), e.g. a model or
     ''' map definition into its .bin1 file.
     ''' </summary>

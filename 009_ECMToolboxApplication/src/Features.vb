@@ -22,7 +22,7 @@ Public Class Features
     ''' </summary>
     Public Sub New(ByVal instData As InstallData)
         _curInstallData = instData
-        lic = New License()
+        lic = New Motors.LicenseManager.License()
     End Sub
 
     Dim _curInstallData As InstallData
@@ -1110,7 +1110,7 @@ Public Class Features
             Return (lic.LicenseFileNotFound)
         End Get
     End Property
-    Friend ReadOnly Property License() As License
+    Friend ReadOnly Property License() As Motors.LicenseManager.License
         Get
             Return lic
         End Get
