@@ -10,9 +10,9 @@ Public Module Globals
     ''' </summary>
     Public HelpFile As String = UserInterface.resManager.GetString("strECMFPHelp")
 
-    Public ReadOnly Property Settings() As My.MySettings
+    Public ReadOnly Property Settings() As Global.ECM_Toolbox_Application.My.MySettings
         Get
-            Return My.MySettings.Default
+            Return Global.ECM_Toolbox_Application.My.MySettings.Default
         End Get
     End Property
 

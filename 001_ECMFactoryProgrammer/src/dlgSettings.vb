@@ -99,7 +99,7 @@ Public Class dlgSettings
 
         ' COMMPORT holds only the number, so the "COM" prefix is added back here. cmdOk_Click
         ' strips it with Substring(3), e.g. "COM4" is stored as 4.
-        cboCommPort.SelectedItem = "COM" & My.MySettings.Default.COMMPORT
+        cboCommPort.SelectedItem = "COM" & ECM_ComPort_IO_Lib.My.MySettings.Default.COMMPORT
 
         nudCableThreshold.Text = Globals.Settings.CABLE_THRESHOLD
 
@@ -192,7 +192,8 @@ Public Class dlgSettings
             Globals.Settings.LANGUAGE = cboLanguageSelection.Text
 
             'Comm Port
-            My.MySettings.Default.COMMPORT = CInt(cboCommPort.Text.Substring(3))
+            ECM_ComPort_IO_Lib.My.MySettings.Default.COMMPORT = CInt(cboCommPort.Text.Substring(3))
+            ECM_ComPort_IO_Lib.My.MySettings.Default.Save()
 
             'Printer
             Globals.Settings.PRINTER = cboPrinter.Text

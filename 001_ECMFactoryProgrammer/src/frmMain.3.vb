@@ -526,7 +526,7 @@ Partial Public Class frmMain
         If App.ForInternalUse = False Then mnuOptionsViewSerialLog.Visible = False
 
         'Logging Serial Traffic
-        mnuOptionsCaptureSerialTraffic.Checked = My.MySettings.Default.LOG_SERIAL_TRAFFIC
+        mnuOptionsCaptureSerialTraffic.Checked = ECM_ComPort_IO_Lib.My.MySettings.Default.LOG_SERIAL_TRAFFIC
 
         'Turn off LinkMode (jic)
         tmrLinkMode.Enabled = True
@@ -563,7 +563,7 @@ Partial Public Class frmMain
         Dim blnPortAvailable As Boolean = False
         ' The setting holds only the port number, so 3 becomes "COM3". The loop below needs an
         ' exact string match.
-        sPort = "COM" & My.MySettings.Default.COMMPORT
+        sPort = "COM" & ECM_ComPort_IO_Lib.My.MySettings.Default.COMMPORT
 
         For Each c As String In ComPorts(True)
             If c.ToString = sPort Then

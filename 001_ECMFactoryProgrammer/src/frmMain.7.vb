@@ -397,7 +397,7 @@ Partial Public Class frmMain
 
                     pbCableWearIndicator.Maximum = Settings.CABLE_THRESHOLD
 
-                    App.ComPort.PortNo = My.MySettings.Default.COMMPORT
+                    App.ComPort.PortNo = ECM_ComPort_IO_Lib.My.MySettings.Default.COMMPORT
 
                     CorrectTIBVersion = CheckForCorrectTIBVersion()
 

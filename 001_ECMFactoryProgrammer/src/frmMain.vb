@@ -189,7 +189,7 @@ Partial Public Class frmMain
             InitializeApplication()
         Catch ' Corrupted version .backup file (from earlier version): delete, and let errors be handled by latest .backup file
             Try
-                Logger.LogEvent(cLogger.EventCategory.ErrorEntry,
+                Logger?.LogEvent(cLogger.EventCategory.ErrorEntry,
                             cLogger.ErrorCategory.FileError, "", "", "",
                             "User configuration file corrupted. Loading from backup.")
                 'Try to recover user portable settings from .backup file (catch may not even trigger)
@@ -210,7 +210,7 @@ Partial Public Class frmMain
                 Application.Exit()
                 End
             Catch ex As Exception
-                Logger.LogEvent(cLogger.EventCategory.SystemEntry, cLogger.ErrorCategory.SystemError, "", "", "", "Unable to copy from backup. " & ex.Message)
+                Logger?.LogEvent(cLogger.EventCategory.SystemEntry, cLogger.ErrorCategory.SystemError, "", "", "", "Unable to copy from backup. " & ex.Message)
                 MessageBox.Show("User configuration file was corrupted and backup could not be loaded.")
                 Application.Exit()
                 End
