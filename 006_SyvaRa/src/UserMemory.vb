@@ -113,6 +113,8 @@ Public MustInherit Class UserMemory
         Braranex_Fan_Coil_3P0 = 150
         Talvato_Denki_Fan_Coil = 151
         Talvato_Denki_Fan_Coil_3P0 = 152
+        ''' <summary>B/T motors: the cable test forces the SAM 3-pin mode for them (007 TestCableConnections).</summary>
+        BT = 153
     End Enum
 
     ''' <summary>

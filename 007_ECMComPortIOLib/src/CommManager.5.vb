@@ -503,7 +503,7 @@ ExitWithError:
         IData(2) = CByte(length And &HFF)
         IData(3) = CByte(length >> 8 And &HFF)
         For i = offset To offset + length - 1
-            IData(i - offset + 4) = EE.ByteValueAt(i)
+            IData(i - offset + 4) = EE.ByteValueAt(CShort(i))
         Next
 
         If Not Connected Then ConnectToPI(True, False)
