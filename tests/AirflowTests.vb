@@ -1,0 +1,66 @@
+Imports System.IO
+Imports SyvaRa.ZALVOLOR.Airflow
+Imports Xunit
+
+Public Class AirflowTests
+
+    ' Ten test points of a blower with A1 = 1 + 130/255, A2 = 100/255, A3 = 3.0E-7, A4 = 115*2/255:
+    ' speed (RPM), torque (fraction of full scale), actual airflow out of a maximum of 1000.
+    Private Shared Function TestPoints() As PointCollection
+        Dim speeds() As Double = {600, 750, 900, 1050, 700, 850, 1000, 650, 800, 950}
+        Dim airflows() As Double = {900, 850, 800, 750, 600, 550, 500, 350, 300, 250}
+        Dim pts As New PointCollection()
+        For i As Integer = 0 To speeds.Length - 1
+            Dim torque As Double = (100 / 255 * 22 * speeds(i) + 0.0000003 * (22 * speeds(i)) ^ (230 / 255) * (65.535 * airflows(i)) ^ (1 + 130 / 255)) / 65535
+            Dim p As New Point()
+            p.NewTorque(torque, speeds(i), airflows(i), System.Drawing.Color.Empty)
+            pts.Add(p)
+        Next
+        Return pts
+    End Function
+
+    <Fact>
+    Public Sub OptimizationFitsConstantsToThePoints()
+        Dim pts As PointCollection = TestPoints()
+        Dim start As New AirflowConstants(1.5, 0.5, 0.000001, 1.0)
+        For Each method As Optimization.SolutionMethodOptions In {Optimization.SolutionMethodOptions.LinearRegression2, Optimization.SolutionMethodOptions.Kfix}
+            Dim opt As New Optimization()
+            opt.SolutionMethod = method
+            Dim out As OptimizationOutput = opt.Calculate(New OptimizationInput(pts, start, 1000, OptimizationInput.PointsTypeOptions.Torque), Optimization.CalculationModeOptions.Regression)
+
+            Assert.True(opt.IsComplete, method.ToString() & ": " & opt.ErrorMessage)
+            Assert.InRange(out.PercentErrorAmount, 0.0, 1.0)
+            Assert.InRange(out.Constants.A2, 100 / 255 - 0.02, 100 / 255 + 0.02)
+            Assert.InRange(out.Points(4).Torque / pts(4).Torque, 0.98, 1.02)
+            Assert.Same(out.Points(4), pts(4).CalculatedPoint)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SessionFileSavesAndLoads()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "afsession_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            Dim s As New Session()
+            s.Info.Name = "Blower 1"
+            s.Info.Horsepower = SessionInfo.HorsepowerOptions.OneHalf
+            Dim st As New SessionStep(SessionStep.OperatingModeOptions.Torque, 1000)
+            st.OriginalPoints = TestPoints()
+            st.OriginalConstants = New AirflowConstants(1.5, 0.5, 0.000001, 1.0)
+            s.SessionSteps.Add(st)
+            Dim fm As New SessionFileManager()
+            fm.Save(s, dir)
+
+            Dim infos As ArrayList = fm.GetSessionInfos(dir)
+            Assert.Single(infos)
+            Dim loaded As Session = fm.Load(CType(infos(0), SessionInfo), dir)
+            Assert.Equal(SessionInfo.HorsepowerOptions.OneHalf, loaded.Info.Horsepower)
+            Assert.Equal(10, loaded.SessionSteps(0).OriginalPoints.Count)
+            Assert.Equal(st.OriginalPoints(3).Torque, loaded.SessionSteps(0).OriginalPoints(3).Torque)
+            Assert.Equal(0.000001, loaded.SessionSteps(0).OriginalConstants.A3)
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+End Class
