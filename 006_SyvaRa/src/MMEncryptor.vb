@@ -19,8 +19,7 @@ Module MMEncryptor
 
         Dim args As String() = MMEncryptor.GetCommandLineArgs()
 
-        ' Arguments come from splitting on double quotes, so an unquoted path yields only one
-        ' piece and ends here.
+        ' Fewer than two arguments (option and path) ends here.
         If (args.GetLength(0) < 2) Then
             Console.WriteLine("Missing name of input file as argument")
             ' Waits for Enter so the message stays visible before the console closes.
@@ -33,7 +32,7 @@ Module MMEncryptor
         Dim optionStr As String
 
         Try
-            ' Lowercased and trimmed, so "-E " from the quote split matches "-e".
+            ' Lowercased and trimmed, so "-E " matches "-e".
             optionStr = args(0).ToLower().Trim()
 
             If (optionStr.StartsWith("-")) Then
@@ -101,11 +100,11 @@ Module MMEncryptor
         End If
     End Sub
     ''' <summary>
-    ''' Splits the raw command line on double quotes so a quoted path may contain spaces, e.g. -e
-    ''' "C:\My Files\a.txt" gives {"-e ", "C:\My Files\a.txt", ""}.
+    ''' The arguments after the program name, a quoted path kept whole, e.g. -e
+    ''' "C:\My Files\a.txt" gives {"-e", "C:\My Files\a.txt"}.
     ''' </summary>
     Function GetCommandLineArgs() As String()
-        Return Command().Split("""".ToCharArray())
+        Return Environment.GetCommandLineArgs().Skip(1).ToArray()
     End Function
 
 End Module

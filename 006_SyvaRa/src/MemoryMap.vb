@@ -19,12 +19,12 @@ Public Class MemoryMap
     Private lstBaseDirectories As New System.Collections.Generic.List(Of String) From
     {
         AppDomain.CurrentDomain.BaseDirectory,
-        AppDomain.CurrentDomain.BaseDirectory & "bin\"
+        IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "bin")
     }
 
     ''' <summary>
-    ''' Path is joined to the file name by plain concatenation, so it must end with a backslash. For
-    ''' example, "C:\maps\" with ENDURA_PRO reads "C:\maps\vEEenduraProDef.bin1".
+    ''' Path is the folder of the map files. For example, "C:\maps" with ENDURA_PRO reads
+    ''' "C:\maps\vEEenduraProDef.bin1".
     ''' </summary>
     Public Sub New(Optional ByVal MotorProductType As UserMemory.ProductTypes = UserMemory.ProductTypes.ENDURA_PRO, Optional ByVal Path As String = "")
         Dim encoder As New ASCIIEncoding
@@ -35,33 +35,33 @@ Public Class MemoryMap
 
         If Path = "" Then
             Try
-                BinaryDirectory = IO.Path.GetDirectoryName(Application.ExecutablePath) & "\"
+                BinaryDirectory = IO.Path.GetDirectoryName(Application.ExecutablePath)
             Catch ex As System.Exception
-                BinaryDirectory = "C:\"
+                BinaryDirectory = AppDomain.CurrentDomain.BaseDirectory
             End Try
         Else
             BinaryDirectory = Path
         End If
 
-        If Not IO.File.Exists(BinaryDirectory & DestFile & ".bin1") Then
+        If Not IO.File.Exists(IO.Path.Combine(BinaryDirectory, DestFile & ".bin1")) Then
             Dim bFound As Boolean = False
             ' The requested directory is tried first, then the application base folder and its bin
             ' subfolder. The first folder holding the file wins.
             lstBaseDirectories.Insert(0, BinaryDirectory)
             For Each directory As String In lstBaseDirectories
-                If IO.File.Exists(directory & DestFile & ".bin1") Then
+                If IO.File.Exists(IO.Path.Combine(directory, DestFile & ".bin1")) Then
                     BinaryDirectory = directory
                     bFound = True
                     Exit For
                 End If
             Next
             If bFound = False Then
-                Throw New UserMemoryException("Primary Memory Map Bin 1 file not found." & vbLf & BinaryDirectory & DestFile & ".bin1")
+                Throw New UserMemoryException("Primary Memory Map Bin 1 file not found." & vbLf & IO.Path.Combine(BinaryDirectory, DestFile & ".bin1"))
             End If
         End If
 
         Try
-            Dim fsrRead As New FileStream(BinaryDirectory & DestFile & ".bin1", FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim fsrRead As New FileStream(IO.Path.Combine(BinaryDirectory, DestFile & ".bin1"), FileMode.Open, FileAccess.Read, FileShare.Read)
             ' The file starts with the IV, which is one block long (16 bytes for the default
             ' 128-bit block), and the rest is ciphertext. A 1040-byte file gives a 16-byte IV and
             ' 1024 bytes of ciphertext.

@@ -34,7 +34,7 @@ Public Class SecondaryMemoryMap
 
     ' Setup array(s) that will hold the base directory(ies) to search
     Private lstBaseDirectories As New List(Of String) From _
-        {AppDomain.CurrentDomain.BaseDirectory, AppDomain.CurrentDomain.BaseDirectory + "bin\", _
+        {AppDomain.CurrentDomain.BaseDirectory, System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "bin"), _
          "C:\hgroot\ECM Toolbox\ECM_Toolbox\", "R:\hgroot\ECM Toolbox\ECM_Toolbox\", _
          "C:\hgroot\ECM Reference\MemoryMapBinaries\"}
 
@@ -57,9 +57,9 @@ Public Class SecondaryMemoryMap
             Try
                 ' strBinName has no extension; ".bin1" is appended wherever the file is checked or
                 ' opened.
-                encryptedFile = System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath) & "\" & strBinName
+                encryptedFile = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), strBinName)
             Catch ex As Exception
-                encryptedFile = "C:\"
+                encryptedFile = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, strBinName)
             End Try
         Else
             ' An explicit Path is taken as the full file path without ".bin1", not as a folder.
@@ -70,14 +70,13 @@ Public Class SecondaryMemoryMap
         If (Not (System.IO.File.Exists(encryptedFile & ".bin1"))) Then
 
             ' Search order is the path built above first, then the base directory, its bin folder
-            ' and the fixed folders; the first folder holding the .bin1 file wins. strBinName is
-            ' appended with no separator, so folder entries need a trailing backslash.
+            ' and the fixed folders; the first folder holding the .bin1 file wins.
             folderExists = False
             'make default file location the first directory in the list to search
             lstBaseDirectories.Insert(0, encryptedFile)
 
             For Each BaseDirectory As String In lstBaseDirectories
-                encryptedFile = BaseDirectory & strBinName
+                encryptedFile = System.IO.Path.Combine(BaseDirectory, strBinName)
                 If System.IO.File.Exists(encryptedFile & ".bin1") Then
                     folderExists = True
                     Exit For

@@ -566,84 +566,120 @@ Public MustInherit Class UserMemory
         Return CInt(Math.Min(255, Math.Max(0, Math.Round(Torque * 255.0 / full))))
     End Function
 
+    ''' <summary>
+    ''' Input mode flags of _nvFlg1: bit 0 PWM (variable speed), bit 1 discrete taps, bit 2
+    ''' serial; setting one clears the others. Bits 0 and 1 together are autoswitch.
+    ''' </summary>
     Protected Overridable Property Discrete_Mode() As Boolean
         Get
-            Return (ByteValueAt("_nvFlg1") And &H3) = 0
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H2
         End Get
         Set(ByVal value As Boolean)
-            If value Then ByteValueAt("_nvFlg1") = CByte(ByteValueAt("_nvFlg1") And &HFC)
+            SetInputMode(&H2, value)
         End Set
     End Property
 
     Protected Overridable Property PWM_Mode() As Boolean
         Get
-            Return (ByteValueAt("_nvFlg1") And &H3) = 1
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H1
         End Get
         Set(ByVal value As Boolean)
-            If value Then ByteValueAt("_nvFlg1") = CByte((ByteValueAt("_nvFlg1") And &HFC) Or 1)
+            SetInputMode(&H1, value)
         End Set
     End Property
 
     Protected Overridable Property Serial_Input_Mode() As Boolean
         Get
-            Return (ByteValueAt("_nvFlg1") And &H3) = 2
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H4
         End Get
         Set(ByVal value As Boolean)
-            If value Then ByteValueAt("_nvFlg1") = CByte((ByteValueAt("_nvFlg1") And &HFC) Or 2)
+            SetInputMode(&H4, value)
         End Set
     End Property
 
     Protected Overridable Property Autoswitch_Mode() As Boolean
         Get
-            Return (ByteValueAt("_nvFlg1") And &H3) = 3
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H3
         End Get
         Set(ByVal value As Boolean)
-            If value Then ByteValueAt("_nvFlg1") = CByte(ByteValueAt("_nvFlg1") Or 3)
+            SetInputMode(&H3, value)
         End Set
     End Property
 
+    Private Sub SetInputMode(ByVal bits As Byte, ByVal value As Boolean)
+        If value Then
+            ByteValueAt("_nvFlg1") = CByte((ByteValueAt("_nvFlg1") And &HF8) Or bits)
+        Else
+            ByteValueAt("_nvFlg1") = CByte(ByteValueAt("_nvFlg1") And Not bits And &HFF)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' No run: none of the input mode bits 0-2 of _nvFlg1 set.
+    ''' </summary>
     Protected Overridable Property NoRun_Mode() As Boolean
         Get
-            Return False
+            Return (ByteValueAt("_nvFlg1") And &H7) = 0
         End Get
         Set(ByVal value As Boolean)
-            If value Then Throw New NotSupportedException("No-run mode is not supported by " & MotorProductType.ToString())
+            If value Then ByteValueAt("_nvFlg1") = CByte(ByteValueAt("_nvFlg1") And &HF8)
         End Set
     End Property
 
+    ''' <summary>
+    ''' Analog PWM input: PWM bit of _nvFlg1 with _nvFlg5 bit 0 (active high) and bit 3 clear.
+    ''' </summary>
     Protected Overridable Property PWM_0_10V_Mode() As Boolean
         Get
-            Return False
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H1 AndAlso (ByteValueAt("_nvFlg5") And &H9) = &H1
         End Get
         Set(ByVal value As Boolean)
-            If value Then Throw New NotSupportedException("0-10V PWM mode is not supported by " & MotorProductType.ToString())
+            If value Then
+                SetInputMode(&H1, True)
+                ByteValueAt("_nvFlg5") = CByte((ByteValueAt("_nvFlg5") And &HF2) Or &H1)
+            End If
         End Set
     End Property
 
-    Protected Overridable Property PWM_5P0_Mode() As Boolean
-        Get
-            Return PWM_Mode
-        End Get
-        Set(ByVal value As Boolean)
-            PWM_Mode = value
-        End Set
-    End Property
-
+    ''' <summary>
+    ''' 4-20mA input: PWM bit of _nvFlg1 with _nvFlg5 bit 3 (PWM/4-20mA select) set.
+    ''' </summary>
     Protected Overridable Property PWM_4_20mA_Mode() As Boolean
         Get
-            Return False
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H1 AndAlso (ByteValueAt("_nvFlg5") And &H8) = &H8
         End Get
         Set(ByVal value As Boolean)
-            If value Then Throw New NotSupportedException("4-20mA PWM mode is not supported by " & MotorProductType.ToString())
+            If value Then
+                SetInputMode(&H1, True)
+                ByteValueAt("_nvFlg5") = CByte((ByteValueAt("_nvFlg5") And &HF3) Or &H9)
+            End If
         End Set
     End Property
 
-    Protected Overridable Property Autoswitch_PWM_DSI_Mode() As Boolean
+    ''' <summary>
+    ''' 5.0 PWM: PWM bit of _nvFlg1 with the mode select bits 3-2 of _nvFlg3_23 at 01.
+    ''' </summary>
+    Protected Overridable Property PWM_5P0_Mode() As Boolean
         Get
-            Return Autoswitch_Mode
+            Return (ByteValueAt("_nvFlg1") And &H3) = &H1 AndAlso (ByteValueAt("_nvFlg3_23") And &HC) = &H4
         End Get
         Set(ByVal value As Boolean)
-            Autoswitch_Mode = value
+            If value Then
+                SetInputMode(&H1, True)
+                ByteValueAt("_nvFlg3_23") = CByte((ByteValueAt("_nvFlg3_23") And &HF3) Or &H4)
+            End If
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Autoswitch between PWM and serial: bits 0 and 1 of _nvFlg1 both set.
+    ''' </summary>
+    Protected Overridable Property Autoswitch_PWM_DSI_Mode() As Boolean
+        Get
+            Return (ByteValueAt("_nvFlg1") And &H7) = &H3
+        End Get
+        Set(ByVal value As Boolean)
+            SetInputMode(&H3, value)
         End Set
     End Property
 
@@ -710,7 +746,6 @@ Public MustInherit Class UserMemory
         Dim sb As New StringBuilder
         sb.AppendLine("Motor Type: " & MotorProductType.ToString())
         sb.AppendLine("Horsepower: " & RptHorsepower)
-        sb.AppendLine("Op. Mode  : " & OpMode.ToString())
         For t As Integer = 1 To Taps
             sb.AppendLine("Tap " & t.ToString() & "     : " & Demand(CType(t, Tap)).ToString())
         Next
