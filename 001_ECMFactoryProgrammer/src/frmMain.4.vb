@@ -46,7 +46,7 @@ Partial Public Class frmMain
             For Each ThisApp In EnumAppCollection
                 For Each ThisModel As SyvaRa.ECM_Model_Info In ThisApp.ModelInfos
                     ' Only add production models to the list
-                    If ThisModel.PubStatus = SyvaRa.ECM_Model.PubState.Ship Then
+                    If ThisModel.PubStatus = SyvaRa.ECM_Model.PubState.Published Then
                         ' The "~"-joined name is what appears in cboProgram and what the duplicate
                         ' check compares.
                         programList.Add(ThisApp.AppName & "~" & ThisModel.MdlName)

@@ -57,28 +57,28 @@ Partial Public Class frmMain
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryMapType(intVerifyCall, bytMemMapVersion) Then
+			If Not C1.RequestMemoryMapType(intVerifyCall, bytMemMapVersion, False) Then
 				C1.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Motor_Specific, blnOK_Motor_Specific, bytChecksumMSB_Motor_Specific, bytChecksumLSB_Motor_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.motor_settings, blnOK_Motor_Specific, bytChecksumMSB_Motor_Specific, bytChecksumLSB_Motor_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
 				C1.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(resManager.GetString("strErrorVerifyingMotorChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Application_Specific, blnOK_Application_Specific, bytChecksumMSB_Application_Specific, bytChecksumLSB_Application_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.application_settings, blnOK_Application_Specific, bytChecksumMSB_Application_Specific, bytChecksumLSB_Application_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
 				C1.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(resManager.GetString("strErrorVerifyingApplicationChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Production_Control, blnOK_Production, bytChecksumMSB_Production, bytChecksumLSB_Production, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.production_settings, blnOK_Production, bytChecksumMSB_Production, bytChecksumLSB_Production, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
 				C1.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(resManager.GetString("strErrorVerifyingProductionChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -88,7 +88,7 @@ Partial Public Class frmMain
 			' Only memory map types 4 and 5 have an extended section. For any other type,
 			' blnOK_Extended stays True and does not affect the result.
 			If ((intVerifyCall = 4) Or (intVerifyCall = 5)) Then
-				If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Extended_Values, blnOK_Extended, bytChecksumMSB_Extended, bytChecksumLSB_Extended, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+				If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.extended_settings, blnOK_Extended, bytChecksumMSB_Extended, bytChecksumLSB_Extended, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
 					' A failed extended-section request is still accepted when the stored MSB it
 					' reports equals 45, and the section then counts as valid. Any other failure
 					' here aborts the audit.
@@ -111,7 +111,7 @@ Partial Public Class frmMain
 				Return resManager.GetString("strApplicationDataStoredInMotorMayBeCorrupted")
 			End If
 
-			If Not C1.DetermineMPT(CurrentMotorType, IDAC, IPC) Then
+			If Not C1.DetermineMPT(CurrentMotorType, IDAC, IPC, False) Then
 				C1.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(resManager.GetString("strUnableToDetermineMotorType") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -247,7 +247,7 @@ Partial Public Class frmMain
 		If App.ComPort.EnterDataFlashMode() Then
 			' The EE block is erased before the write, and the write is attempted only if the
 			' erase succeeds.
-			If App.ComPort.EraseDataFlashMemory(ECM_ComPort_IO_Lib.CommManager.DataMemoryBlock.EE_Contents) Then
+			If App.ComPort.EraseDataFlashMemory(ECM_ComPort_IO_Lib.CommManager.DataMemoryBlock.EEDataBlock, False, False) Then
 				If App.ComPort.WriteUserMemory(NewUserMemoryMotor) Then
 					WriteSuccess = True
 				Else
@@ -258,7 +258,7 @@ Partial Public Class frmMain
 			End If
 			' Data flash mode is left whenever it was entered, even if the erase or the write
 			' failed.
-			App.ComPort.ExitDataFlashMode()
+			App.ComPort.ExitDataFlashMode(False)
 		Else
 			WriteErrMessage = App.ComPort.ErrorMessage
 		End If
@@ -317,9 +317,8 @@ Partial Public Class frmMain
 					Exit Sub
 				End If
 
-				' The level is scaled to a 0 to 65536 range. For example, 3% gives 0.03 * 65536,
-				' about 1966, and 100% gives 65536.
-				If Not .Go((kickPct / 100) * 65536) Then
+				' The level goes as a percentage; Go scales it to the 16-bit torque value.
+				If Not .Go(kickPct, False) Then
 					Call Globals.Logger.LogEvent(cLogger.EventCategory.ErrorEntry, cLogger.ErrorCategory.MotorError, , "", "", resManager.GetString("strErrorInitiatingProgrammingSuccessfulMotorPulseIndicator"))
 					Exit Sub
 				End If
@@ -330,7 +329,7 @@ Partial Public Class frmMain
 				'It is possible that the connection was lost, or that we accidentally pulled the power
 				'In that case, an error message may have already been set, and we certainly wshould NOT
 				'be putting up another one.  So, not zeroing the error message field at this point
-				If Not .StopMotor() Then
+				If Not .StopMotor(False) Then
 					Call Globals.Logger.LogEvent(cLogger.EventCategory.ErrorEntry, cLogger.ErrorCategory.MotorError, , "", "", resManager.GetString("strErrorInitiatingProgrammingSuccessfulMotorPulseIndicator"))
 				End If
 			End With
@@ -412,14 +411,14 @@ Partial Public Class frmMain
         ' IF validateMotorChecksums is NOT TRUE it is assumed we are calling function only to check data in the file 
         If validateMotorChecksums Then
             ' Need to ask the motor to return if the motor checksums are valid, we don't want to assume this based on passed value!
-            If Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Motor_Specific, blnOK_Motor_Specific, bytChecksumMSB_Motor_Specific, bytChecksumLSB_Motor_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+            If Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.motor_settings, blnOK_Motor_Specific, bytChecksumMSB_Motor_Specific, bytChecksumLSB_Motor_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
                 motorErrorInfo = "Unable to verify checksums of motor specific settings section of connected motor." & vbCrLf & Globals.App.ComPort.ErrorMessage
-            ElseIf Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Application_Specific, blnOK_Application_Specific, bytChecksumMSB_Application_Specific, bytChecksumLSB_Application_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+            ElseIf Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.application_settings, blnOK_Application_Specific, bytChecksumMSB_Application_Specific, bytChecksumLSB_Application_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
                 motorErrorInfo = "Unable to verify checksums of application specific settings section of connected motor." & vbCrLf & Globals.App.ComPort.ErrorMessage
-            ElseIf Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Production_Control, blnOK_Production, bytChecksumMSB_Production, bytChecksumLSB_Production, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+            ElseIf Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.production_settings, blnOK_Production, bytChecksumMSB_Production, bytChecksumLSB_Production, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
                 motorErrorInfo = "Unable to verify checksums of production control values section of connected motor." & vbCrLf & Globals.App.ComPort.ErrorMessage
             ElseIf UserMemoryMotor.MemoryMapType = 4 Or UserMemoryMotor.MemoryMapType = 5 Then
-                If Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.Extended_Values, blnOK_Extended, bytChecksumMSB_Extended, bytChecksumLSB_Extended, bytChecksumMSB_calc, bytChecksumLSB_calc) Then
+                If Not Globals.App.ComPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.extended_settings, blnOK_Extended, bytChecksumMSB_Extended, bytChecksumLSB_Extended, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
                     If bytChecksumMSB_Extended = 45 Then
                         blnOK_Extended = True
                     Else

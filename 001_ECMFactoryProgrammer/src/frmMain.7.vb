@@ -38,35 +38,35 @@ Partial Public Class frmMain
             TypeOf (UserMemoryMotor.SecondaryUserMemory) Is SecondaryUserMemoryEndura Then
             With UserMemoryMotor.SecondaryUserMemory
 
-                .ByteValueAt(173) = UserMemoryMotor.ByteValueAt("_nvPassmarks")
-                .ByteValueAt(174) = UserMemoryMotor.ByteValueAt("_nvMfrDate0")
-                .ByteValueAt(175) = UserMemoryMotor.ByteValueAt("_nvMfrDate1")
-                .ByteValueAt(176) = UserMemoryMotor.ByteValueAt("_nvMfrDate2")
-                .ByteValueAt(177) = UserMemoryMotor.ByteValueAt("_nvMfrDate3")
-                .ByteValueAt(178) = UserMemoryMotor.ByteValueAt("_nvMfrDate4")
-                .ByteValueAt(179) = UserMemoryMotor.ByteValueAt("_nvMfrDate5")
-                .ByteValueAt(180) = UserMemoryMotor.ByteValueAt("_nvProgBy")
-                .ByteValueAt(181) = UserMemoryMotor.ByteValueAt("_nvCeiling")
-                .ByteValueAt(182) = UserMemoryMotor.ByteValueAt("_nvToolRevLim")
-                .ByteValueAt(183) = UserMemoryMotor.ByteValueAt("_nvVb2_ratio")
-                .ByteValueAt(184) = UserMemoryMotor.ByteValueAt("_ICT_CalRev")
-                .ByteValueAt(185) = UserMemoryMotor.ByteValueAt("_ICT_Fixt")
-                .ByteValueAt(186) = UserMemoryMotor.ByteValueAt("_nvFWRevShort")
-                .ByteValueAt(187) = UserMemoryMotor.ByteValueAt("_nvSpare219")
-                .ByteValueAt(188) = UserMemoryMotor.ByteValueAt("_nvSpdScale")
-                .ByteValueAt(189) = UserMemoryMotor.ByteValueAt("_nvMPT")
-                .WordValueAt(190) = UserMemoryMotor.WordValueAt("_nvChecksum2")
-                .ByteValueAt(192) = UserMemoryMotor.ByteValueAt("_nvPassmarksNew")
+                .ByteValueAt(173S) = UserMemoryMotor.ByteValueAt("_nvPassmarks")
+                .ByteValueAt(174S) = UserMemoryMotor.ByteValueAt("_nvMfrDate0")
+                .ByteValueAt(175S) = UserMemoryMotor.ByteValueAt("_nvMfrDate1")
+                .ByteValueAt(176S) = UserMemoryMotor.ByteValueAt("_nvMfrDate2")
+                .ByteValueAt(177S) = UserMemoryMotor.ByteValueAt("_nvMfrDate3")
+                .ByteValueAt(178S) = UserMemoryMotor.ByteValueAt("_nvMfrDate4")
+                .ByteValueAt(179S) = UserMemoryMotor.ByteValueAt("_nvMfrDate5")
+                .ByteValueAt(180S) = UserMemoryMotor.ByteValueAt("_nvProgBy")
+                .ByteValueAt(181S) = UserMemoryMotor.ByteValueAt("_nvCeiling")
+                .ByteValueAt(182S) = UserMemoryMotor.ByteValueAt("_nvToolRevLim")
+                .ByteValueAt(183S) = UserMemoryMotor.ByteValueAt("_nvVb2_ratio")
+                .ByteValueAt(184S) = UserMemoryMotor.ByteValueAt("_ICT_CalRev")
+                .ByteValueAt(185S) = UserMemoryMotor.ByteValueAt("_ICT_Fixt")
+                .ByteValueAt(186S) = UserMemoryMotor.ByteValueAt("_nvFWRevShort")
+                .ByteValueAt(187S) = UserMemoryMotor.ByteValueAt("_nvSpare219")
+                .ByteValueAt(188S) = UserMemoryMotor.ByteValueAt("_nvSpdScale")
+                .ByteValueAt(189S) = UserMemoryMotor.ByteValueAt("_nvMPT")
+                .WordValueAt(190S) = UserMemoryMotor.WordValueAt("_nvChecksum2")
+                .ByteValueAt(192S) = UserMemoryMotor.ByteValueAt("_nvPassmarksNew")
                 ' This layout has no source value for 193-196, so they are filled with &HFF.
-                .ByteValueAt(193) = &HFF
-                .ByteValueAt(194) = &HFF
-                .ByteValueAt(195) = &HFF
-                .ByteValueAt(196) = &HFF
-                .ByteValueAt(197) = UserMemoryMotor.ByteValueAt("_nvMflg0")
-                .ByteValueAt(198) = UserMemoryMotor.ByteValueAt("TB_ver_major")
-                .ByteValueAt(199) = UserMemoryMotor.ByteValueAt("TB_ver_minor")
-                .WordValueAt(200) = UserMemoryMotor.WordValueAt("TB_ver_build")
-                .WordValueAt(202) = UserMemoryMotor.WordValueAt("TB_ver_rev")
+                .ByteValueAt(193S) = &HFF
+                .ByteValueAt(194S) = &HFF
+                .ByteValueAt(195S) = &HFF
+                .ByteValueAt(196S) = &HFF
+                .ByteValueAt(197S) = UserMemoryMotor.ByteValueAt("_nvMflg0")
+                .ByteValueAt(198S) = UserMemoryMotor.ByteValueAt("TB_ver_major")
+                .ByteValueAt(199S) = UserMemoryMotor.ByteValueAt("TB_ver_minor")
+                .WordValueAt(200S) = UserMemoryMotor.WordValueAt("TB_ver_build")
+                .WordValueAt(202S) = UserMemoryMotor.WordValueAt("TB_ver_rev")
 
             End With
         ElseIf TypeOf (UserMemoryMotor.SecondaryUserMemory) Is SecondaryUserMemory5P0 OrElse _
@@ -75,34 +75,34 @@ Partial Public Class frmMain
 
                 ' In this layout the first slot holds _nvPassmarksNew and _nvCeiling moves to 188,
                 ' so the same offset means different fields in the two layouts.
-                .ByteValueAt(173) = UserMemoryMotor.ByteValueAt("_nvPassmarksNew")
-                .ByteValueAt(174) = UserMemoryMotor.ByteValueAt("_nvMfrDate0")
-                .ByteValueAt(175) = UserMemoryMotor.ByteValueAt("_nvMfrDate1")
-                .ByteValueAt(176) = UserMemoryMotor.ByteValueAt("_nvMfrDate2")
-                .ByteValueAt(177) = UserMemoryMotor.ByteValueAt("_nvMfrDate3")
-                .ByteValueAt(178) = UserMemoryMotor.ByteValueAt("_nvMfrDate4")
-                .ByteValueAt(179) = UserMemoryMotor.ByteValueAt("_nvMfrDate5")
-                .ByteValueAt(180) = UserMemoryMotor.ByteValueAt("_nvProgBy")
-                .ByteValueAt(181) = UserMemoryMotor.ByteValueAt("_nvToolRevLim")
-                .ByteValueAt(182) = UserMemoryMotor.ByteValueAt("_nvVb2_ratio")
-                .ByteValueAt(183) = UserMemoryMotor.ByteValueAt("_ICT_CalRev")
-                .ByteValueAt(184) = UserMemoryMotor.ByteValueAt("_ICT_Fixt")
-                .ByteValueAt(185) = UserMemoryMotor.ByteValueAt("_nvFWRevShort")
-                .ByteValueAt(186) = UserMemoryMotor.ByteValueAt("_nvMechType")
-                .ByteValueAt(187) = UserMemoryMotor.ByteValueAt("_nvFcompRec")
-                .ByteValueAt(188) = UserMemoryMotor.ByteValueAt("_nvCeiling")
-                .ByteValueAt(189) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp0")
-                .ByteValueAt(190) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp1")
-                .ByteValueAt(191) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp2")
-                .ByteValueAt(192) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp3")
-                .ByteValueAt(193) = UserMemoryMotor.ByteValueAt("_nvMPT")
-                .WordValueAt(194) = UserMemoryMotor.WordValueAt("_nvChecksum2")
-                .ByteValueAt(196) = &HFF
-                .ByteValueAt(197) = UserMemoryMotor.ByteValueAt("_nvMflg0")
-                .ByteValueAt(198) = UserMemoryMotor.ByteValueAt("TB_ver_major")
-                .ByteValueAt(199) = UserMemoryMotor.ByteValueAt("TB_ver_minor")
-                .WordValueAt(200) = UserMemoryMotor.WordValueAt("TB_ver_build")
-                .WordValueAt(202) = UserMemoryMotor.WordValueAt("TB_ver_rev")
+                .ByteValueAt(173S) = UserMemoryMotor.ByteValueAt("_nvPassmarksNew")
+                .ByteValueAt(174S) = UserMemoryMotor.ByteValueAt("_nvMfrDate0")
+                .ByteValueAt(175S) = UserMemoryMotor.ByteValueAt("_nvMfrDate1")
+                .ByteValueAt(176S) = UserMemoryMotor.ByteValueAt("_nvMfrDate2")
+                .ByteValueAt(177S) = UserMemoryMotor.ByteValueAt("_nvMfrDate3")
+                .ByteValueAt(178S) = UserMemoryMotor.ByteValueAt("_nvMfrDate4")
+                .ByteValueAt(179S) = UserMemoryMotor.ByteValueAt("_nvMfrDate5")
+                .ByteValueAt(180S) = UserMemoryMotor.ByteValueAt("_nvProgBy")
+                .ByteValueAt(181S) = UserMemoryMotor.ByteValueAt("_nvToolRevLim")
+                .ByteValueAt(182S) = UserMemoryMotor.ByteValueAt("_nvVb2_ratio")
+                .ByteValueAt(183S) = UserMemoryMotor.ByteValueAt("_ICT_CalRev")
+                .ByteValueAt(184S) = UserMemoryMotor.ByteValueAt("_ICT_Fixt")
+                .ByteValueAt(185S) = UserMemoryMotor.ByteValueAt("_nvFWRevShort")
+                .ByteValueAt(186S) = UserMemoryMotor.ByteValueAt("_nvMechType")
+                .ByteValueAt(187S) = UserMemoryMotor.ByteValueAt("_nvFcompRec")
+                .ByteValueAt(188S) = UserMemoryMotor.ByteValueAt("_nvCeiling")
+                .ByteValueAt(189S) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp0")
+                .ByteValueAt(190S) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp1")
+                .ByteValueAt(191S) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp2")
+                .ByteValueAt(192S) = UserMemoryMotor.ByteValueAt("_nvFreq_cmp3")
+                .ByteValueAt(193S) = UserMemoryMotor.ByteValueAt("_nvMPT")
+                .WordValueAt(194S) = UserMemoryMotor.WordValueAt("_nvChecksum2")
+                .ByteValueAt(196S) = &HFF
+                .ByteValueAt(197S) = UserMemoryMotor.ByteValueAt("_nvMflg0")
+                .ByteValueAt(198S) = UserMemoryMotor.ByteValueAt("TB_ver_major")
+                .ByteValueAt(199S) = UserMemoryMotor.ByteValueAt("TB_ver_minor")
+                .WordValueAt(200S) = UserMemoryMotor.WordValueAt("TB_ver_build")
+                .WordValueAt(202S) = UserMemoryMotor.WordValueAt("TB_ver_rev")
 
             End With
         End If
@@ -122,14 +122,14 @@ Partial Public Class frmMain
                         End If
                     End If
 
-                    If .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.Array Then
+                    If .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.FixedValue Then
                         For ByteIndex As Int16 = 0 To 15
                             If .ArchiveInfoFieldValue(Index, ByteIndex) <> "" Then
                                 DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, ByteIndex) = Convert.ToInt16(.ArchiveInfoFieldValue(Index, ByteIndex))
                             End If
                         Next
 
-                    ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.File Then
+                    ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.FileValue Then
                         Dim sFileName As String = String.Empty
                         Dim sFilePath As String
                         Dim sValue As String
@@ -197,7 +197,7 @@ Partial Public Class frmMain
                                 Return False
                             End If
                         End If
-                    ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.Date Then
+                    ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.DateValue Then
 
                         ' Sixteen ASCII bytes in the form MM-DD-YYYY HH:MM, since
                         ' 2+1+2+1+4+1+2+1+2 = 16, which fills the field's whole page. Month, day,
@@ -227,7 +227,7 @@ Partial Public Class frmMain
 
                         DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 14) = Asc(Format(Now.Minute, "00").Substring(0, 1))
                         DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 15) = Asc(Format(Now.Minute, "00").Substring(1, 1))
-                    ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.SerialNumber Then
+                    ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.MotorSerialNumberValue Then
                         ' One ASCII byte per character of the base-36 serial number. Bytes past
                         ' its length keep their previous values.
                         For ByteIndex As Int16 = 0 To UserMemoryMotor.SerialNumberAsBase36.Length - 1
@@ -319,7 +319,7 @@ Partial Public Class frmMain
                 ' again. Success leaves flash mode and sets InFlashMode, which here means the
                 ' write succeeded.
                 If CM.EnterDataFlashMode Then
-                    If Not CM.EraseDataFlashMemory(ECM_ComPort_IO_Lib.CommManager.DataMemoryBlock.UserMemory, False, False) Then
+                    If Not CM.EraseDataFlashMemory(ECM_ComPort_IO_Lib.CommManager.DataMemoryBlock.EEDataBlock, False, False) Then
                         Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.MotorError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, resManager.GetString("strFailedAttemptAtErasingDataFromMotor"))
                         ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 70, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
                     ElseIf Not CM.WriteUserMemory(UserMemoryMotor) Then
