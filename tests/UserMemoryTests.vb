@@ -1,0 +1,134 @@
+Imports System.IO
+Imports SyvaRa
+Imports Xunit
+
+''' <summary>
+''' The memory images of SyvaRa (UserMemory family): default images from the shipped memory maps,
+''' settings written through the properties, section checksums, Motorola S-record files and the
+''' map encryptor, on images and files of the tests' own.
+''' </summary>
+Public Class UserMemoryTests
+
+    Private Shared Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "usermemorytests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    <Fact>
+    Public Sub DefaultImageReadsBackByNameAndByAddress()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)
+
+        Assert.IsType(Of UserMemory5P0)(ee)
+        Dim offset As Integer = ee.EEMap.OffsetOfParameter("_nvMPT")
+        Assert.True(offset >= 0)
+        Assert.Equal(ee.ByteValueAt("_nvMPT"), ee.ByteValueAt(offset))
+        Assert.Equal(CByte(UserMemory.ProductTypes.ECM_5_0), ee.ByteValueAt("_nvMPT"))
+        Assert.Equal(UserMemory.HP.ThreeQuarter, ee.Horsepower)
+        Assert.Equal(UserMemory.OperatingMode.TSTAT, ee.OpMode)
+        Assert.Throws(Of ECM_Toolbox_Exception_Lib.UserMemoryException)(Function() ee.ByteValueAt("_nvNoSuchParameter"))
+    End Sub
+
+    <Fact>
+    Public Sub PropertiesWriteTheirBytes()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.X13)
+        Dim guidBefore As Guid = ee.GUID_ee
+
+        ee.Demand(UserMemory.Tap.T1) = 200
+        ee.Rotation(UserMemory.Tap.T1) = UserMemory.Rotation_Direction.CW
+        ee.OpMode = UserMemory.OperatingMode.PWM
+        ee.Constant_CFM_Mode = True
+
+        Assert.Equal(200, ee.ByteValueAt("_nvSpd1"))
+        Assert.Equal(1, ee.ByteValueAt("_nvDelFlg1") And 1)
+        Assert.Equal(UserMemory.OperatingMode.PWM, ee.OpMode)
+        Assert.Equal(8, ee.ByteValueAt("_nvFlg1") And &H18)
+        Assert.Equal(UserMemory.RegulationMode.CFM, ee.RegMode)
+        Assert.NotEqual(guidBefore, ee.GUID_ee)
+
+        ee.Rotation(UserMemory.Tap.T1) = UserMemory.Rotation_Direction.CCW
+        Assert.Equal(0, ee.ByteValueAt("_nvDelFlg1") And 1)
+        Assert.Throws(Of ECM_Toolbox_Exception_Lib.UserMemoryException)(Sub() ee.Demand(UserMemory.Tap.T1) = 256)
+    End Sub
+
+    <Fact>
+    Public Sub RecalculatedChecksumsVerifyAndAChangedByteFails()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_CR142_ICE)
+        Assert.Equal(3, ee.NumberOfChecksums())
+
+        ee.Demand(UserMemory.Tap.T2) = 77
+        ee.RecalculateStoredChecksums()
+        Assert.True(ee.Checksums_OK)
+
+        ' A changed byte would otherwise also stamp a new GUID into the image.
+        ee.GUIDAutoUpdateAllowed = False
+        For section As Integer = 0 To ee.NumberOfChecksums() - 1
+            Dim at As Integer = ee.ChecksumBlockStartAddress(ee.MemoryMapType, section)
+            ee.ByteValueAt(at) = CByte(ee.ByteValueAt(at) Xor &H5A)
+            Assert.False(ee.Checksums_OK)
+            ee.ByteValueAt(at) = CByte(ee.ByteValueAt(at) Xor &H5A)
+            Assert.True(ee.Checksums_OK)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MotorolaFileRoundTripsAndACorruptFileIsRefused()
+        Dim folder As String = NewFolder()
+        Dim file As String = Path.Combine(folder, "AB_000001.mot")
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)
+        ee.Demand(UserMemory.Tap.TA) = 123
+        ee.RecalculateStoredChecksums()
+        ee.SaveToMotorolaHexFile(file)
+
+        Dim back As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)
+        back.LoadFromMotorolaHexFile(file)
+        Assert.Equal(ee.vEE.Take(ee.UserMemoryBytesToReadWrite), back.vEE.Take(ee.UserMemoryBytesToReadWrite))
+        Assert.True(back.Checksums_OK)
+
+        Dim lines() As String = IO.File.ReadAllLines(file)
+        lines(2) = lines(2).Substring(0, 10) & If(lines(2)(10) = "0"c, "1", "0") & lines(2).Substring(11)
+        IO.File.WriteAllLines(file, lines)
+        Dim fresh As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)
+        Dim image() As Byte = CType(fresh.vEE.Clone(), Byte())
+        Assert.Throws(Of ECM_Toolbox_Exception_Lib.UserMemoryException)(Sub() fresh.LoadFromMotorolaHexFile(file))
+        Assert.Equal(image, fresh.vEE)
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedMapSourceLoadsThroughMemoryMap()
+        Dim folder As String = NewFolder()
+        Dim source As String = Path.Combine(folder, "vEEDef.xml")
+        IO.File.WriteAllText(source,
+            "<?xml version=""1.0"" standalone=""yes""?><MemoryMap>" &
+            "<vEEDef ID=""1"" Parameter=""_nvSpd1"" Offset_Dec=""7"" Parameter_Size=""B"" Parameter_Default=""9"" Tester_Final_Write=""replace"" GUI_Customer=""Y"" GUI_Lab=""Y"" />" &
+            "<vEEDef ID=""2"" Parameter=""_nvMaxCFM"" Offset_Dec=""8"" Parameter_Size=""W"" Parameter_Default=""1200"" Tester_Final_Write=""keep"" GUI_Customer=""N"" GUI_Lab=""Y"" />" &
+            "</MemoryMap>")
+
+        Dim tool As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MMEncryptor.exe")
+        Dim start As New ProcessStartInfo()
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+            start.FileName = "mono"
+            start.Arguments = """" & tool & """ -e """ & source & """"
+        Else
+            start.FileName = tool
+            start.Arguments = "-e """ & source & """"
+        End If
+        start.UseShellExecute = False
+        start.RedirectStandardInput = True
+        start.RedirectStandardOutput = True
+        Using p As Process = Process.Start(start)
+            p.StandardInput.Close()
+            p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+        End Using
+
+        Assert.True(IO.File.Exists(Path.Combine(folder, "vEEDef.bin1")))
+        Assert.DoesNotContain("_nvMaxCFM", IO.File.ReadAllText(Path.Combine(folder, "vEEDef.bin1")))
+        Dim map As New MemoryMap(UserMemory.ProductTypes.X13, folder)
+        Assert.Equal(8S, map.OffsetOfParameter("_nvMaxCFM"))
+        Assert.Equal("W", map.SizeOfParameter("_nvMaxCFM"))
+        Assert.Equal(9S, map.ParameterDefault("_nvSpd1"))
+        Assert.Equal(-1S, map.OffsetOfParameter("_nvSpd2"))
+    End Sub
+
+End Class
