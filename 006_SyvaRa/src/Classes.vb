@@ -418,7 +418,7 @@ Public Class SecondaryUserMemory3P0
 
     Public Overrides ReadOnly Property ProductionCopyABytesToReadWriteLow() As Byte
         Get
-            Return AddressOffSetLowProductionCopyB
+            Return CByte(BytesToReadWriteProductionCopyA And &HFFS)
         End Get
     End Property
 

@@ -1022,14 +1022,6 @@ Public MustInherit Class UserMemory
         Return offset
     End Function
 
-    ''' <summary>
-    ''' Clears the image. With GUID updates allowed a new GUID is stamped.
-    ''' </summary>
-    Public Sub ClearEEArray()
-        Array.Clear(m_vEE, 0, m_vEE.Length)
-        If blnAllowGUIDUpdate Then GUID_ee = Guid.NewGuid
-    End Sub
-
     Public Function ParameterExist(ByVal ParameterName As String) As Boolean
         Return Map.GetRowForParameter(ParameterName) IsNot Nothing
     End Function
