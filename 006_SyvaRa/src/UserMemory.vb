@@ -442,7 +442,7 @@ Public MustInherit Class UserMemory
     Private m_MemoryMapType As Integer
     Private m_ProgramExpectedInputVoltage As Ctl_Voltage_Level = Ctl_Voltage_Level.Both
     Private m_Label As New LabelInfo
-    Private m_LabelDistributor As New LabelInfo
+    Private m_LabelDistributor As New LabelInfo(True)
     Private m_LabelReplacement As New LabelInfo
     Private ReadOnly m_Bounds As New Dictionary(Of String, Double())
 
