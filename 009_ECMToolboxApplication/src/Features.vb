@@ -139,7 +139,7 @@ Public Class Features
     ''' </summary>
     Private Sub UpdateCustomLocation()
         'dont save Custom location if current licence File path is from installation directory or the user appdata folder
-        If Path.GetDirectoryName(_licFileName) = System.Windows.Forms.Application.StartupPath OrElse Path.GetDirectoryName(_licFileName).Contains(Path.GetDirectoryName(Path.GetDirectoryName(System.Windows.Forms.Application.LocalUserAppDataPath)) & "\") Then
+        If Path.GetDirectoryName(_licFileName) = System.Windows.Forms.Application.StartupPath OrElse Path.GetDirectoryName(_licFileName).Contains(Path.GetDirectoryName(Path.GetDirectoryName(System.Windows.Forms.Application.LocalUserAppDataPath)) & Path.DirectorySeparatorChar) Then
             My.Settings.Licence_Location = String.Empty
             My.Settings.Save()
         Else
