@@ -363,6 +363,137 @@ Partial Public Class frmMain
 
     End Function
 
+    ''' <summary>
+    ''' Programs Quantity motors with MtrPgm, one at a time. After each motor the form waits for it
+    ''' to be unplugged (tmrMotorDisconnect) and, from the second motor on, for the next one to be
+    ''' plugged in. Link mode programs one motor. Stop ends the batch between motors.
+    ''' </summary>
+    Private Sub ProgramMotors(ByVal Quantity As Integer)
+        Dim Programmed As Integer = 0
+        Dim LastMotor As Boolean
+        Do
+            UpdateProgress(Programmed, Quantity)
+            UpdateStatus(StatusEnum.Programming)
+            Do Until Programmed = 0 OrElse blnStopRequested OrElse App.ComPort.TestCableConnections(64, CType(-1, UserMemory.ProductTypes))
+                App.ComPort.Disconnect()
+                Delay(dblMotorDisconnectInterval)
+            Loop
+            If blnStopRequested Then
+                UpdateStatus(StatusEnum.Stopped)
+                Return
+            End If
+            If Not ProgramConnectedMotor() Then
+                UpdateStatus(StatusEnum.ProgrammingError)
+                Return
+            End If
+            Programmed += 1
+            UpdateProgress(Programmed, Quantity)
+            If mnuOptionsLinkMode.Checked Then
+                UpdateStatus(StatusEnum.ProgrammingCompleted)
+                Return
+            End If
+            LastMotor = blnStopRequested OrElse Programmed = Quantity
+            UpdateStatus(StatusEnum.WaitingForDisconnect)
+            tmrMotorDisconnect.Interval = CInt(dblMotorDisconnectInterval)
+            tmrMotorDisconnect.Start()
+            Do While Not LastMotor AndAlso Status = StatusEnum.WaitingForDisconnect
+                Delay(dblMotorDisconnectInterval)
+            Loop
+        Loop Until LastMotor
+    End Sub
+
+    ''' <summary>
+    ''' Reads the connected motor into UserMemoryMotor, checks that it may take MtrPgm, puts the
+    ''' program's settings over the motor's own values, writes and verifies it (MotorToValidate),
+    ''' then counts, kicks and labels it as set. A refusal or an error is reported; both give False.
+    ''' </summary>
+    Private Function ProgramConnectedMotor() As Boolean
+        Dim CM As ECM_ComPort_IO_Lib.CommManager = App.ComPort
+        Dim ProgrammingError As SyvaRa.MELVAVELErrorMessage = Nothing
+        Dim mptMotorMPT As SyvaRa.UserMemory.ProductTypes
+        Dim ContRev As Short
+        Dim ContType As Short
+        Dim Group As String = ""
+        Dim ErrMsg As String = ""
+        Dim motfilespec As String = ""
+        Dim neverProgrammed As Boolean = False
+        Dim Recovery As VerificationRecoveryStatus = VerificationRecoveryStatus.MotorDidNotRespond
+
+        UserMemoryMotor = Nothing
+        CM.ClearErrorMessage()
+        If CM.DetermineMPT(mptMotorMPT, ContRev, ContType, False) Then
+            UserMemoryMotor = NewUserMemory(mptMotorMPT)
+            MotorToValidate = NewUserMemory(mptMotorMPT)
+            If CM.ReadUserMemory(UserMemoryMotor) Then
+                Group = UserMemoryMotor.Group(, Application.StartupPath)
+                neverProgrammed = (UserMemoryMotor.GUID_ee = Guid.Empty)
+                If Not (neverProgrammed OrElse AllowReprogram()) Then
+                    ErrMsg = resManager.GetString("strMotorPreviouslyProgrammed")
+                ElseIf Not App.CheckMPT(MtrPgm.MotorProductType, mptMotorMPT) Then
+                    ErrMsg = mptMotorMPT.ToString() & " <> " & MtrPgm.MotorProductType.ToString() & vbLf & resManager.GetString("strWriteMotorOperationHasBeenAborted")
+                ElseIf App.EnsureControlMode(MtrPgm, UserMemoryMotor, Group, ErrMsg) Then
+                    Recovery = DetectInvalidDataAndRecover(UserMemoryMotor, motfilespec, True, False)
+                    If (Recovery And VerificationRecoveryStatus.RecoveryFileSaveFailure) <> 0 Then ErrMsg = resManager.GetString("strWriteMotorOperationHasBeenAborted")
+                End If
+            End If
+        End If
+
+        If ErrMsg <> "" Then
+            ' The motor may not take this program: nothing is written.
+            CM.Disconnect()
+            If mnuOptionsLinkMode.Checked Then
+                WriteLinkModeResults(False, ErrMsg)
+            Else
+                MsgBox(ErrMsg, MsgBoxStyle.Exclamation, resManager.GetString("strWriteToMotor"))
+            End If
+            Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.UserError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, ErrMsg)
+            Return False
+        ElseIf (Recovery And VerificationRecoveryStatus.MotorDidNotRespond) <> 0 Then
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 150, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
+        ElseIf Recovery <> VerificationRecoveryStatus.VerificationPassed AndAlso (Recovery And VerificationRecoveryStatus.MotorFlashRequired) = 0 Then
+            ProgrammingError = New MELVAVELErrorMessage(ErrorFilePath, 20, MELVAVELErrorMessage.ErrorMessageCategory.RedX)
+        ElseIf StoreCopyOfProductionValues(SecondaryMemoryIsSmall(mptMotorMPT), ContRev, mptMotorMPT) Then
+            ' The program brings the settings a customer may edit, and its GUID; the rest stays as
+            ' the motor holds it.
+            For Each row As DataRow In MtrPgm.EE.EEMap.EETable.Rows
+                Dim Parameter As String = CStr(row("Parameter"))
+                If MtrPgm.EE.EEMap.isCustomerEditable(Parameter) = "Y" AndAlso UserMemoryMotor.ParameterExist(Parameter) Then
+                    Select Case CStr(row("Parameter_Size"))
+                        Case "W" : UserMemoryMotor.WordValueAt(Parameter) = MtrPgm.EE.WordValueAt(Parameter)
+                        Case "L" : UserMemoryMotor.LongWordValueAt(Parameter) = MtrPgm.EE.LongWordValueAt(Parameter)
+                        Case Else : UserMemoryMotor.ByteValueAt(Parameter) = MtrPgm.EE.ByteValueAt(Parameter)
+                    End Select
+                End If
+            Next
+            UserMemoryMotor.GUID_ee = MtrPgm.EE.GUID_ee
+
+            UpdateStatus(StatusEnum.CriticalProgramming)
+            If WriteToConnectedMotor(ProgrammingError, Group, neverProgrammed, ContRev, mptMotorMPT) Then
+                IncrementCableCount()
+                If Globals.Settings.DO_PROGRAM_SUCCESS_MOTOR_KICK Then KickMotor(mptMotorMPT)
+                CM.Disconnect()
+                Logger.LogEvent(cLogger.EventCategory.GeneralEntry, cLogger.ErrorCategory.NoError, UserMemoryMotor.SerialNumberAsBase36, MtrPgm.MdlName, Group, PgmSuccessMsg)
+                If mnuOptionsLinkMode.Checked Then WriteLinkModeResults(True, PgmSuccessMsg)
+                If Globals.Settings.PRINT_LABEL Then
+                    UpdateStatus(StatusEnum.PrintingLabel)
+                    MtrPgm.EE.Label.UserMemory = UserMemoryMotor
+                    PrintLabel(MtrPgm.EE.Label)
+                End If
+                Return True
+            End If
+        Else
+            ' The operator stopped at a missing archive file.
+            Return False
+        End If
+
+        If Globals.Settings.PRINT_ERROR_LABEL Then
+            PrintLabel(GenerateErrorLabelXML(CStr(ProgrammingError.ErrorNumber) & " - " & ProgrammingError.ManualModeTitle, If(UserMemoryMotor Is Nothing, "", UserMemoryMotor.SerialNumberAsBase36)))
+        End If
+        ReportError(ProgrammingError, mnuOptionsLinkMode.Checked, CM.ErrorMessage)
+        CM.Disconnect()
+        Return False
+    End Function
+
     Public ReadOnly Property MotorProgram() As UserMemory
         Get
             Return UserMemoryMotor
@@ -454,6 +585,7 @@ Partial Public Class frmMain
     ''' </summary>
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
         If CloseApplication() Then
+            PrepForExit()
             MyBase.OnClosing(e)
         Else
             e.Cancel = True

@@ -182,4 +182,113 @@ Partial Public Class frmMain
         ' program.
         System.Diagnostics.Process.Start(System.IO.Path.GetDirectoryName([System].Reflection.Assembly.GetEntryAssembly.Location) + "\license_agreement.htm")
     End Sub
+
+    Private Sub cboProgram_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboProgram.SelectedIndexChanged
+        ' The item reads "AppName~ModelName"; the model is loaded from its application file.
+        MtrPgm = Nothing
+        If cboProgram.SelectedIndex >= 0 Then
+            Dim Names() As String = cboProgram.SelectedItem.ToString().Split(DelimChar.ToCharArray(), 2)
+            Dim modelFileCompiler As New SyvaRa.ECM_ModelFileCompiler
+            For Each ThisApp As SyvaRa.ECM_Application_Info In modelFileCompiler.EnumerateECMX13Applications(Globals.Settings.DATA_FILE_PATH, Globals.Settings.PROGRAMS_FILTER, Globals.Settings.INCLUDE_SUB_FOLDERS)
+                If ThisApp.AppName = Names(0) Then
+                    For Each Model As SyvaRa.ECM_Model In modelFileCompiler.LoadApplication(ThisApp).Models
+                        If Model.MdlName = Names(1) Then MtrPgm = Model
+                    Next
+                End If
+            Next
+        End If
+        DisplayProgramSummary()
+    End Sub
+
+    Private Sub cmdStartStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStartStop.Click
+        If Status = StatusEnum.Programming OrElse Status = StatusEnum.CriticalProgramming OrElse Status = StatusEnum.PrintingLabel Then
+            blnStopRequested = True
+            UpdateStatus(Status)
+        ElseIf MtrPgm IsNot Nothing Then
+            ProgramMotors(CInt(nudQuantity.Value))
+        End If
+    End Sub
+
+    Private Sub cmdCableTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCableTest.Click
+        If Status = StatusEnum.CableTesting Then
+            blnStopRequested = True
+            UpdateStatus(StatusEnum.CableTesting)
+        Else
+            txtCableTestCount.Text = "0"
+            blnStopRequested = False
+            StartCableTests()
+        End If
+    End Sub
+
+    Private Sub cmdPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPreview.Click
+        If MtrPgm IsNot Nothing Then PrintLabel(MtrPgm.EE.Label, True)
+    End Sub
+
+    Private Sub mnuFileAudit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileAudit.Click
+        ' An empty report means AuditAMotor has already shown why.
+        Dim Report As String = AuditAMotor()
+        Cursor = Cursors.Default
+        If Report <> "" Then MessageBox.Show(Report, resManager.GetString("strAuditMotor"), MessageBoxButtons.OK)
+    End Sub
+
+    Private Sub mnuHelpAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpAbout.Click
+        MessageBox.Show(Me.Text & ControlChars.NewLine & ControlChars.NewLine & App.CustomerName & ControlChars.NewLine & App.License.ExpirationDate.ToShortDateString(), _
+                        mnuHelpAbout.Text.Replace("&", "").TrimEnd("."c), MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
+    Private Sub mnuOptionsCaptureSerialTraffic_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsCaptureSerialTraffic.Click
+        ' The port library reads its own setting for each line it sends or receives.
+        mnuOptionsCaptureSerialTraffic.Checked = Not mnuOptionsCaptureSerialTraffic.Checked
+        ECM_ComPort_IO_Lib.My.MySettings.Default.LOG_SERIAL_TRAFFIC = mnuOptionsCaptureSerialTraffic.Checked
+        ECM_ComPort_IO_Lib.My.MySettings.Default.Save()
+    End Sub
+
+    Private Sub mnuOptionsLinkMode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsLinkMode.Click
+        mnuOptionsLinkMode.Checked = Not mnuOptionsLinkMode.Checked
+        EnableDisableLinkMode()
+    End Sub
+
+    Private Sub mnuOptionsResetCableWear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsResetCableWear.Click
+        If PromptUserForPassword() Then
+            pbCableWearIndicator.Value = 0
+            Globals.Settings.CABLE_COUNT = 0
+            Globals.App.WriteCurrentConfigData()
+            Logger.LogEvent(cLogger.EventCategory.SystemEntry, cLogger.ErrorCategory.NoError, "", "", "", resManager.GetString("strCableCount") & "0, " & resManager.GetString("strThresholdAt") & pbCableWearIndicator.Maximum & ".")
+        End If
+    End Sub
+
+    Private Sub mnuOptionsViewLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsViewLog.Click
+        Process.Start(Logger.FullLogFilename)
+    End Sub
+
+    Private Sub mnuOptionsViewSerialLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsViewSerialLog.Click
+        txtLog.Visible = Not txtLog.Visible
+        mnuOptionsViewSerialLog.Checked = txtLog.Visible
+    End Sub
+
+    Private Sub nudQuantity_Validating(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles nudQuantity.Validating
+        'don't allow values outside the defined range
+        If nudQuantity.Value > nudQuantity.Maximum Then
+            nudQuantity.Value = nudQuantity.Maximum
+        ElseIf nudQuantity.Value < nudQuantity.Minimum Then
+            nudQuantity.Value = nudQuantity.Minimum
+        End If
+    End Sub
+
+    Private Sub tmrLinkMode_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrLinkMode.Tick
+        ' The link mode file asks for one motor to be programmed with the selected program; its
+        ' KEY=value lines are the options for that motor (ALLOW_REPROGRAM). The results go to the
+        ' link mode output file.
+        Dim LinkFile As String = NormalizePath(Globals.Settings.LINK_MODE_FILE_PATH) & Globals.Settings.LINK_MODE_FILE_NAME
+        If IO.File.Exists(LinkFile) Then
+            tmrLinkMode.Stop()
+            LinkModeHashTable.Clear()
+            For Each Line As String In IO.File.ReadAllLines(LinkFile)
+                If Line.Contains("=") Then LinkModeHashTable(Line.Split("="c)(0).Trim().ToUpper()) = Line.Substring(Line.IndexOf("="c) + 1).Trim()
+            Next
+            IO.File.Delete(LinkFile)
+            ProgramMotors(1)
+            If mnuOptionsLinkMode.Checked Then EnableDisableLinkMode()
+        End If
+    End Sub
 End Class
