@@ -167,4 +167,70 @@ Public Class CommTests
         Assert.Equal(0.0F, rpm)
     End Sub
 
+    ''' <summary>
+    ''' A program byte stream for the X13 path of ECMProgramMgr: header fields (cable pattern,
+    ''' firmware, MPT, base address, length, checksum blocks of the X13 map, serial and
+    ''' programmed-by offsets), then map rows "hh:ll:mask:value".
+    ''' </summary>
+    Private Shared Function X13ByteStream() As String
+        Dim header(29) As String
+        For i As Integer = 0 To header.Length - 1
+            header(i) = ""
+        Next
+        header(0) = "N"
+        header(1) = "0:1;10"
+        header(2) = "01.05.00;40"
+        header(3) = CInt(UserMemory.ProductTypes.X13).ToString()
+        header(12) = "28:00"
+        header(13) = "262"
+        header(23) = "00:00,00:27,00:4B"
+        header(24) = "00:25,00:49,01:04"
+        header(25) = "00:10"
+        header(26) = "00:16"
+        Return String.Join("|", header) & "*00:05:FF:07|00:06:0F:03"
+    End Function
+
+    <Fact>
+    Public Sub ProgramManagerFindsThePortAndProgramsTheMotor()
+        Dim inMotor As UserMemory = Image(UserMemory.ProductTypes.X13, 5)
+        inMotor.RecalculateStoredChecksums()
+        m_device.Start("X13", PORT, motFile:=MotFile(inMotor))
+
+        Dim mgr As New ECMProgramMgr()
+        mgr.RecoveryPath = Path.GetTempPath()
+        Assert.Equal(CShort(PORT), mgr.AutoDetectCom())
+        mgr.ComPort = CShort(PORT)
+        Assert.True(mgr.ProgramMotor(X13ByteStream()), mgr.Status_String)
+
+        Dim readBack As UserMemory = NewUserMemory(UserMemory.ProductTypes.X13)
+        Assert.True(m_cm.ReadUserMemory(readBack), m_cm.ErrorMessage)
+        Assert.Equal(7, readBack.ByteValueAt(5))
+        Assert.Equal((inMotor.ByteValueAt(6) And &HF0) Or 3, CInt(readBack.ByteValueAt(6)))
+        Assert.Equal(8, readBack.ByteValueAt("_nvProgBy"))
+        Assert.True(readBack.Checksums_OK)
+    End Sub
+
+    <Fact>
+    Public Sub MotorControlRunsATestModeMotor()
+        m_device.Start("X13", PORT)
+        Dim control As MotorControl = MotorControl.CreateInstance(m_cm)
+        Assert.IsType(Of MotorControlTM)(control)
+        Assert.Equal(UserMemory.ProductTypes.X13, control.MotorProductType)
+        Assert.True(control.SetRotation(CommManager.RotDirs.CCW), m_cm.ErrorMessage)
+        Assert.True(control.StartMotor(), m_cm.ErrorMessage)
+        Assert.True(control.StopMotor(), m_cm.ErrorMessage)
+    End Sub
+
+    <Fact>
+    Public Sub LogWindowShowsTheSerialTraffic()
+        m_device.Start("X13", PORT)
+        Using log As New ComPortLogControl.ComPortLogControl()
+            m_cm.SetLogWindow(log)
+            Assert.True(m_cm.EnterPIPassthroughMode(False), m_cm.ErrorMessage)
+            Assert.Contains("Enter Test Mode:", log.Text)
+            Assert.Contains("71 0A 02 00 A1 53 B8", log.Text)
+            m_cm.SetLogWindow(Nothing)
+        End Using
+    End Sub
+
 End Class
