@@ -1961,7 +1961,8 @@ Public MustInherit Class ECM_Model
 
     ''' <summary>
     ''' Copies every writable public property that exists on model with the same name and type.
-    ''' ProgramFields is assigned by reference, so both models then share one dictionary.
+    ''' ProgramFields itself is not replaced: this model keeps its own dictionary, whose keys its
+    ''' WriteToEE reads, and takes the values through the properties.
     ''' Reading OpMode on model throws when its fields lack "operatingmode". EE is never
     ''' replaced: its contents are copied into this model's existing EE, so EE must be set on
     ''' both models.
@@ -1974,7 +1975,7 @@ Public MustInherit Class ECM_Model
             moFromPropertyList.Add(oProp.Name, oProp)
         Next
         For Each moToProperty As PropertyInfo In Me.GetType.GetProperties
-            If moToProperty.Name <> "EE" AndAlso moToProperty.CanWrite AndAlso moFromPropertyList.ContainsKey(moToProperty.Name) Then
+            If moToProperty.Name <> "EE" AndAlso moToProperty.Name <> "ProgramFields" AndAlso moToProperty.CanWrite AndAlso moFromPropertyList.ContainsKey(moToProperty.Name) Then
                 Dim moFromProperty As PropertyInfo = moFromPropertyList.Item(moToProperty.Name)
                 If moToProperty.PropertyType = moFromProperty.PropertyType Then
                     moToProperty.SetValue(Me, moFromProperty.GetValue(model, Nothing), Nothing)
@@ -1984,14 +1985,14 @@ Public MustInherit Class ECM_Model
                 If moToProperty.PropertyType = moFromProperty.PropertyType Then
                     Dim EE_Source As UserMemory = CType(moFromProperty.GetValue(model, Nothing), UserMemory)
                     Dim EE_Dest As UserMemory = CType(moToProperty.GetValue(Me, Nothing), UserMemory)
-                    ' GUID auto-update is switched off while labels, serial string and GUID
+                    ' GUID auto-update is switched off while labels, serial number and GUID
                     ' are copied, then set back to its previous value.
                     GUIAutoUpdateAllowed = EE_Dest.GUIDAutoUpdateAllowed
                     EE_Dest.GUIDAutoUpdateAllowed = False
                     EE_Dest.Label = EE_Source.Label
                     EE_Dest.LabelDistributor = EE_Source.LabelDistributor
                     EE_Dest.LabelReplacement = EE_Source.LabelReplacement
-                    EE_Dest("Serial_String") = EE_Source("Serial_String")
+                    EE_Dest.LongWordValueAt("_nvSerNum") = EE_Source.LongWordValueAt("_nvSerNum")
                     EE_Dest.GUID_ee = EE_Source.GUID_ee
 
                     EE_Dest.CopyMemoryProperties(EE_Source)

@@ -64,6 +64,10 @@ Public Class ECM_Model_5P0
     Public Sub New(ByVal model As ECM_Model)
         Me.New(New UserMemory5P0(""))
         InitFields()
+        ' The 2.3 model keeps its demand table outside the fields this model writes, so the fields
+        ' are first read from the 2.3 image, which has this model's layout.
+        EE.CopyMemoryProperties(model.EE)
+        ReadFromEE()
         Me.CopyProperties(model)
         Me.MapProperties(DirectCast(model, ECM_Model_2P3))
         Me.ImportedFrom2P3 = True
@@ -1031,9 +1035,8 @@ Public Class ECM_Model_5P0
     End Function
 
     ''' <summary>
-    ''' Case-sensitive, and only "CW" or "CCW" are accepted. WriteToEE calls this for both t1RotDir
-    ''' and VSpdRotDir without an empty check, so both must hold one of these before memory is
-    ''' written.
+    ''' Case-sensitive, and only "CW" or "CCW" are accepted. WriteToEE calls this for t1RotDir and
+    ''' for a non-empty VSpdRotDir.
     ''' </summary>
     Private Function RotDir(ByVal strRot As String) As Short
         Select Case strRot
@@ -2372,10 +2375,11 @@ Public Class ECM_Model_5P0
 
         WriteOverridesToEE()
 
-        ' Both rotations must be "CW" or "CCW", or RotDir throws InvalidEnumArgumentException.
-        ' Everything written before this line stays in memory.
+        ' t1RotDir must be "CW" or "CCW", or RotDir throws InvalidEnumArgumentException.
+        ' Everything written before this line stays in memory. VSpdRotDir is empty for files
+        ' below schema 5 and for programs converted from 2.3; the memory value is then kept.
         EE5.Rotation = RotDir(t1RotDir)
-        EE.PWMRotation = RotDir(VSpdRotDir)
+        If VSpdRotDir <> "" Then EE.PWMRotation = RotDir(VSpdRotDir)
 
         ' The four VSpd values that follow are parsed only when non-empty, so empty text keeps the
         ' memory value. Non-numeric text still writes 0, because TryParse returns its out value

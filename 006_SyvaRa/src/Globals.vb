@@ -402,8 +402,12 @@ Public Module Globals
 
     End Sub
 
+    ''' <summary>
+    ''' The program's version; a host with no entry assembly (a test runner's domain) gets this
+    ''' library's.
+    ''' </summary>
     Public Function GetApplicationVersion() As Version
-        Return Reflection.Assembly.GetEntryAssembly.GetName.Version
+        Return If(Reflection.Assembly.GetEntryAssembly, Reflection.Assembly.GetExecutingAssembly).GetName.Version
     End Function
 
     ''' <summary>

@@ -13,9 +13,9 @@ Public Class MemoryMap
     Inherits DataSet
     Private Rijndael As New RijndaelManaged
     ''' <summary>
-    ''' Shared, so each new MemoryMap replaces the stream of the previous one.
+    ''' Each map reads its own decrypted stream, so maps built at the same time do not mix.
     ''' </summary>
-    Private Shared DecryptedXML As MemoryStream
+    Private DecryptedXML As MemoryStream
     Private lstBaseDirectories As New System.Collections.Generic.List(Of String) From
     {
         AppDomain.CurrentDomain.BaseDirectory,

@@ -2,7 +2,7 @@ Imports SyvaRa.Profile
 
 ''' <summary>
 ''' The rest of ProfileCollection5P0 (Profile.2.vb): reading back the heatPumpRunMode element that
-''' GetXML writes.
+''' GetXML writes, and the copy that UserMemory and the models take with Clone.
 ''' </summary>
 Partial Public Class ProfileCollection5P0
 
@@ -19,5 +19,17 @@ Partial Public Class ProfileCollection5P0
             Next run
         Next n
     End Sub
+
+    ''' <summary>
+    ''' A new collection of the same class holding the same profiles, run modes and slew rates,
+    ''' taken through this collection's own XML.
+    ''' </summary>
+    Public Overrides Function Clone() As Object
+        Dim copy As ProfileCollection5P0 = CType(Activator.CreateInstance(Me.GetType()), ProfileCollection5P0)
+        Dim doc As New System.Xml.XmlDocument
+        doc.LoadXml(GetXML())
+        copy.LoadData(doc.DocumentElement)
+        Return copy
+    End Function
 
 End Class

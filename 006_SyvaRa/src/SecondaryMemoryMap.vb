@@ -27,10 +27,9 @@ Public Class SecondaryMemoryMap
     ' The buffer size is 2MB.
     Public Shared CryptoBufferSize As Integer = 2000000
     ''' <summary>
-    ''' This field is shared, so each new instance overwrites it and the most recently loaded map's
-    ''' bytes stay here.
+    ''' Each map reads its own decrypted stream, so maps built at the same time do not mix.
     ''' </summary>
-    Private Shared DecryptedXML As System.IO.MemoryStream
+    Private DecryptedXML As System.IO.MemoryStream
 
     ' Setup array(s) that will hold the base directory(ies) to search
     Private lstBaseDirectories As New List(Of String) From _

@@ -186,14 +186,18 @@ Public MustInherit Class UserMemory
         POSITION = 3
     End Enum
 
+    ''' <summary>
+    ''' The models' GetOpMode functions cast these numbers: PWM 0, TSTAT 1, SERIAL 2, AUTOSWITCH 3,
+    ''' PWM_5P0 4 and 5 for no mode.
+    ''' </summary>
     Public Enum OperatingMode As Integer
-        TSTAT = 0
-        PWM = 1
+        PWM = 0
+        TSTAT = 1
         SERIAL = 2
-        NORUN = 3
-        AUTOSWITCH = 4
-        PWM_3P0 = 5
-        PWM_5P0 = 6
+        AUTOSWITCH = 3
+        PWM_5P0 = 4
+        NORUN = 5
+        PWM_3P0 = 6
         PWM_0_10V = 7
         PWM_4_20mA = 8
         AUTOSWITCH_PWM_DSI = 9
