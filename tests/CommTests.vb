@@ -146,10 +146,13 @@ Public Class CommTests
             ee.ByteValueAt(CShort(i)) = CByte(i And &HFF)
         Next
         Assert.True(m_cm.WriteSecondaryMemory(ee, OFFSET, LENGTH), m_cm.ErrorMessage)
+        ' The program's single-call form, once passthrough and test mode are set up.
+        ee.ByteValueAt(CShort(OFFSET + LENGTH)) = &H5A
+        Assert.True(m_cm.WriteUserMemory(ee, CByte(OFFSET + LENGTH), 0, 1), m_cm.ErrorMessage)
 
         Dim readBack As SecondaryUserMemory = NewSecondaryMemory(mpt)
-        Assert.True(m_cm.ReadUserMemory(readBack, "", OFFSET, 0, LENGTH), m_cm.ErrorMessage)
-        For i As Integer = OFFSET To OFFSET + LENGTH - 1
+        Assert.True(m_cm.ReadUserMemory(readBack, "", OFFSET, 0, LENGTH + 1), m_cm.ErrorMessage)
+        For i As Integer = OFFSET To OFFSET + LENGTH
             Assert.Equal(ee.ByteValueAt(CShort(i)), readBack.ByteValueAt(CShort(i)))
         Next
     End Sub
@@ -198,6 +201,7 @@ Public Class CommTests
 
         Dim mgr As New ECMProgramMgr()
         mgr.RecoveryPath = Path.GetTempPath()
+        CommManager.ComPorts(True)
         Assert.Equal(CShort(PORT), mgr.AutoDetectCom())
         mgr.ComPort = CShort(PORT)
         Assert.True(mgr.ProgramMotor(X13ByteStream()), mgr.Status_String)

@@ -116,12 +116,12 @@ Partial Public Class CommManager
     End Function
 
     ''' <summary>
-    ''' The reply is checked the same way as in RequestRAMWordTM, but it is read as a 32-bit value
-    ''' from bytes 3 to 6, least significant byte first.
+    ''' The reply is checked the same way as in RequestRAMWordTM, for the 9-byte long word reply,
+    ''' and it is read as a 32-bit value from bytes 3 to 6, least significant byte first.
     ''' </summary>
     Public Function RequestRAMLongWordTM(ByVal id As Byte, ByRef outValue As UInt32) As Boolean
         Dim txmsgtype As Protocol_X13.t_commands 'Response message variable
-        txmsgtype = Protocol_X13.t_commands.Request_RAM_Word
+        txmsgtype = Protocol_X13.t_commands.Request_RAM_LongWord
 
         If Connected = False Then
             ConnectToPI(True, False)
@@ -155,11 +155,11 @@ Partial Public Class CommManager
 
         Dim bstatus As Boolean = True
         'Validate message response
-        If rxmsg.Length = 7 Then
+        If rxmsg.Length = 9 Then
             If rxmsg(0) <> msgtosend(0) Then
                 bstatus = False 'Invalid packet size
             End If
-            If rxmsg(1) <> 7 Then
+            If rxmsg(1) <> 9 Then
                 bstatus = False 'Invalid packet size
             End If
             If rxmsg(2) <> msgtosend(2) Then

@@ -165,10 +165,7 @@ Public Class ECMErrorLibraryManager
             End If
 
             Dim dv As System.Data.DataView = New System.Data.DataView(_ds.Tables("Error"))
-            ' ProtocolVersion goes into the filter unquoted, so it must parse as a filter value.
-            ' Text that breaks the filter syntax throws, and the catch then returns the
-            ' cross-reference message.
-            dv.RowFilter = "ProtocolVersion = " & ProtocolVersion & " and ErrorCode = " & CInt(ErrorCode)
+            dv.RowFilter = "ProtocolVersion = '" & ProtocolVersion & "' and ErrorCode = " & CInt(ErrorCode)
 
             ' If several rows share the same version and code, only the first row's message is
             ' returned.

@@ -84,7 +84,7 @@ Partial Public Class CommManager
             ' Write to Log
             Log(LogClass.Receive, "Response:", RcvBuf, BytesRead, CommandType.TIB_N)
 
-            If BytesRead <> 3 OrElse (RcvBuf(0) <> byteCommandBytes(0) OrElse RcvBuf(1) <> byteCommandBytes(1) OrElse RcvBuf(2) <> byteCommandBytes(2)) Then
+            If BytesRead <> 4 OrElse (RcvBuf(0) <> byteCommandBytes(0) OrElse RcvBuf(1) <> byteCommandBytes(1) OrElse RcvBuf(2) <> byteCommandBytes(2)) Then
                 '  ERROR!
                 Return False
             End If
@@ -135,7 +135,7 @@ Partial Public Class CommManager
 
             BytesRead = .Read(RcvBuf, 4, 0)
             Log(LogClass.Receive, "Response:", RcvBuf, BytesRead, CommandType.TIB_c)
-            If BytesRead < 3 AndAlso RcvBuf(0) <> TIBCommand(0) Then
+            If BytesRead < 3 OrElse RcvBuf(0) <> TIBCommand(0) Then
                 '  ERROR!
                 Return Nothing
             End If

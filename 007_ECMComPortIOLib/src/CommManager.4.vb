@@ -1183,8 +1183,9 @@ Partial Public Class CommManager
         Dim OpcOptoTestResults As Protocol_X13.t_commands = Protocol_X13.t_commands.Request_Opto_Test_Results  ' The procedure Is required So set Op Code
         ResponseByteCount = Protocol_X13.ResponseMessageLength(OpcOptoTestResults)
         SendX13Command(OpcOptoTestResults, OptoTestTransmitBuffer, 0, (5), TransmitTimeout, Nothing)
+        OptoTestReceiveBuffer = RcvBuf
 
-        If (GetReply(OptoTestReceiveBuffer, OptoTestReceiveBuffer.GetLength(0), 0) <> ResponseByteCount) Or (OptoTestReceiveBuffer(0) <> OpcOptoTestResults) Then
+        If (BytesRead <> ResponseByteCount) Or (OptoTestReceiveBuffer(0) <> OpcOptoTestResults) Then
             LogErrorMessage(ComErr.opto_test_failure)
             Return LogFalse("Opto Test Failure")
         ElseIf ((CInt(OptoTestReceiveBuffer(2)) Or &H78) <> &HFF) Then

@@ -530,7 +530,7 @@ ExitWithError:
                 ReDim Response(7)
                 ' This overwrites the shared BytesRead field with the completion length.
                 BytesRead = GetReply(Response, 8, 9000)
-                If Response.Length = 8 AndAlso Response(0) = Command Then
+                If BytesRead = 8 AndAlso Response(0) = Command Then
                     complete = True
                     Exit For
                 End If

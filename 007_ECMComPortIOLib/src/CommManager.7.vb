@@ -137,7 +137,7 @@ Partial Public Class CommManager
         buffer(2) = KD
 
         If SendV1Command(cmdOp, buffer, 3, True, Nothing) = False Then
-            LogErrorMessage(ComErr.set_speed_demand_failure)
+            LogErrorMessage(ComErr.set_speed_loop_constants_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V1", buffer(3)), buffer)
             Return LogFalse("Set Speed Loop Constants Failure")
         Else
@@ -203,7 +203,7 @@ Partial Public Class CommManager
         buffer(1) = (iTorque >> 8) And 255
 
         If SendV1Command(cmdOp, buffer, 2, True, Nothing) = False Then
-            LogErrorMessage(ComErr.stop_motor_failure)
+            LogErrorMessage(ComErr.set_torque_demand_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V1", buffer(3)), buffer)
             Return LogFalse("Set Torque Demand Failure")
         Else

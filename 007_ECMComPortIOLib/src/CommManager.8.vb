@@ -298,7 +298,7 @@ Partial Public Class CommManager
 
         If GetReply(ResponseData, ByteCount, 0) <> ByteCount Or ResponseData(4) <> pt Then
 
-            LogErrorMessage(ComErr.set_speed_demand_failure)
+            LogErrorMessage(ComErr.set_speed_loop_constants_failure)
 
             '------------------------------------
             'Send Error Status to Front End
@@ -719,7 +719,7 @@ Partial Public Class CommManager
         'DETERMINE RESPONSE MESSAGE LENGTH FOR THE FUNCTION 
         '----------------------------------------------------
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, 0, pt, ResponseData, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, pt, ResponseData, 0, True, Nothing)
         '------------------------------------------
         'DETERMINE BYTES WAITING IN INPUT BUFFER
         '------------------------------------------

@@ -703,9 +703,9 @@ Partial Public Class CommManager
             End If
         Loop
 
-        LogErrorMessage(ComErr.request_controller_type_failure)
+        LogErrorMessage(ComErr.motor_program_version_failure)
         RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", RcvBuf(7)), RcvBuf)
-        LogFalse("Request Controller Type Failure")
+        LogFalse("Request Motor Program Version Failure")
         Return 0
 
     End Function
