@@ -237,4 +237,21 @@ Public Class CommTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub MotorConfigReadsTheMotor()
+        m_device.Start("X13", PORT)
+        Dim config As New MotorConfig(m_cm)
+        Dim um As UserMemory = Nothing
+        ' ReadFromMotor reports a failure in a message box: it runs on a background thread, so that
+        ' a failure ends the test instead of holding the run.
+        Dim reader As New Threading.Thread(Sub() um = config.ReadFromMotor(UserMemory.ProductTypes.X13))
+        reader.IsBackground = True
+        reader.SetApartmentState(Threading.ApartmentState.STA)
+        reader.Start()
+        Assert.True(reader.Join(60000), "ReadFromMotor is showing a message box.")
+        Assert.NotNull(um)
+        Assert.Equal(2, um.MemoryMapType)
+        Assert.True(um.Checksums_OK)
+    End Sub
+
 End Class

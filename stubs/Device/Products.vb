@@ -26,11 +26,13 @@ Friend Class Product
     ''' <summary>
     ''' Checksummed sections, by section number (0 motor, 1 application, 2 production, 3 extended):
     ''' first address of the block and address of its two stored check bytes, which follow the block.
+    ''' Sections 0-2 are the blocks of the program's memory map for the product (_nvChecksum0..2).
     ''' </summary>
     Public Sections As New Dictionary(Of Byte, Integer())
 
     Private Sub New(ByVal name As String, ByVal code As Integer, ByVal rev As Byte, ByVal mapType As Byte,
-                    ByVal blakBox As Integer, ByVal start As Integer, ByVal size As Integer, ByVal firmware As String)
+                    ByVal blakBox As Integer, ByVal start As Integer, ByVal size As Integer, ByVal firmware As String,
+                    ByVal checks As Integer())
         Me.Name = name
         Me.Code = code
         ControlRev = rev
@@ -42,18 +44,16 @@ Friend Class Product
         UserStart = start
         UserSize = size
         Me.Firmware = firmware
-        If size = 262 Then
-            ' 3.0-family layout: motor, application and production blocks in the 262-byte user area.
-            AddSection(0, &H0, &H40)
-            AddSection(1, &H42, &HE0)
-            AddSection(2, &HE2, &H104)
-        Else
-            ' 5.0-family layout: the same three blocks and an extended one in the 438-byte user area.
-            AddSection(0, &H0, &H80)
-            AddSection(1, &H82, &H160)
-            AddSection(2, &H162, &H1A0)
-            AddSection(3, &H1A2, &H1B4)
-        End If
+        ' Motor, application and production blocks: each runs from the end of the one before up to
+        ' its check bytes at the map's _nvChecksum offset.
+        Dim first As Integer = 0
+        For i As Integer = 0 To checks.Length - 1
+            AddSection(CByte(i), first, checks(i))
+            first = checks(i) + 2
+        Next
+        ' 5.0 family (438-byte user area): the extended section as well; the map has no block of its
+        ' own for it, so it is checked over the production block.
+        If size <> 262 Then Sections.Add(3, Sections(2))
     End Sub
 
     Private Sub AddSection(ByVal number As Byte, ByVal first As Integer, ByVal checkBytes As Integer)
@@ -63,11 +63,11 @@ Friend Class Product
     Public Shared ReadOnly Property All As Product()
         Get
             Return New Product() {
-                New Product("X13", 26, 12, 2, 0, &H2800, 262, "010500"),
-                New Product("ECM_3_0", 106, 13, 3, 0, &H2800, 262, "030102"),
-                New Product("ECM_WD", 115, 14, 2, -1, &H2800, 262, "020001"),
-                New Product("ECM_5_0", 107, 50, 5, 1, &H0, 438, "050203"),
-                New Product("SYMAX_I56", 124, 56, 4, 3, &H0, 438, "060100")}
+                New Product("X13", 26, 12, 2, 0, &H2800, 262, "010500", {37, 73, 260}),
+                New Product("ECM_3_0", 106, 13, 3, 0, &H2800, 262, "030102", {47, 90, 260}),
+                New Product("ECM_WD", 115, 14, 2, -1, &H2800, 262, "020001", {37, 74, 260}),
+                New Product("ECM_5_0", 107, 50, 5, 1, &H0, 438, "050203", {59, 114, 436}),
+                New Product("SYMAX_I56", 124, 56, 4, 3, &H0, 438, "060100", {49, 86, 436})}
         End Get
     End Property
 
