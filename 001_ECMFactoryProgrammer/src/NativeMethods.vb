@@ -32,8 +32,9 @@ Friend NotInheritable Class NativeMethods
             End If
             ' Mono's Windows Forms keeps its own message queue; its PostMessage is not public.
             Dim xplat As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI")
-            Dim post As MethodInfo = xplat.GetMethod("PostMessage", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public)
-            Dim msgType As Type = post.GetParameters()(1).ParameterType
+            Dim msgType As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.Msg")
+            Dim post As MethodInfo = xplat.GetMethod("PostMessage", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public,
+                                                     Nothing, New Type() {GetType(IntPtr), msgType, GetType(IntPtr), GetType(IntPtr)}, Nothing)
             Return CBool(post.Invoke(Nothing, New Object() {hWnd, [Enum].ToObject(msgType, msg), wParam, lParam}))
         Catch ex As Exception
             Return False
