@@ -1,27 +1,74 @@
 ' The program (001) started as the README starts it: from its build folder, under Mono, against the
 ' device stand-in (on COM9, so that a stand-in left on COM1 does not stop the start), as a new user
-' (an empty HOME) with no licence file. The licence prompt and the licence notice run in the
-' program's own process; this test answers them with xdotool.
+' (an empty HOME) with no licence file. The program's own message boxes are answered with xdotool.
 
 Imports System.Diagnostics
 Imports System.IO
+Imports System.Security.Cryptography
+Imports System.Text
+Imports ECM_Toolbox_Application
 Imports Xunit
 
 Public Class ProgramStartTests
 
     Private Const WAIT_MS As Integer = 240000
 
-    <Fact(Skip:="A new user's INSTALL_DATA is the shipped default, which 009's InstallData reads as Nothing: the start ends at 'application configuration file has been corrupted' before the licence search.")>
+    ''' <summary>
+    ''' Behind the install-data check: the user settings hold install data that 009 itself made (no
+    ''' licence record). The licence search finds no file: its prompt (No), the nag (OK), the end.
+    ''' </summary>
+    <Fact>
     Public Sub StartWithoutLicenceShowsPromptAndNagThenEnds()
+        Dim home As String = StartProgram(True, "^License File Not Found$", "n", "^License$", "Return")
+        ' No licence file was made anywhere the program looks.
+        Assert.Empty(Directory.GetFiles(home, "ECM_License*.dat", SearchOption.AllDirectories))
+        Assert.Empty(Directory.GetFiles(ProgramDir(), "ECM_License*.dat"))
+        Directory.Delete(home, True)
+    End Sub
+
+    ''' <summary>
+    ''' A new user: the shipped INSTALL_DATA cannot be read, so ECMApplication reports the
+    ''' configuration as corrupted and frmMain's recovery box (untitled) ends the program.
+    ''' </summary>
+    <Fact>
+    Public Sub NewUserStartReportsCorruptedConfigurationThenEnds()
+        Directory.Delete(StartProgram(False, "^Application Configuration Error$", "Return", "^OK$", "Return"), True)
+    End Sub
+
+    ''' <summary>
+    ''' Starts the program under a new HOME (seeded with readable install data if asked), answers each
+    ''' (title pattern, key) pair in turn and checks it ends by itself with exit code 0. Returns HOME.
+    ''' </summary>
+    Private Shared Function StartProgram(ByVal seedInstallData As Boolean, ByVal ParamArray answers() As String) As String
         Dim root As String = RepositoryRoot()
-        Dim programDir As String = Path.Combine(root, "001_ECMFactoryProgrammer", "src", "bin", "Debug")
-        Assert.True(File.Exists(Path.Combine(programDir, "ECMFactoryProgrammer.exe")), "001 is not built")
+        Dim exe As String = Path.Combine(ProgramDir(), "ECMFactoryProgrammer.exe")
+        Assert.True(File.Exists(exe), "001 is not built")
         Dim home As String = Path.Combine(Path.GetTempPath(), "ecmfp-home-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(home)
+        If seedInstallData Then
+            ' Mono's settings provider keeps user settings in ~/.local/share/<company>/<exe>_Url_<SHA-1
+            ' of the exe's code base>/user.config (the company being the entry namespace's first part).
+            Dim hash As String = BitConverter.ToString(SHA1.Create().ComputeHash(Encoding.UTF8.GetBytes(New Uri(exe).AbsoluteUri))).Replace("-", "").ToLowerInvariant()
+            Dim config As String = Path.Combine(home, ".local", "share", "ECM_FactoryProgrammer", "ECMFactoryProgrammer.exe_Url_" & hash, "user.config")
+            Directory.CreateDirectory(Path.GetDirectoryName(config))
+            Dim userConfig = <configuration>
+                                 <configSections>
+                                     <sectionGroup name="userSettings" type="System.Configuration.UserSettingsGroup, System, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089">
+                                         <section name="ECM_Toolbox_Application.My.MySettings" type="System.Configuration.ClientSettingsSection, System, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089" requirePermission="false"/>
+                                     </sectionGroup>
+                                 </configSections>
+                                 <userSettings><ECM_Toolbox_Application.My.MySettings>
+                                         <setting name="INSTALL_DATA" serializeAs="String">
+                                             <value><%= InstallData.SerializeAndEncrypt(New InstallData) %></value>
+                                         </setting>
+                                     </ECM_Toolbox_Application.My.MySettings></userSettings>
+                             </configuration>
+            userConfig.Save(config)
+        End If
 
         Dim info As New ProcessStartInfo("bash", String.Format("""{0}"" --port 9 -- mono ECMFactoryProgrammer.exe", Path.Combine(root, "stubs", "Device", "with-device.sh")))
         info.UseShellExecute = False
-        info.WorkingDirectory = programDir
+        info.WorkingDirectory = ProgramDir()
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
         info.EnvironmentVariables("HOME") = home
@@ -34,11 +81,10 @@ Public Class ProgramStartTests
             Dim output = program.StandardOutput.ReadToEndAsync()
             Dim errors = program.StandardError.ReadToEndAsync()
             Try
-                ' "... Do you want to browse for a valid license file?" (Yes/No): No.
-                Answer("^License File Not Found$", "n")
-                ' The notice: "Runtime License Not Found. ... Software will close." (OK).
-                Answer("^License$", "Return")
-                Assert.True(program.WaitForExit(60000), "the program did not end after the licence notice")
+                For i As Integer = 0 To answers.Length - 1 Step 2
+                    Answer(answers(i), answers(i + 1))
+                Next
+                Assert.True(program.WaitForExit(60000), "the program did not end after its last box")
             Catch ex As TimeoutException
                 If Not program.HasExited Then program.Kill()
                 program.WaitForExit()
@@ -47,25 +93,32 @@ Public Class ProgramStartTests
                 If Not program.HasExited Then program.Kill()
             End Try
             program.WaitForExit()
-            Dim log As String = output.Result & errors.Result
-            Assert.DoesNotContain("Unhandled Exception", log)
+            Assert.DoesNotContain("Unhandled Exception", output.Result & errors.Result)
             Assert.Equal(0, program.ExitCode)
         End Using
-
-        ' No licence file was made anywhere the program looks.
-        Assert.Empty(Directory.GetFiles(home, "ECM_License*.dat", SearchOption.AllDirectories))
-        Assert.Empty(Directory.GetFiles(programDir, "ECM_License*.dat"))
-        Directory.Delete(home, True)
-    End Sub
+        Return home
+    End Function
 
     ''' <summary>
-    ''' Waits for a top-level window whose title matches the pattern and sends it the key.
+    ''' Waits for a visible window whose title matches the pattern, sends it the key and waits until it
+    ''' is gone, so that the next pattern does not find it again.
     ''' </summary>
     Private Shared Sub Answer(ByVal titlePattern As String, ByVal key As String)
-        Dim window As String = XDoTool(String.Format("search --sync --name ""{0}""", titlePattern), WAIT_MS).Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)(0)
+        Dim search As String = String.Format("search --onlyvisible --name ""{0}""", titlePattern)
+        Dim window As String = Windows(XDoTool(search.Replace("search", "search --sync"), WAIT_MS))(0)
         Threading.Thread.Sleep(1000)
-        XDoTool(String.Format("key --window {0} {1}", window, key), 10000)
+        XDoTool(String.Format("windowfocus --sync {0} key {1}", window, key), 10000)
+        Dim waited As Integer = 0
+        Do While Array.IndexOf(Windows(XDoTool(search, 10000)), window) >= 0
+            If waited > 30000 Then Throw New TimeoutException("the box '" & titlePattern & "' stayed open")
+            Threading.Thread.Sleep(500)
+            waited += 500
+        Loop
     End Sub
+
+    Private Shared Function Windows(ByVal ids As String) As String()
+        Return ids.Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
 
     Private Shared Function XDoTool(ByVal args As String, ByVal timeoutMs As Integer) As String
         Dim info As New ProcessStartInfo("xdotool", args)
@@ -80,6 +133,10 @@ Public Class ProgramStartTests
             End If
             Return output.Result
         End Using
+    End Function
+
+    Private Shared Function ProgramDir() As String
+        Return Path.Combine(RepositoryRoot(), "001_ECMFactoryProgrammer", "src", "bin", "Debug")
     End Function
 
     Private Shared Function RepositoryRoot() As String
