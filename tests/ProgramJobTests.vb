@@ -1,0 +1,243 @@
+' Jobs of the program (001 frmMain), each started from its control as the operator starts it,
+' against the device stand-in (stubs/Device) on COM72. The tests begin behind the licence check:
+' the form and its ECMApplication are made without their constructors (whose licence search would
+' prompt), and given what InitializeApplication sets after a passed check. No licence file is
+' made. CommManager's port is Shared, so the tests run in the one "Device" collection.
+' A motor programmed to success is not driven here: before writing, DetectInvalidDataAndRecover
+' looks the motor's group up in GroupLookup.xml beside Application.StartupPath, which under the test
+' host is the SDK's test host folder, and a group not found there is told in a message box.
+
+Imports System.IO
+Imports System.Reflection
+Imports System.Resources
+Imports System.Runtime.Serialization
+Imports System.Windows.Forms
+Imports ECM_ComPort_IO_Lib
+Imports ECM_FactoryProgrammer
+Imports ProgramGlobals = ECM_FactoryProgrammer.Globals
+Imports ECM_Toolbox_Application
+Imports SyvaRa
+Imports Xunit
+
+<Collection("Device")>
+Public Class ProgramJobTests
+    Implements IDisposable
+
+    Private Const PORT As Integer = 72
+    Private Const ANY As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
+
+    Private ReadOnly m_device As New DeviceFixture
+    Private ReadOnly m_folder As String = Path.Combine(Path.GetTempPath(), "programjobs-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly m_form As frmMain
+
+    Public Sub New()
+        Directory.CreateDirectory(m_folder)
+        With ProgramGlobals.Settings
+            .DATA_FILE_PATH = m_folder
+            .LINK_MODE_FILE_PATH = m_folder
+            .PROGRAMS_FILTER = ""
+            .INCLUDE_SUB_FOLDERS = False
+            .DISPLAY_ERRORS_IN_LINK_MODE = False
+        End With
+        m_form = ProgramBehindTheLicenceCheck()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ProgramGlobals.App.ComPort.Disconnect()
+        m_device.Dispose()
+        m_form.Dispose()
+        ProgramGlobals.Settings.Reload()
+        Directory.Delete(m_folder, True)
+    End Sub
+
+    ''' <summary>
+    ''' frmMain and its ECMApplication as they stand after InitializeApplication passed the licence
+    ''' check: the form's own fields and components, the application's port, licence holder and
+    ''' schema versions, the logger, the log window and the Stopped status.
+    ''' </summary>
+    Private Function ProgramBehindTheLicenceCheck() As frmMain
+        Dim app As ECMApplication = CType(FormatterServices.GetUninitializedObject(GetType(ECMApplication)), ECMApplication)
+        SetMember(app, "m_features", New Features(New InstallData()))
+        SetMember(app, "m_ComPort", New CommManager(PORT))
+        SetMember(app, "_AlternativeCustomernames", New List(Of String))
+        SetMember(app, "resManager", New ResourceManager("ECM_Toolbox_Application.strRosettaStone", GetType(ECMApplication).Assembly))
+        CallMember(app, "SetSchemaVersions")
+        app.License.CustomerName = "Acme"
+        ProgramGlobals.App = app
+        ProgramGlobals.Logger = New cLogger()
+        ProgramGlobals.CorrectTIBVersion = True
+
+        Dim form As frmMain = CType(FormatterServices.GetUninitializedObject(GetType(frmMain)), frmMain)
+        GetType(Form).GetConstructor(Type.EmptyTypes).Invoke(form, Nothing)
+        SetMember(form, "programList", New List(Of String))
+        SetMember(form, "populateWorker", New System.ComponentModel.BackgroundWorker())
+        SetMember(form, "fileListPopulatedSema", New Threading.ManualResetEvent(False))
+        SetMember(form, "LinkModeHashTable", New Hashtable())
+        SetMember(form, "PgmSuccessMsg", New ResourceManager("ECM_FactoryProgrammer.strRosettaStone", GetType(frmMain).Assembly).GetString("strSuccessfullyProgrammedMotor"))
+        SetMember(form, "ErrorFilePath", AppDomain.CurrentDomain.BaseDirectory)
+        CallMember(form, "InitializeComponent")
+        form.Show()
+        ProgramGlobals.MainForm = form
+        app.LogControl = Member(Of ComPortLogControl.ComPortLogControl)(form, "txtLog")
+        CallMember(form, "UpdateStatus", [Enum].Parse(GetType(frmMain).GetNestedType("StatusEnum", ANY), "Stopped"))
+        Return form
+    End Function
+
+    Private Shared Function Member(Of T)(ByVal obj As Object, ByVal name As String) As T
+        Dim type As Type = obj.GetType()
+        Do
+            Dim f As FieldInfo = type.GetField(name, ANY)
+            If f IsNot Nothing Then Return CType(f.GetValue(obj), T)
+            Dim p As PropertyInfo = type.GetProperty(name, ANY)
+            If p IsNot Nothing Then Return CType(p.GetValue(obj, Nothing), T)
+            type = type.BaseType
+        Loop
+    End Function
+
+    Private Shared Sub SetMember(ByVal obj As Object, ByVal name As String, ByVal value As Object)
+        Dim p As PropertyInfo = obj.GetType().GetProperty(name, ANY)
+        If p IsNot Nothing AndAlso p.CanWrite Then
+            p.SetValue(obj, value, Nothing)
+        Else
+            obj.GetType().GetField(name, ANY).SetValue(obj, value)
+        End If
+    End Sub
+
+    Private Shared Function CallMember(ByVal obj As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return obj.GetType().GetMethod(name, ANY).Invoke(obj, args)
+    End Function
+
+    Private Function Status() As String
+        Return Member(Of Object)(m_form, "Status").ToString()
+    End Function
+
+    ''' <summary>An application file of product type mpt holding one published program per name.</summary>
+    Private Sub WriteApplication(ByVal name As String, ByVal mpt As UserMemory.ProductTypes, ParamArray programs() As String)
+        Dim xml As String = "<?xml version=""1.0""?><application><filter /><SchemaVer>9</SchemaVer><customer>" & UserMemory.Encode("Acme") &
+                            "</customer><MotorProductType>" & CInt(mpt) & "</MotorProductType><motorPrograms>"
+        For i As Integer = 0 To programs.Length - 1
+            Dim mdl As ECM_Model = NewModel(mpt)
+            mdl.MdlName = programs(i)
+            mdl.Notes = "Notes of " & programs(i)
+            mdl.PublicationStatus = ECM_Model.PubState.Published
+            mdl.EE.GUID_ee = Guid.NewGuid()
+            mdl.ReadFromEE()
+            xml &= mdl.GetXML(CShort(i), 9)
+        Next
+        File.WriteAllText(Path.Combine(m_folder, name & "." & ECM_Application.AppFileType), xml & "</motorPrograms></application>")
+    End Sub
+
+    ''' <summary>Lists the application files as the populate timer does, and selects a program.</summary>
+    Private Sub SelectProgram(ByVal item As String)
+        CallMember(m_form, "RunPopulateTimerLogic")
+        Dim done As Threading.ManualResetEvent = Member(Of Threading.ManualResetEvent)(m_form, "fileListPopulatedSema")
+        Do Until done.WaitOne(50)
+            Application.DoEvents()
+        Loop
+        Member(Of ComboBox)(m_form, "cboProgram").SelectedItem = item
+    End Sub
+
+    ''' <summary>The motor's user memory as the stand-in holds it now.</summary>
+    Private Function ReadMotor(ByVal mpt As UserMemory.ProductTypes) As UserMemory
+        Dim motor As UserMemory = NewUserMemory(mpt)
+        Assert.True(ProgramGlobals.App.ComPort.ReadUserMemory(motor), ProgramGlobals.App.ComPort.ErrorMessage)
+        ProgramGlobals.App.ComPort.Disconnect()
+        Return motor
+    End Function
+
+    ''' <summary>
+    ''' Turns link mode on with a LinkMode.txt of these lines in its folder, lets the form run until
+    ''' the file is processed, turns link mode off and gives the results file.
+    ''' </summary>
+    Private Function RunLinkMode(ParamArray lines() As String) As String
+        Dim results As String = Path.Combine(m_folder, "LinkModeResults.txt")
+        File.WriteAllLines(Path.Combine(m_folder, "LinkMode.txt"), lines)
+        Member(Of MenuItem)(m_form, "mnuOptionsLinkMode").PerformClick()
+        Dim deadline As Date = Now.AddSeconds(120)
+        Do Until (File.Exists(results) AndAlso Status() = "LinkMode_Monitoring") OrElse Now > deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.False(File.Exists(Path.Combine(m_folder, "LinkMode.txt")))
+        Member(Of MenuItem)(m_form, "mnuOptionsLinkMode").PerformClick()
+        Assert.Equal("Stopped", Status())
+        Return File.ReadAllText(results)
+    End Function
+
+    <Fact>
+    Public Sub SelectsAProgramFromTwoApplicationFiles()
+        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
+        WriteApplication("Pumps", UserMemory.ProductTypes.X13, "Pump 1")
+
+        SelectProgram("Pumps~Pump 1")
+
+        Assert.Equal(3, Member(Of ComboBox)(m_form, "cboProgram").Items.Count)
+        Assert.Equal("Pump 1", Member(Of ECM_Model)(m_form, "MtrPgm").MdlName)
+        Assert.Equal("Notes of Pump 1", Member(Of TextBox)(m_form, "txtNotes").Text)
+    End Sub
+
+    <Fact>
+    Public Sub LinkModeProcessesOneLinkModeFile()
+        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
+        SelectProgram("Blowers~Blower 1")
+        m_device.Start("X13", PORT)
+
+        ' The stand-in's motor holds a program already; the file does not allow reprogramming it.
+        Dim results As String = RunLinkMode("ALLOW_REPROGRAM=No")
+
+        Assert.Contains(",Failure,", results)
+        Assert.Contains("programmed before", results)
+    End Sub
+
+    <Fact>
+    Public Sub ProgramOfAnotherProductTypeIsRefused()
+        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
+        SelectProgram("Blowers~Blower 1")
+        m_device.Start("ECM_5_0", PORT)
+        Dim before() As Byte = ReadMotor(UserMemory.ProductTypes.ECM_5_0).vEE
+
+        Dim results As String = RunLinkMode("ALLOW_REPROGRAM=Yes")
+
+        Assert.Contains(",Failure,", results)
+        Assert.Contains("ECM_5_0", results)
+        Assert.Equal(before, ReadMotor(UserMemory.ProductTypes.ECM_5_0).vEE)
+    End Sub
+
+    <Fact>
+    Public Sub AuditReadsTheMotorAndNamesItsProgram()
+        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
+        SelectProgram("Blowers~Blower 2")
+        Dim program As UserMemory = Member(Of ECM_Model)(m_form, "MtrPgm").EE
+        program.RecalculateStoredChecksums()
+        Dim motFile As String = Path.Combine(m_folder, "motor.mot")
+        program.SaveToMotorolaHexFile(motFile)
+        m_device.Start("X13", PORT, motFile:=motFile)
+
+        ' mnuFileAudit shows this report in a message box.
+        Dim report As String = CStr(CallMember(m_form, "AuditAMotor"))
+
+        Assert.Contains(": Blowers~Blower 2", report)
+        Assert.Contains(program.GetMotorInfo(), report)
+    End Sub
+
+    <Fact>
+    Public Sub CableTestRunsUntilStopped()
+        m_device.Start("X13", PORT)
+        Dim countAtStop As String = Nothing
+        Dim cableTest As Button = Member(Of Button)(m_form, "cmdCableTest")
+        Using stopper As New Timer With {.Interval = 50}
+            AddHandler stopper.Tick, Sub()
+                                         If countAtStop Is Nothing AndAlso Member(Of TextBox)(m_form, "txtCableTestCount").Text = "2" Then
+                                             countAtStop = "2"
+                                             cableTest.PerformClick()
+                                         End If
+                                     End Sub
+            stopper.Start()
+            cableTest.PerformClick()
+        End Using
+
+        Assert.Equal("2", countAtStop)
+        Assert.Equal("Stopped", Status())
+    End Sub
+
+End Class
