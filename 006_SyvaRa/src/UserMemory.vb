@@ -309,11 +309,11 @@ Public MustInherit Class UserMemory
     End Enum
 
     Public Enum Demand_Mode As Integer
-        Cool = 0
-        Heat_Pump = 1
-        Back_Up = 2
-        Min_AltK2SpdLo = 3
-        Max_AltKEm = 4
+        Min_AltK2SpdLo = 0
+        Max_AltKEm = 1
+        Cool = 2
+        Heat_Pump = 3
+        Back_Up = 4
     End Enum
 
     Public Enum Demand_Adjust_Factor As Integer
