@@ -2,7 +2,9 @@
 ' against the device stand-in (stubs/Device) on COM72. The tests begin behind the licence check:
 ' the form and its ECMApplication are made without their constructors (whose licence search would
 ' prompt), and given what InitializeApplication sets after a passed check. No licence file is
-' made. CommManager's port is Shared, so the tests run in the one "Device" collection.
+' made. Each test runs on a thread of its own that makes, uses and disposes the form, as the
+' program's UI thread does. CommManager's port is Shared, so the tests run in the one "Device"
+' collection.
 ' A motor programmed to success is not driven here: before writing, DetectInvalidDataAndRecover
 ' looks the motor's group up in GroupLookup.xml beside Application.StartupPath, which under the test
 ' host is the SDK's test host folder, and a group not found there is told in a message box.
@@ -28,7 +30,7 @@ Public Class ProgramJobTests
 
     Private ReadOnly m_device As New DeviceFixture
     Private ReadOnly m_folder As String = Path.Combine(Path.GetTempPath(), "programjobs-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly m_form As frmMain
+    Private m_form As frmMain
 
     Public Sub New()
         Directory.CreateDirectory(m_folder)
@@ -39,15 +41,32 @@ Public Class ProgramJobTests
             .INCLUDE_SUB_FOLDERS = False
             .DISPLAY_ERRORS_IN_LINK_MODE = False
         End With
-        m_form = ProgramBehindTheLicenceCheck()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ProgramGlobals.App.ComPort.Disconnect()
         m_device.Dispose()
-        m_form.Dispose()
         ProgramGlobals.Settings.Reload()
         Directory.Delete(m_folder, True)
+    End Sub
+
+    ''' <summary>Runs the job on a UI thread of its own, with the form made behind the licence check.</summary>
+    Private Sub OnUiThread(ByVal job As Action)
+        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Dim ui As New Threading.Thread(Sub()
+                                           Try
+                                               m_form = ProgramBehindTheLicenceCheck()
+                                               job()
+                                           Catch ex As Exception
+                                               failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                                           Finally
+                                               ProgramGlobals.App.ComPort.Disconnect()
+                                               If m_form IsNot Nothing Then m_form.Dispose()
+                                           End Try
+                                       End Sub)
+        ui.SetApartmentState(Threading.ApartmentState.STA)
+        ui.Start()
+        ui.Join()
+        If failure IsNot Nothing Then failure.Throw()
     End Sub
 
     ''' <summary>
@@ -127,13 +146,14 @@ Public Class ProgramJobTests
         File.WriteAllText(Path.Combine(m_folder, name & "." & ECM_Application.AppFileType), xml & "</motorPrograms></application>")
     End Sub
 
-    ''' <summary>Lists the application files as the populate timer does, and selects a program.</summary>
+    ''' <summary>
+    ''' Lists the application files as the populate worker does, on this thread (Mono's WinForms
+    ''' reports a worker's completion to the first UI thread of the process only), and selects a
+    ''' program.
+    ''' </summary>
     Private Sub SelectProgram(ByVal item As String)
-        CallMember(m_form, "RunPopulateTimerLogic")
-        Dim done As Threading.ManualResetEvent = Member(Of Threading.ManualResetEvent)(m_form, "fileListPopulatedSema")
-        Do Until done.WaitOne(50)
-            Application.DoEvents()
-        Loop
+        CallMember(m_form, "populateWorker_DoWork", Nothing, Nothing)
+        CallMember(m_form, "populateWorker_RunWorkerCompleted", Nothing, Nothing)
         Member(Of ComboBox)(m_form, "cboProgram").SelectedItem = item
     End Sub
 
@@ -166,78 +186,88 @@ Public Class ProgramJobTests
 
     <Fact>
     Public Sub SelectsAProgramFromTwoApplicationFiles()
-        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
-        WriteApplication("Pumps", UserMemory.ProductTypes.X13, "Pump 1")
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
+            WriteApplication("Pumps", UserMemory.ProductTypes.X13, "Pump 1")
 
-        SelectProgram("Pumps~Pump 1")
+            SelectProgram("Pumps~Pump 1")
 
-        Assert.Equal(3, Member(Of ComboBox)(m_form, "cboProgram").Items.Count)
-        Assert.Equal("Pump 1", Member(Of ECM_Model)(m_form, "MtrPgm").MdlName)
-        Assert.Equal("Notes of Pump 1", Member(Of TextBox)(m_form, "txtNotes").Text)
+            Assert.Equal(3, Member(Of ComboBox)(m_form, "cboProgram").Items.Count)
+            Assert.Equal("Pump 1", Member(Of ECM_Model)(m_form, "MtrPgm").MdlName)
+            Assert.Equal("Notes of Pump 1", Member(Of TextBox)(m_form, "txtNotes").Text)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub LinkModeProcessesOneLinkModeFile()
-        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
-        SelectProgram("Blowers~Blower 1")
-        m_device.Start("X13", PORT)
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
+            SelectProgram("Blowers~Blower 1")
+            m_device.Start("X13", PORT)
 
-        ' The stand-in's motor holds a program already; the file does not allow reprogramming it.
-        Dim results As String = RunLinkMode("ALLOW_REPROGRAM=No")
+            ' The stand-in's motor holds a program already; the file does not allow reprogramming it.
+            Dim results As String = RunLinkMode("ALLOW_REPROGRAM=No")
 
-        Assert.Contains(",Failure,", results)
-        Assert.Contains("programmed before", results)
+            Assert.Contains(",Failure,", results)
+            Assert.Contains("programmed before", results)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub ProgramOfAnotherProductTypeIsRefused()
-        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
-        SelectProgram("Blowers~Blower 1")
-        m_device.Start("ECM_5_0", PORT)
-        Dim before() As Byte = ReadMotor(UserMemory.ProductTypes.ECM_5_0).vEE
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
+            SelectProgram("Blowers~Blower 1")
+            m_device.Start("ECM_5_0", PORT)
+            Dim before() As Byte = ReadMotor(UserMemory.ProductTypes.ECM_5_0).vEE
 
-        Dim results As String = RunLinkMode("ALLOW_REPROGRAM=Yes")
+            Dim results As String = RunLinkMode("ALLOW_REPROGRAM=Yes")
 
-        Assert.Contains(",Failure,", results)
-        Assert.Contains("ECM_5_0", results)
-        Assert.Equal(before, ReadMotor(UserMemory.ProductTypes.ECM_5_0).vEE)
+            Assert.Contains(",Failure,", results)
+            Assert.Contains("ECM_5_0", results)
+            Assert.Equal(before, ReadMotor(UserMemory.ProductTypes.ECM_5_0).vEE)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub AuditReadsTheMotorAndNamesItsProgram()
-        WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
-        SelectProgram("Blowers~Blower 2")
-        Dim program As UserMemory = Member(Of ECM_Model)(m_form, "MtrPgm").EE
-        program.RecalculateStoredChecksums()
-        Dim motFile As String = Path.Combine(m_folder, "motor.mot")
-        program.SaveToMotorolaHexFile(motFile)
-        m_device.Start("X13", PORT, motFile:=motFile)
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
+            SelectProgram("Blowers~Blower 2")
+            Dim program As UserMemory = Member(Of ECM_Model)(m_form, "MtrPgm").EE
+            program.RecalculateStoredChecksums()
+            Dim motFile As String = Path.Combine(m_folder, "motor.mot")
+            program.SaveToMotorolaHexFile(motFile)
+            m_device.Start("X13", PORT, motFile:=motFile)
 
-        ' mnuFileAudit shows this report in a message box.
-        Dim report As String = CStr(CallMember(m_form, "AuditAMotor"))
+            ' mnuFileAudit shows this report in a message box.
+            Dim report As String = CStr(CallMember(m_form, "AuditAMotor"))
 
-        Assert.Contains(": Blowers~Blower 2", report)
-        Assert.Contains(program.GetMotorInfo(), report)
+            Assert.Contains(": Blowers~Blower 2", report)
+            Assert.Contains(program.GetMotorInfo(), report)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub CableTestRunsUntilStopped()
-        m_device.Start("X13", PORT)
-        Dim countAtStop As String = Nothing
-        Dim cableTest As Button = Member(Of Button)(m_form, "cmdCableTest")
-        Using stopper As New Timer With {.Interval = 50}
-            AddHandler stopper.Tick, Sub()
-                                         If countAtStop Is Nothing AndAlso Member(Of TextBox)(m_form, "txtCableTestCount").Text = "2" Then
-                                             countAtStop = "2"
-                                             cableTest.PerformClick()
-                                         End If
-                                     End Sub
-            stopper.Start()
-            cableTest.PerformClick()
-        End Using
+        OnUiThread(Sub()
+            m_device.Start("X13", PORT)
+            Dim countAtStop As String = Nothing
+            Dim cableTest As Button = Member(Of Button)(m_form, "cmdCableTest")
+            Using stopper As New Timer With {.Interval = 50}
+                AddHandler stopper.Tick, Sub()
+                                             If countAtStop Is Nothing AndAlso Member(Of TextBox)(m_form, "txtCableTestCount").Text = "2" Then
+                                                 countAtStop = "2"
+                                                 cableTest.PerformClick()
+                                             End If
+                                         End Sub
+                stopper.Start()
+                cableTest.PerformClick()
+            End Using
 
-        Assert.Equal("2", countAtStop)
-        Assert.Equal("Stopped", Status())
+            Assert.Equal("2", countAtStop)
+            Assert.Equal("Stopped", Status())
+        End Sub)
     End Sub
 
 End Class
