@@ -108,7 +108,7 @@ Namespace ZALVOLOR.Math
         ''' Gauss-Jordan inverse of the n by n matrix in A (indices 1 to n) into B; A is not
         ''' changed. Ier is 1 when A is singular, else 0.
         ''' </summary>
-        Private Sub Inverse(ByVal n As Integer, ByVal A(,) As Double, ByVal B(,) As Double, ByRef Ier As Integer)
+        Friend Shared Sub Inverse(ByVal n As Integer, ByVal A(,) As Double, ByVal B(,) As Double, ByRef Ier As Integer)
             Dim W(,) As Double = CType(A.Clone(), Double(,))
             Dim r As Integer, c As Integer, p As Integer
             For r = 1 To n

@@ -150,46 +150,10 @@ Namespace ZALVOLOR.Math
         End Sub
 
         ''' <summary>
-        ''' Gauss-Jordan inverse of the n by n matrix in A (indices 1 to n) into B; A is not
-        ''' changed. Ier is 1 when A is singular, else 0.
+        ''' The inverse of the n by n matrix in A into B, as Kfix computes it.
         ''' </summary>
         Private Sub Inverse(ByVal n As Integer, ByVal A(,) As Double, ByVal B(,) As Double, ByRef Ier As Integer)
-            Dim W(,) As Double = CType(A.Clone(), Double(,))
-            Dim r As Integer, c As Integer, p As Integer
-            For r = 1 To n
-                For c = 1 To n
-                    B(r, c) = If(r = c, 1.0, 0.0)
-                Next
-            Next
-            Ier = 0
-            For c = 1 To n
-                p = c
-                For r = c + 1 To n
-                    If System.Math.Abs(W(r, c)) > System.Math.Abs(W(p, c)) Then p = r
-                Next
-                If System.Math.Abs(W(p, c)) < 1.0E-12 Then
-                    Ier = 1
-                    Return
-                End If
-                For k As Integer = 1 To n
-                    Dim t As Double = W(c, k) : W(c, k) = W(p, k) : W(p, k) = t
-                    t = B(c, k) : B(c, k) = B(p, k) : B(p, k) = t
-                Next
-                Dim pivot As Double = W(c, c)
-                For k As Integer = 1 To n
-                    W(c, k) /= pivot
-                    B(c, k) /= pivot
-                Next
-                For r = 1 To n
-                    If r <> c Then
-                        Dim f As Double = W(r, c)
-                        For k As Integer = 1 To n
-                            W(r, k) -= f * W(c, k)
-                            B(r, k) -= f * B(c, k)
-                        Next
-                    End If
-                Next
-            Next
+            Kfix.Inverse(n, A, B, Ier)
         End Sub
 
     End Class
