@@ -5,9 +5,9 @@
 ' made. Each test runs on a thread of its own that makes, uses and disposes the form, as the
 ' program's UI thread does. CommManager's port is Shared, so the tests run in the one "Device"
 ' collection.
-' A motor programmed to success is not driven here: before writing, DetectInvalidDataAndRecover
-' looks the motor's group up in GroupLookup.xml beside Application.StartupPath, which under the test
-' host is the SDK's test host folder, and a group not found there is told in a message box.
+' Before writing, DetectInvalidDataAndRecover looks the motor's group up in GroupLookup.xml beside
+' Application.StartupPath (under the test host, the SDK's test host folder) and tells a group not
+' found there in a message box; the programming tests answer the boxes the program shows.
 
 Imports System.IO
 Imports System.Reflection
@@ -40,6 +40,7 @@ Public Class ProgramJobTests
             .PROGRAMS_FILTER = ""
             .INCLUDE_SUB_FOLDERS = False
             .DISPLAY_ERRORS_IN_LINK_MODE = False
+            .DATA_RECOVERY_PATH = m_folder
         End With
     End Sub
 
@@ -184,6 +185,42 @@ Public Class ProgramJobTests
         Return File.ReadAllText(results)
     End Function
 
+    ''' <summary>Answers each message box shown on this thread with OK.</summary>
+    Private Function AnswerMessageBoxes() As Timer
+        Dim answerer As New Timer With {.Interval = 100}
+        AddHandler answerer.Tick, Sub()
+                                      For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                          If box IsNot m_form AndAlso box.Modal Then
+                                              box.DialogResult = DialogResult.OK
+                                          End If
+                                      Next
+                                  End Sub
+        answerer.Start()
+        Return answerer
+    End Function
+
+    ''' <summary>The image of a motor new from the line: made on 14 Dec 2026, never programmed.</summary>
+    Private Function NewMotorFile(ByVal serialNumber As Integer) As String
+        Dim motor As UserMemory = NewUserMemory(UserMemory.ProductTypes.X13)
+        motor.ByteValueAt("_nvMfrDate0") = 26
+        motor.ByteValueAt("_nvMfrDate1") = 12
+        motor.ByteValueAt("_nvMfrDate2") = 14
+        motor.LongWordValueAt("_nvSerNum") = serialNumber
+        motor.GUID_ee = Guid.Empty
+        motor.RecalculateStoredChecksums()
+        Dim motFile As String = Path.Combine(m_folder, serialNumber & ".mot")
+        motor.SaveToMotorolaHexFile(motFile)
+        Return motFile
+    End Function
+
+    ''' <summary>Programs a quantity of motors from cmdStartStop.</summary>
+    Private Sub ProgramMotors(ByVal quantity As Integer)
+        Member(Of NumericUpDown)(m_form, "nudQuantity").Value = quantity
+        Using AnswerMessageBoxes()
+            Member(Of Button)(m_form, "cmdStartStop").PerformClick()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SelectsAProgramFromTwoApplicationFiles()
         OnUiThread(Sub()
@@ -267,6 +304,75 @@ Public Class ProgramJobTests
 
             Assert.Equal("2", countAtStop)
             Assert.Equal("Stopped", Status())
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ProgramsOneMotorAndPrintsItsLabelToFile()
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
+            SelectProgram("Blowers~Blower 1")
+            Dim program As ECM_Model = Member(Of ECM_Model)(m_form, "MtrPgm")
+            program.EE.Label.ReportDefinition = "<DrawablePicture><DrawableText ContentType=""SerialNumber"" Text="""" /><DrawableText ContentType=""TextFromFile1"" Text="""" /></DrawablePicture>"
+            File.WriteAllText(Path.Combine(m_folder, "LabelInfo.txt"), "TextFromFile1=Line 7" & vbLf)
+            With ProgramGlobals.Settings
+                .LABEL_INFO_FILE_PATH = m_folder
+                .PRINT_LABEL = True
+                .PRINT_TO_FILE = True
+                .PRINT_TO_FILE_PATH = Path.Combine(m_folder, "label.txt")
+            End With
+            m_device.Start("X13", PORT, motFile:=NewMotorFile(1001))
+
+            ProgramMotors(1)
+
+            Assert.Equal("WaitingForDisconnect", Status())
+            Dim motor As UserMemory = ReadMotor(UserMemory.ProductTypes.X13)
+            Assert.Equal(program.EE.GUID_ee, motor.GUID_ee)
+            Assert.Equal(1001, CInt(motor.LongWordValueAt("_nvSerNum")))
+            Assert.Equal({motor.SerialNumberAsBase36, "Line 7"}, File.ReadAllLines(ProgramGlobals.Settings.PRINT_TO_FILE_PATH))
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ProgramsABatchOfTwoMotorsPluggedInTurn()
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
+            SelectProgram("Blowers~Blower 1")
+            ProgramGlobals.Settings.PRINT_LABEL = False
+            m_device.Start("X13", PORT, motFile:=NewMotorFile(1001))
+            Dim plugged As Integer = 1
+            ' The operator unplugs each motor programmed and plugs in the next.
+            Using operatorHand As New Timer With {.Interval = 200}
+                AddHandler operatorHand.Tick, Sub()
+                                              If Status() = "WaitingForDisconnect" AndAlso m_device.PortNumber <> 0 AndAlso plugged = 1 Then
+                                                  m_device.Stop()
+                                              ElseIf Status() = "Programming" AndAlso m_device.PortNumber = 0 Then
+                                                  m_device.Start("X13", PORT, motFile:=NewMotorFile(1002))
+                                                  plugged += 1
+                                              End If
+                                          End Sub
+                operatorHand.Start()
+                ProgramMotors(2)
+            End Using
+
+            Assert.Equal(2, plugged)
+            Assert.Equal(2, Member(Of ProgressBar)(m_form, "pbBatchProgress").Value)
+            Assert.Equal("WaitingForDisconnect", Status())
+            Dim second As UserMemory = ReadMotor(UserMemory.ProductTypes.X13)
+            Assert.Equal(1002, CInt(second.LongWordValueAt("_nvSerNum")))
+            Assert.Equal(Member(Of ECM_Model)(m_form, "MtrPgm").EE.GUID_ee, second.GUID_ee)
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub QuantityOutOfRangeIsBroughtIntoRange()
+        OnUiThread(Sub()
+            Dim quantity As NumericUpDown = Member(Of NumericUpDown)(m_form, "nudQuantity")
+            quantity.Text = CStr(quantity.Maximum + 1)
+
+            m_form.ValidateChildren()
+
+            Assert.Equal(quantity.Maximum, quantity.Value)
         End Sub)
     End Sub
 
