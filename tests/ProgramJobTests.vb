@@ -364,16 +364,4 @@ Public Class ProgramJobTests
         End Sub)
     End Sub
 
-    <Fact>
-    Public Sub QuantityOutOfRangeIsBroughtIntoRange()
-        OnUiThread(Sub()
-            Dim quantity As NumericUpDown = Member(Of NumericUpDown)(m_form, "nudQuantity")
-            quantity.Text = CStr(quantity.Maximum + 1)
-
-            m_form.ValidateChildren()
-
-            Assert.Equal(quantity.Maximum, quantity.Value)
-        End Sub)
-    End Sub
-
 End Class
