@@ -8,16 +8,7 @@ Imports System.Xml.Serialization
 ''' </summary>
 Public Class InstallData
 
-    Private _licenses As New List(Of LicenseData)
-
-    Public Property Licenses() As List(Of LicenseData)
-        Get
-            Return _licenses
-        End Get
-        Set(ByVal value As List(Of LicenseData))
-            _licenses = value
-        End Set
-    End Property
+    Public Property Licenses As New List(Of LicenseData)
 
     ''' <summary>
     ''' Reads the setting's text back. Returns Nothing when the text cannot be decrypted or is not
