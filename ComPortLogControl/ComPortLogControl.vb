@@ -1,8 +1,7 @@
 ''' <summary>
 ''' The serial traffic log window: a read-only text box that shows each logged entry on its own
 ''' line, coloured by its class (sent, received, error). CommManager (SetLogWindow) and
-''' ECMApplication (LogControl) write to it. While LogPaused is set, entries are held and shown
-''' when logging resumes.
+''' ECMApplication (LogControl) write to it. While LogPaused is set, entries are not shown.
 ''' </summary>
 Public Class ComPortLogControl
     Inherits RichTextBox
@@ -46,30 +45,13 @@ Public Class ComPortLogControl
         tib_turn_on_24v
     End Enum
 
-    Private m_paused As Boolean
-    Private m_held As New List(Of KeyValuePair(Of LogClass, String))
-
     Public Sub New()
         MyBase.New()
         Me.ReadOnly = True
         Me.WordWrap = False
     End Sub
 
-    Public Property LogPaused() As Boolean
-        Get
-            Return m_paused
-        End Get
-        Set(ByVal value As Boolean)
-            m_paused = value
-            If Not m_paused Then
-                Dim held As KeyValuePair(Of LogClass, String)() = m_held.ToArray()
-                m_held.Clear()
-                For Each entry As KeyValuePair(Of LogClass, String) In held
-                    Log(entry.Key, entry.Value, CommandType.None)
-                Next
-            End If
-        End Set
-    End Property
+    Public Property LogPaused As Boolean
 
     Public Sub Log(ByVal lgClass As LogClass, ByVal msg As String, Optional ByVal lgType As CommandType = CommandType.None)
         ' CommManager may log from a worker thread; the text box is written on its own thread.
@@ -77,10 +59,7 @@ Public Class ComPortLogControl
             Me.BeginInvoke(New Action(Of LogClass, String, CommandType)(AddressOf Log), lgClass, msg, lgType)
             Return
         End If
-        If m_paused Then
-            m_held.Add(New KeyValuePair(Of LogClass, String)(lgClass, msg))
-            Return
-        End If
+        If LogPaused Then Return
 
         If msg Is Nothing Then msg = ""
         If Not msg.EndsWith(vbLf) Then msg &= vbCrLf
