@@ -24,14 +24,8 @@ Public Class Encryption
     ''' </summary>
     Private Shared Function EncryptBytes(ByVal plain As Byte()) As Byte()
         Using Rijndael As New RijndaelManaged()
-            Rijndael.GenerateIV()
-            Using ms As New MemoryStream()
-                ms.Write(Rijndael.IV, 0, Rijndael.IV.Length)
-                Using cs As New CryptoStream(ms, Rijndael.CreateEncryptor(CryptoKey, Rijndael.IV), CryptoStreamMode.Write)
-                    cs.Write(plain, 0, plain.Length)
-                    cs.FlushFinalBlock()
-                    Return ms.ToArray()
-                End Using
+            Using encryptor As ICryptoTransform = Rijndael.CreateEncryptor(CryptoKey, Rijndael.IV)
+                Return Rijndael.IV.Concat(encryptor.TransformFinalBlock(plain, 0, plain.Length)).ToArray()
             End Using
         End Using
     End Function
