@@ -162,11 +162,7 @@ Friend Class Motor
 
             Case CMD_WRITE
                 If Not FlashMode Then Return Fail(replies, ERR_WAIT)
-                Dim address, count As Integer
-                If Not Span(data, m_flash.Length, address, count) OrElse data.Length <> 4 + count Then Return Fail(replies, ERR_RNG)
-                Array.Copy(data, 4, m_flash, address, count)
-                replies.Add(New Reply(0, Frame(cmd, {})))
-                replies.Add(New Reply(WriteTime(count), Frame(cmd, {data(0), data(1), data(2), data(3)})))
+                Return Write(replies, cmd, data, m_flash)
 
             Case CMD_EXIT_FLASH
                 FlashMode = False
@@ -181,11 +177,7 @@ Friend Class Motor
 
             Case CMD_WRITE_SEC
                 If m_blakBox Is Nothing Then Return Fail(replies, ERR_CMDX)
-                Dim address, count As Integer
-                If Not Span(data, m_blakBox.Length, address, count) OrElse data.Length <> 4 + count Then Return Fail(replies, ERR_RNG)
-                Array.Copy(data, 4, m_blakBox, address, count)
-                replies.Add(New Reply(0, Frame(cmd, {})))
-                replies.Add(New Reply(WriteTime(count), Frame(cmd, {data(0), data(1), data(2), data(3)})))
+                Return Write(replies, cmd, data, m_blakBox)
 
             Case CMD_MAP_TYPE
                 Dim blakBox As Byte = If(m_product.BlakBoxType < 0, CByte(0), CByte(m_product.BlakBoxType))
@@ -265,9 +257,17 @@ Friend Class Motor
         Return Frame(cmd, body, 8)
     End Function
 
-    ''' <summary>Time the flash takes to program count bytes.</summary>
-    Private Shared Function WriteTime(ByVal count As Integer) As Integer
-        Return 50 + count \ 8
+    ''' <summary>
+    ''' Writes a request's data into memory: an acknowledgement at once, then the offset and count
+    ''' once the flash has had the time it takes to program them.
+    ''' </summary>
+    Private Function Write(ByVal replies As List(Of Reply), ByVal cmd As Byte, ByVal data() As Byte, ByVal memory() As Byte) As List(Of Reply)
+        Dim address, count As Integer
+        If Not Span(data, memory.Length, address, count) OrElse data.Length <> 4 + count Then Return Fail(replies, ERR_RNG)
+        Array.Copy(data, 4, memory, address, count)
+        replies.Add(New Reply(0, Frame(cmd, {})))
+        replies.Add(New Reply(50 + count \ 8, Frame(cmd, {data(0), data(1), data(2), data(3)})))
+        Return replies
     End Function
 
     Private Function SectionChecksum(ByVal section As Integer()) As Byte()
