@@ -1,8 +1,7 @@
 ' Stand-in for the Neodynamic barcode component Neodynamic.WinControls.BarcodeProfessional, which
 ' cannot be had. Only the members the label code calls are here. The barcodes are real, encoded by
 ' ZXing.Net; the label code draws only DataMatrix through this class (its other symbologies go
-' through the C1BarCode stand-in), so Industrial 2 of 5 and PostNet, which ZXing does not write,
-' are refused here.
+' through the C1BarCode stand-in), so the others are refused here.
 Imports ZXing
 Imports ZXing.Common
 
@@ -42,17 +41,15 @@ Namespace Neodynamic.WinControls.BarcodeProfessional
         ''' inch. Text the symbology cannot encode throws.
         ''' </summary>
         Public Function GetBarcodeImage(ByVal dpi As Single) As Image
-            Dim formats() As BarcodeFormat = {BarcodeFormat.CODE_39, BarcodeFormat.CODE_93, BarcodeFormat.CODE_128, Nothing, BarcodeFormat.CODABAR, Nothing, BarcodeFormat.EAN_13, BarcodeFormat.EAN_8, BarcodeFormat.DATA_MATRIX}
-            If Symbology = Symbology.Industrial2of5 OrElse Symbology = Symbology.PostNet Then
+            If Symbology <> Symbology.DataMatrix Then
                 Throw New NotSupportedException(Symbology.ToString & " is not drawn by this stand-in.")
             End If
             Dim modulePx As Integer = Math.Max(1, CInt(dpi / 48))
             Dim options As New EncodingOptions With {.PureBarcode = Not DisplayCode}
-            If Symbology <> Symbology.DataMatrix Then options.Height = CInt(dpi / 2)
-            Dim writer As New BarcodeWriter With {.Format = formats(Symbology), .Options = options}
+            Dim writer As New BarcodeWriter With {.Format = BarcodeFormat.DATA_MATRIX, .Options = options}
             Dim matrix As BitMatrix = writer.Encode(Code)
             options.Width = matrix.Width * modulePx
-            If options.Height = 0 Then options.Height = matrix.Height * modulePx
+            options.Height = matrix.Height * modulePx
             Dim bmp As Bitmap = writer.Write(Code)
             bmp.SetResolution(dpi, dpi)
             Return bmp
