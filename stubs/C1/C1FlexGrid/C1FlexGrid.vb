@@ -156,8 +156,7 @@ Public Class Column
     ''' <summary>The bound field's name.</summary>
     Public ReadOnly Property Name() As String
         Get
-            If _col.DataPropertyName <> "" Then Return _col.DataPropertyName
-            Return _col.Name
+            Return _col.DataPropertyName
         End Get
     End Property
 
