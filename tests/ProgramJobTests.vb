@@ -1,8 +1,7 @@
 ' Jobs of the program (001 frmMain), each started from its control as the operator starts it,
-' against the device stand-in (stubs/Device) on COM72. The tests begin behind the licence check:
-' the form and its ECMApplication are made without their constructors (whose licence search would
-' prompt), and given what InitializeApplication sets after a passed check. No licence file is
-' made. Each test runs on a thread of its own that makes, uses and disposes the form, as the
+' against the device stand-in (stubs/Device) on COM72. The tests begin behind the licence check
+' (BehindTheLicenceCheck.vb): the form and its ECMApplication are made without their constructors,
+' and given what InitializeApplication sets after a passed check. Each test runs on a thread of its own that makes, uses and disposes the form, as the
 ' program's UI thread does. CommManager's port is Shared, so the tests run in the one "Device"
 ' collection.
 ' Before writing, DetectInvalidDataAndRecover looks the motor's group up in GroupLookup.xml beside
@@ -10,7 +9,6 @@
 ' found there in a message box; the programming tests answer the boxes the program shows.
 
 Imports System.IO
-Imports System.Reflection
 Imports System.Resources
 Imports System.Runtime.Serialization
 Imports System.Windows.Forms
@@ -26,7 +24,6 @@ Public Class ProgramJobTests
     Implements IDisposable
 
     Private Const PORT As Integer = 72
-    Private Const ANY As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
 
     Private ReadOnly m_device As New DeviceFixture
     Private ReadOnly m_folder As String = Path.Combine(Path.GetTempPath(), "programjobs-" & Guid.NewGuid().ToString("N"))
@@ -76,11 +73,8 @@ Public Class ProgramJobTests
     ''' schema versions, the logger, the log window and the Stopped status.
     ''' </summary>
     Private Function ProgramBehindTheLicenceCheck() As frmMain
-        Dim app As ECMApplication = CType(FormatterServices.GetUninitializedObject(GetType(ECMApplication)), ECMApplication)
-        SetMember(app, "m_features", New Features(New InstallData()))
-        SetMember(app, "m_ComPort", New CommManager(PORT))
+        Dim app As ECMApplication = AppBehindLicenceCheck(New CommManager(PORT))
         SetMember(app, "_AlternativeCustomernames", New List(Of String))
-        SetMember(app, "resManager", New ResourceManager("ECM_Toolbox_Application.strRosettaStone", GetType(ECMApplication).Assembly))
         CallMember(app, "SetSchemaVersions")
         app.License.CustomerName = "Acme"
         ProgramGlobals.App = app
@@ -101,30 +95,6 @@ Public Class ProgramJobTests
         app.LogControl = Member(Of ComPortLogControl.ComPortLogControl)(form, "txtLog")
         CallMember(form, "UpdateStatus", [Enum].Parse(GetType(frmMain).GetNestedType("StatusEnum", ANY), "Stopped"))
         Return form
-    End Function
-
-    Private Shared Function Member(Of T)(ByVal obj As Object, ByVal name As String) As T
-        Dim type As Type = obj.GetType()
-        Do
-            Dim f As FieldInfo = type.GetField(name, ANY)
-            If f IsNot Nothing Then Return CType(f.GetValue(obj), T)
-            Dim p As PropertyInfo = type.GetProperty(name, ANY)
-            If p IsNot Nothing Then Return CType(p.GetValue(obj, Nothing), T)
-            type = type.BaseType
-        Loop
-    End Function
-
-    Private Shared Sub SetMember(ByVal obj As Object, ByVal name As String, ByVal value As Object)
-        Dim p As PropertyInfo = obj.GetType().GetProperty(name, ANY)
-        If p IsNot Nothing AndAlso p.CanWrite Then
-            p.SetValue(obj, value, Nothing)
-        Else
-            obj.GetType().GetField(name, ANY).SetValue(obj, value)
-        End If
-    End Sub
-
-    Private Shared Function CallMember(ByVal obj As Object, ByVal name As String, ParamArray args() As Object) As Object
-        Return obj.GetType().GetMethod(name, ANY).Invoke(obj, args)
     End Function
 
     Private Function Status() As String

@@ -1,28 +1,11 @@
-Imports System.Reflection
-Imports System.Resources
-Imports System.Runtime.Serialization
 Imports ECM_Toolbox_Application
 Imports SyvaRa
 Imports Xunit
 
 ''' <summary>
-''' ECM_Toolbox_Application behind the licence check: an ECMApplication made without its
-''' constructor (no licence search), given what a passed check leaves it, a blank licence
-''' included.
+''' ECM_Toolbox_Application behind the licence check (BehindTheLicenceCheck.vb).
 ''' </summary>
 Public Class ToolboxTests
-
-    Private Shared Function AppBehindLicenceCheck() As ECMApplication
-        Dim app As ECMApplication = CType(FormatterServices.GetUninitializedObject(GetType(ECMApplication)), ECMApplication)
-        SetField(app, "resManager", New ResourceManager("ECM_Toolbox_Application.strRosettaStone", GetType(ECMApplication).Assembly))
-        SetField(app, "m_features", New Features(New InstallData))
-        SetField(app, "m_ComPort", New ECM_ComPort_IO_Lib.CommManager)
-        Return app
-    End Function
-
-    Private Shared Sub SetField(app As ECMApplication, name As String, value As Object)
-        GetType(ECMApplication).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, value)
-    End Sub
 
     <Fact>
     Public Sub InstallDataRoundTripsEncrypted()
