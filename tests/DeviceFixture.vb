@@ -14,7 +14,6 @@ Public Class DeviceFixture
 
     Private m_process As Process
     Private m_portNumber As Integer
-    Private m_productType As String
 
     ''' <summary>COM number of the running stand-in (0 when none runs).</summary>
     Public ReadOnly Property PortNumber As Integer
@@ -23,21 +22,13 @@ Public Class DeviceFixture
         End Get
     End Property
 
-    Public ReadOnly Property ProductType As String
-        Get
-            Return m_productType
-        End Get
-    End Property
-
     ''' <summary>
     ''' Starts a stand-in playing the interface and a motor of productType (X13, ECM_3_0, ECM_WD,
     ''' ECM_5_0 or SYMAX_I56) on COM&lt;portNumber&gt;; one that runs already is stopped first.
-    ''' mptCode is the product type code the motor reports (by default the stand-in's own);
-    ''' motFile an S-record image of its data flash; cableConnected False fails the cable test.
+    ''' motFile is an S-record image of its data flash; cableConnected False fails the cable test.
     ''' </summary>
     Public Sub Start(ByVal productType As String, ByVal portNumber As Integer,
-                     Optional ByVal mptCode As Integer = -1, Optional ByVal motFile As String = Nothing,
-                     Optional ByVal cableConnected As Boolean = True)
+                     Optional ByVal motFile As String = Nothing, Optional ByVal cableConnected As Boolean = True)
         [Stop]()
         Dim preload As String = Environment.GetEnvironmentVariable("LD_PRELOAD")
         If preload Is Nothing OrElse Not preload.Contains("libptymodem.so") Then
@@ -45,7 +36,6 @@ Public Class DeviceFixture
         End If
 
         Dim args As String = String.Format("""{0}"" --serve --port {1} --product {2}", ScriptPath(), portNumber, productType)
-        If mptCode >= 0 Then args &= " --mpt " & mptCode
         If motFile IsNot Nothing Then args &= " --mot """ & Path.GetFullPath(motFile) & """"
         If Not cableConnected Then args &= " --cable-open"
 
@@ -73,7 +63,6 @@ Public Class DeviceFixture
             End If
         Loop Until line.StartsWith("READY")
         m_portNumber = portNumber
-        m_productType = productType
     End Sub
 
     ''' <summary>Stops the running stand-in, if any, and removes its COM link.</summary>
@@ -87,21 +76,23 @@ Public Class DeviceFixture
         m_process.Dispose()
         m_process = Nothing
         m_portNumber = 0
-        m_productType = Nothing
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         [Stop]()
     End Sub
 
-    Private Shared Function ScriptPath() As String
+    Friend Shared Function ScriptPath() As String
+        Return Path.Combine(RepositoryRoot(), "stubs", "Device", "with-device.sh")
+    End Function
+
+    Friend Shared Function RepositoryRoot() As String
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do While dir IsNot Nothing
-            Dim candidate As String = Path.Combine(dir.FullName, "stubs", "Device", "with-device.sh")
-            If File.Exists(candidate) Then Return candidate
+            If File.Exists(Path.Combine(dir.FullName, "ECMFactoryProgrammer.slnx")) Then Return dir.FullName
             dir = dir.Parent
         Loop
-        Throw New FileNotFoundException("stubs/Device/with-device.sh not found above " & AppDomain.CurrentDomain.BaseDirectory)
+        Throw New DirectoryNotFoundException("repository root not found")
     End Function
 
 End Class

@@ -40,7 +40,6 @@ Public Class ProgramStartTests
     ''' (title pattern, key) pair in turn and checks it ends by itself with exit code 0. Returns HOME.
     ''' </summary>
     Private Shared Function StartProgram(ByVal seedInstallData As Boolean, ByVal ParamArray answers() As String) As String
-        Dim root As String = RepositoryRoot()
         Dim exe As String = Path.Combine(ProgramDir(), "ECMFactoryProgrammer.exe")
         Assert.True(File.Exists(exe), "001 is not built")
         Dim home As String = Path.Combine(Path.GetTempPath(), "ecmfp-home-" & Guid.NewGuid().ToString("N"))
@@ -66,7 +65,7 @@ Public Class ProgramStartTests
             userConfig.Save(config)
         End If
 
-        Dim info As New ProcessStartInfo("bash", String.Format("""{0}"" --port 9 -- mono ECMFactoryProgrammer.exe", Path.Combine(root, "stubs", "Device", "with-device.sh")))
+        Dim info As New ProcessStartInfo("bash", String.Format("""{0}"" --port 9 -- mono ECMFactoryProgrammer.exe", DeviceFixture.ScriptPath()))
         info.UseShellExecute = False
         info.WorkingDirectory = ProgramDir()
         info.RedirectStandardOutput = True
@@ -136,16 +135,7 @@ Public Class ProgramStartTests
     End Function
 
     Private Shared Function ProgramDir() As String
-        Return Path.Combine(RepositoryRoot(), "001_ECMFactoryProgrammer", "src", "bin", "Debug")
-    End Function
-
-    Private Shared Function RepositoryRoot() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do While dir IsNot Nothing
-            If File.Exists(Path.Combine(dir.FullName, "ECMFactoryProgrammer.slnx")) Then Return dir.FullName
-            dir = dir.Parent
-        Loop
-        Throw New DirectoryNotFoundException("repository root not found")
+        Return Path.Combine(DeviceFixture.RepositoryRoot(), "001_ECMFactoryProgrammer", "src", "bin", "Debug")
     End Function
 
 End Class
