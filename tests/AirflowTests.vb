@@ -4,16 +4,13 @@ Imports Xunit
 
 Public Class AirflowTests
 
-    ' Ten test points of a blower with A1 = 1 + 130/255, A2 = 100/255, A3 = 3.0E-7, A4 = 115*2/255:
-    ' speed (RPM), torque (fraction of full scale), actual airflow out of a maximum of 1000.
+    ' The ten test points of EcmMathTests' blower (A1..A4 = its K1..K4): speed (RPM), torque
+    ' (fraction of full scale), actual airflow out of a maximum of 1000.
     Private Shared Function TestPoints() As PointCollection
-        Dim speeds() As Double = {600, 750, 900, 1050, 700, 850, 1000, 650, 800, 950}
-        Dim airflows() As Double = {900, 850, 800, 750, 600, 550, 500, 350, 300, 250}
         Dim pts As New PointCollection()
-        For i As Integer = 0 To speeds.Length - 1
-            Dim torque As Double = (100 / 255 * 22 * speeds(i) + 0.0000003 * (22 * speeds(i)) ^ (230 / 255) * (65.535 * airflows(i)) ^ (1 + 130 / 255)) / 65535
+        For i As Integer = 0 To EcmMathTests.Speeds.Length - 1
             Dim p As New Point()
-            p.NewTorque(torque, speeds(i), airflows(i), System.Drawing.Color.Empty)
+            p.NewTorque(EcmMathTests.ModelTorque(EcmMathTests.Speeds(i), EcmMathTests.Airflows(i)), EcmMathTests.Speeds(i), EcmMathTests.Airflows(i), System.Drawing.Color.Empty)
             pts.Add(p)
         Next
         Return pts
@@ -30,7 +27,7 @@ Public Class AirflowTests
 
             Assert.True(opt.IsComplete, method.ToString() & ": " & opt.ErrorMessage)
             Assert.InRange(out.PercentErrorAmount, 0.0, 1.0)
-            Assert.InRange(out.Constants.A2, 100 / 255 - 0.02, 100 / 255 + 0.02)
+            Assert.InRange(out.Constants.A2, EcmMathTests.K(2) - 0.02, EcmMathTests.K(2) + 0.02)
             Assert.InRange(out.Points(4).Torque / pts(4).Torque, 0.98, 1.02)
             Assert.Same(out.Points(4), pts(4).CalculatedPoint)
         Next

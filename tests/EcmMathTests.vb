@@ -5,14 +5,14 @@ Public Class EcmMathTests
 
     ' Points of a blower with K1 = 1 + 130/255, K2 = 100/255, K3 = 3.0E-7, K4 = 115*2/255, the
     ' constants on the steps the controller stores. Torque is a fraction of 65535, airflow out of 1000.
-    Private Shared ReadOnly K() As Double = {0, 1 + 130 / 255, 100 / 255, 0.0000003, 115 * 2 / 255}
+    Friend Shared ReadOnly K() As Double = {0, 1 + 130 / 255, 100 / 255, 0.0000003, 115 * 2 / 255}
 
-    Private Shared Function ModelTorque(ByVal rpm As Double, ByVal cfm As Double) As Double
+    Friend Shared Function ModelTorque(ByVal rpm As Double, ByVal cfm As Double) As Double
         Return (K(2) * 22 * rpm + K(3) * (22 * rpm) ^ K(4) * (65535 * cfm / 1000) ^ K(1)) / 65535
     End Function
 
-    Private Shared ReadOnly Speeds() As Double = {600, 750, 900, 1050, 700, 850, 1000, 650, 800, 950}
-    Private Shared ReadOnly Airflows() As Double = {900, 850, 800, 750, 600, 550, 500, 350, 300, 250}
+    Friend Shared ReadOnly Speeds() As Double = {600, 750, 900, 1050, 700, 850, 1000, 650, 800, 950}
+    Friend Shared ReadOnly Airflows() As Double = {900, 850, 800, 750, 600, 550, 500, 350, 300, 250}
 
     <Fact>
     Public Sub KfixFitsTheConstantsOfItsPoints()

@@ -9,12 +9,6 @@ Imports Xunit
 ''' </summary>
 Public Class UserMemoryTests
 
-    Private Shared Function NewFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "usermemorytests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
     <Fact>
     Public Sub DefaultImageReadsBackByNameAndByAddress()
         Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)
@@ -73,8 +67,7 @@ Public Class UserMemoryTests
 
     <Fact>
     Public Sub MotorolaFileRoundTripsAndACorruptFileIsRefused()
-        Dim folder As String = NewFolder()
-        Dim file As String = Path.Combine(folder, "AB_000001.mot")
+        Dim file As String = Path.Combine(ModelTests.NewFolder(), "AB_000001.mot")
         Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)
         ee.Demand(UserMemory.Tap.TA) = 123
         ee.RecalculateStoredChecksums()
@@ -96,7 +89,7 @@ Public Class UserMemoryTests
 
     <Fact>
     Public Sub EncryptedMapSourceLoadsThroughMemoryMap()
-        Dim folder As String = NewFolder()
+        Dim folder As String = ModelTests.NewFolder()
         Dim source As String = Path.Combine(folder, "vEEDef.xml")
         IO.File.WriteAllText(source,
             "<?xml version=""1.0"" standalone=""yes""?><MemoryMap>" &
