@@ -177,9 +177,6 @@ Public Class CommTests
     ''' </summary>
     Private Shared Function X13ByteStream() As String
         Dim header(29) As String
-        For i As Integer = 0 To header.Length - 1
-            header(i) = ""
-        Next
         header(0) = "N"
         header(1) = "0:1;10"
         header(2) = "01.05.00;40"

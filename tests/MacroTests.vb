@@ -63,12 +63,7 @@ Public Class MacroTests
             mfm.SaveMacro(protocol, MacroFileManager.ExtensionOptions.ProtocolExtension)
 
             Dim loaded As MacroCollection = mfm.GetMacros(MacroFileManager.MacroTypeOptions.Macro, UserMemory.ProductTypes.X13)
-            Dim loadedNames As New List(Of String)
-            For Each m As Macro In loaded
-                loadedNames.Add(m.Name)
-            Next
-            loadedNames.Sort()
-            Assert.Equal(New String() {"Any", "Fan"}, loadedNames.ToArray())
+            Assert.Equal({"Any", "Fan"}, loaded.Cast(Of Macro)().Select(Function(m) m.Name).OrderBy(Function(n) n))
             ' The commands come back whole: the same bytes as before saving.
             Assert.Equal(SetSpeed("200").CmdToByteArray(), loaded(0).Commands(0).CmdToByteArray())
 
