@@ -193,7 +193,6 @@ Public Class Drawable
 
 #Region "Grab handles"
     Protected Sub ClearGrabHandles()
-        If _GrabHandles Is Nothing Then _GrabHandles = New List(Of GrabHandle)
         _GrabHandles.Clear()
     End Sub
 
@@ -206,7 +205,6 @@ Public Class Drawable
         Dim r As New RectangleF(x - half, y - half, GrabHandleSize, GrabHandleSize)
         g.FillRectangle(Brushes.White, r)
         g.DrawRectangle(Pens.Black, r.X, r.Y, r.Width, r.Height)
-        If _GrabHandles Is Nothing Then _GrabHandles = New List(Of GrabHandle)
         _GrabHandles.Add(New GrabHandle(r, cursor, dragMode, New Point(CInt(absX - half), CInt(absY - half))))
     End Sub
 
