@@ -167,13 +167,7 @@ Public Class Drawable
     End Function
 
     Public Overridable Sub GetObjectData(ByVal Info As SerializationInfo, ByVal Context As StreamingContext) Implements ISerializable.GetObjectData
-        Info.AddValue("X1", X1)
-        Info.AddValue("X2", X2)
-        Info.AddValue("Y1", Y1)
-        Info.AddValue("Y2", Y2)
-        Info.AddValue("LineWidth", LineWidth)
-        Info.AddValue("FillColorArgb", FillColorArgb)
-        Info.AddValue("ForeColorArgb", ForeColorArgb)
+        ' Every shape writes its own fields and reads them back in its deserialization constructor.
     End Sub
 
     ''' <summary>
