@@ -248,6 +248,20 @@ Partial Public Class frmMain
         EnableDisableLinkMode()
     End Sub
 
+    ''' <summary>
+    ''' Follows mnuOptionsLinkMode: checked starts watching for the link mode file (tmrLinkMode)
+    ''' and shows the monitoring status; unchecked stops the timer and returns to Stopped.
+    ''' </summary>
+    Private Sub EnableDisableLinkMode()
+        If mnuOptionsLinkMode.Checked Then
+            tmrLinkMode.Start()
+            UpdateStatus(StatusEnum.LinkMode_Monitoring)
+        Else
+            tmrLinkMode.Stop()
+            UpdateStatus(StatusEnum.Stopped)
+        End If
+    End Sub
+
     Private Sub mnuOptionsResetCableWear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsResetCableWear.Click
         If PromptUserForPassword() Then
             pbCableWearIndicator.Value = 0
