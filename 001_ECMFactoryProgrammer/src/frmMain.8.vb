@@ -281,11 +281,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub nudQuantity_Validating(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles nudQuantity.Validating
-        'don't allow values outside the defined range
+        'don't allow values higher than the defined max
         If nudQuantity.Value > nudQuantity.Maximum Then
             nudQuantity.Value = nudQuantity.Maximum
-        ElseIf nudQuantity.Value < nudQuantity.Minimum Then
-            nudQuantity.Value = nudQuantity.Minimum
         End If
     End Sub
 
