@@ -24,7 +24,7 @@ Public Structure Half
         Return New Half(bits)
     End Function
 
-    Public Shared Function ToDouble(ByVal value As Half) As Double
+    Public Shared Widening Operator CType(ByVal value As Half) As Double
         Dim sign As Double = If((value.m_bits And &H8000US) <> 0, -1.0, 1.0)
         Dim exponent As Integer = (value.m_bits >> 10) And &H1F
         Dim mantissa As Integer = value.m_bits And &H3FF
@@ -35,9 +35,9 @@ Public Structure Half
             Return Double.NaN
         End If
         Return sign * (1.0 + mantissa / 1024.0) * 2.0 ^ (exponent - 15)
-    End Function
+    End Operator
 
-    Public Shared Function FromDouble(ByVal value As Double) As Half
+    Public Shared Narrowing Operator CType(ByVal value As Double) As Half
         If Double.IsNaN(value) Then Return New Half(&H7E00US)
         Dim sign As Integer = If(value < 0 OrElse (value = 0 AndAlso 1 / value < 0), &H8000, 0)
         Dim a As Double = Math.Abs(value)
@@ -56,26 +56,6 @@ Public Structure Half
             bits = ((exponent + 15) << 10) + mantissa
         End If
         Return New Half(CUShort(sign Or bits))
-    End Function
-
-    Public Shared Narrowing Operator CType(ByVal value As Double) As Half
-        Return FromDouble(value)
     End Operator
-
-    Public Shared Narrowing Operator CType(ByVal value As Single) As Half
-        Return FromDouble(value)
-    End Operator
-
-    Public Shared Widening Operator CType(ByVal value As Half) As Double
-        Return ToDouble(value)
-    End Operator
-
-    Public Shared Widening Operator CType(ByVal value As Half) As Single
-        Return CSng(ToDouble(value))
-    End Operator
-
-    Public Overrides Function ToString() As String
-        Return ToDouble(Me).ToString()
-    End Function
 
 End Structure
