@@ -373,8 +373,6 @@ Public Class Command
                 For Each arg As Argument In Me.Arguments
                     Dim nv As New NamedValue()
                     nv.Name = arg.Name
-                    ' The prompt opens on the argument's current value, to confirm or change it.
-                    Double.TryParse(arg.Value, nv.Value)
 
                     ' Entries are appended and never replaced, and only RemoveExpressionPrompts
                     ' empties the list. While it holds entries, Argument and Formula bytes take
