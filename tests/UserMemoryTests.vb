@@ -66,6 +66,15 @@ Public Class UserMemoryTests
     End Sub
 
     <Fact>
+    Public Sub AirflowConstantBetween8And16KeepsItsHalfStep()
+        Dim ee As UserMemory5P0 = CType(Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0), UserMemory5P0)
+        ' 12.3 * 2^-15 is a half of exponent -12, whose step is 2^-22, so 12.3 comes back to the
+        ' nearest 2^-7.
+        ee.AirflowConstant_CCFM2(UserMemory.ConstantLetter.A1) = 12.3
+        Assert.Equal(12.296875, ee.AirflowConstant_CCFM2(UserMemory.ConstantLetter.A1))
+    End Sub
+
+    <Fact>
     Public Sub MotorolaFileRoundTripsAndACorruptFileIsRefused()
         Dim file As String = Path.Combine(ModelTests.NewFolder(), "AB_000001.mot")
         Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_5_0)

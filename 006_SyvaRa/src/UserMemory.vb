@@ -417,9 +417,10 @@ Public MustInherit Class UserMemory
     ''' </summary>
     Protected Const DemandFloorFactor As Single = 1.0F / 32.0F
     ''' <summary>
-    ''' Fraction bits kept when a K constant is rounded to a Half.
+    ''' A K constant in [2^-12, 2^-11) is rounded to a Half in steps of 2^-Ks (exponent -12 less
+    ''' the 10 fraction bits).
     ''' </summary>
-    Protected Const Ks As Integer = 10
+    Protected Const Ks As Integer = 22
 
 #End Region
 
