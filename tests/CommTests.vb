@@ -1,13 +1,15 @@
 ' Jobs of ECM_ComPort_IO_Lib.CommManager, called as the program calls them, against the device
-' stand-in (stubs/Device) on COM71 of the test's working directory. CommManager's port is Shared,
-' so every test that talks through it runs in the one "Device" collection.
+' stand-in (stubs/Device) on COM71 of the test's working directory. CommManager's port is Shared
+' (any CommManager constructed elsewhere replaces it) and Mono's WinForms does not take forms on
+' several threads at once, so the test classes run one at a time.
 
 Imports System.IO
 Imports ECM_ComPort_IO_Lib
 Imports SyvaRa
 Imports Xunit
 
-<Collection("Device")>
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class CommTests
     Implements IDisposable
 

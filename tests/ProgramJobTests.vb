@@ -2,8 +2,7 @@
 ' against the device stand-in (stubs/Device) on COM72. The tests begin behind the licence check
 ' (BehindTheLicenceCheck.vb): the form and its ECMApplication are made without their constructors,
 ' and given what InitializeApplication sets after a passed check. Each test runs on a thread of its own that makes, uses and disposes the form, as the
-' program's UI thread does. CommManager's port is Shared, so the tests run in the one "Device"
-' collection.
+' program's UI thread does. The test classes run one at a time (CommTests.vb).
 ' Before writing, DetectInvalidDataAndRecover looks the motor's group up in GroupLookup.xml beside
 ' Application.StartupPath (under the test host, the SDK's test host folder) and tells a group not
 ' found there in a message box; the programming tests answer the boxes the program shows.
@@ -19,7 +18,6 @@ Imports ECM_Toolbox_Application
 Imports SyvaRa
 Imports Xunit
 
-<Collection("Device")>
 Public Class ProgramJobTests
     Implements IDisposable
 
