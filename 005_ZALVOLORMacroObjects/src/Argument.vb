@@ -147,13 +147,6 @@ Public Class ArgumentCollection
     End Function
 
     ''' <summary>
-    ''' remove takes an Argument Object as an argument and removes it from the Collection.
-    ''' </summary>
-    Public Sub Remove(ByVal oArgument As Argument)
-        Me.InnerList.Remove(oArgument)
-    End Sub
-
-    ''' <summary>
     ''' access to specific Argument by index
     ''' </summary>
     <XmlElement("Argument")> _

@@ -103,13 +103,6 @@ Public Class ByteDefinitionCollection
     End Function
 
     ''' <summary>
-    ''' remove takes a ByteDefinition Object as an argument and removes it from the Collection.
-    ''' </summary>
-    Public Sub Remove(ByVal oByteDefinition As ByteDefinition)
-        Me.InnerList.Remove(oByteDefinition)
-    End Sub
-
-    ''' <summary>
     ''' access to specific ByteDefinition by index
     ''' </summary>
     <XmlElement("ByteDefinition")> _
