@@ -95,6 +95,18 @@ Public Class EcmMathTests
     End Sub
 
     <Fact>
+    Public Sub Matrix4x4HasItsDeterminantAndInverse()
+        Dim a As New Matrix(New Double(,) {{2, 1, 0, 0}, {1, 3, 1, 0}, {0, 1, 4, 1}, {0, 0, 1, 5}})
+        Assert.Equal(85.0, a.Determinant(), 9)
+        Dim p As Matrix = a.MultiplyArray(a.Inverse(a))
+        For i As Integer = 0 To 3
+            For j As Integer = 0 To 3
+                Assert.Equal(If(i = j, 1.0, 0.0), p(i, j), 9)
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SingularMatrixHasNoInverse()
         Dim a As New Matrix(New Double(,) {{1, 2}, {2, 4}})
         Assert.Throws(Of MatrixSingularException)(Sub() a.Inverse())

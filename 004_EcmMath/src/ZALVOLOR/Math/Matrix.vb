@@ -264,7 +264,7 @@ Public Class Matrix
                 Dim tempvalue As Double = A(0, i)
                 Dim temp(,) As Double = Me.ColumnMinor(A, 0, i)
                 Dim sign2 As Integer = CInt(sign * ((-1) ^ (i + 2)))
-                returnvalue = returnvalue + sign2 * tempvalue * Me.Determinant(temp, sign2)
+                returnvalue = returnvalue + sign2 * tempvalue * Me.Determinant(temp)
             Next
         End If
         Return returnvalue
