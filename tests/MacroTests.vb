@@ -84,6 +84,16 @@ Public Class MacroTests
         Assert.Equal(17.0, engine.Evaluate("(X - 1) * &h4 + 1", 5))
     End Sub
 
+    <Theory>
+    <InlineData("10 - 4 - 3", 3.0)>
+    <InlineData("8 / 4 / 2", 1.0)>
+    <InlineData("-A + 10", 4.0)>
+    Public Sub ExpressionEngine_GroupsEqualPrecedenceFromTheLeft(ByVal expression As String, ByVal expected As Double)
+        Dim args As New Hashtable
+        args.Add("A", 6)
+        Assert.Equal(expected, New ExpressionEngine().Evaluate(expression, args))
+    End Sub
+
     <Fact>
     Public Sub ExpressionEngine_RejectsMalformedExpressions()
         Dim engine As New ExpressionEngine

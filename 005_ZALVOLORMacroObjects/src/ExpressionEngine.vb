@@ -420,9 +420,10 @@ Public Class ExpressionEngine
                     Else
                         Throw New Exception("Mismatched parenthesis")
                     End If
-                ElseIf lookAheadPrec >= lastPrec OrElse lastPrec = PrecedenceOptions.none _
+                ElseIf lookAheadPrec > lastPrec OrElse token = "^" OrElse lastPrec = PrecedenceOptions.none _
                             OrElse lookAheadPrec = PrecedenceOptions.none Then
-                    ' stay in this block only if token has higher precedence,
+                    ' stay in this block only if token has higher precedence (or is "^", which
+                    ' groups from the right),
                     ' or when the stack is empty
                     ' or when the current token precedence was reset while resolving parens
                     evalPos += 1
