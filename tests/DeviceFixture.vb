@@ -1,7 +1,7 @@
 ' Stand-in for the TIB and motor: the tests' handle on it. A fixture that starts the device
 ' stand-in (stubs/Device/with-device.sh --serve) for a motor product type on a COM number, linked
-' as COM<n> in the test's working directory, and stops it again. The test process itself must run
-' with the modem-line library preloaded (the README's test command runs it under
+' as COM<n> in the test's working directory, swaps its motors and stops it again. The test process
+' itself must run with the modem-line library preloaded (the README's test command runs it under
 ' with-device.sh --no-device), or Mono's SerialPort cannot open the pseudo-terminal.
 
 Imports System.Diagnostics
@@ -29,6 +29,15 @@ Public Class DeviceFixture
     ''' </summary>
     Public Sub Start(ByVal productType As String, ByVal portNumber As Integer,
                      Optional ByVal motFile As String = Nothing, Optional ByVal cableConnected As Boolean = True)
+        Start(productType, portNumber, If(motFile Is Nothing, New String() {}, {motFile}), cableConnected)
+    End Sub
+
+    ''' <summary>
+    ''' Starts a stand-in with one motor for each image in motFiles, the first plugged onto the
+    ''' interface; SwapMotor takes it off and plugs on the next.
+    ''' </summary>
+    Public Sub Start(ByVal productType As String, ByVal portNumber As Integer, ByVal motFiles() As String,
+                     Optional ByVal cableConnected As Boolean = True)
         [Stop]()
         Dim preload As String = Environment.GetEnvironmentVariable("LD_PRELOAD")
         If preload Is Nothing OrElse Not preload.Contains("libptymodem.so") Then
@@ -36,7 +45,9 @@ Public Class DeviceFixture
         End If
 
         Dim args As String = String.Format("""{0}"" --serve --port {1} --product {2}", ScriptPath(), portNumber, productType)
-        If motFile IsNot Nothing Then args &= " --mot """ & Path.GetFullPath(motFile) & """"
+        For Each motFile As String In motFiles
+            args &= " --mot """ & Path.GetFullPath(motFile) & """"
+        Next
         If Not cableConnected Then args &= " --cable-open"
 
         Dim info As New ProcessStartInfo("bash", args)
@@ -63,6 +74,15 @@ Public Class DeviceFixture
             End If
         Loop Until line.StartsWith("READY")
         m_portNumber = portNumber
+    End Sub
+
+    ''' <summary>
+    ''' The operator's hand, while the port stays: takes the motor off the interface (the cable
+    ''' test fails, the motor answers nothing) or, when none is on, plugs on the next one.
+    ''' </summary>
+    Public Sub SwapMotor()
+        m_process.StandardInput.WriteLine()
+        m_process.StandardInput.Flush()
     End Sub
 
     ''' <summary>Stops the running stand-in, if any, and removes its COM link.</summary>

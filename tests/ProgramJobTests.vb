@@ -307,23 +307,21 @@ Public Class ProgramJobTests
             WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
             SelectProgram("Blowers~Blower 1")
             ProgramGlobals.Settings.PRINT_LABEL = False
-            m_device.Start("X13", PORT, motFile:=NewMotorFile(1001))
-            Dim plugged As Integer = 1
-            ' The operator unplugs each motor programmed and plugs in the next.
+            m_device.Start("X13", PORT, {NewMotorFile(1001), NewMotorFile(1002)})
+            Dim swaps As Integer = 0
+            ' The operator unplugs the motor programmed from the TIB and plugs in the next; the TIB stays on the port.
             Using operatorHand As New Timer With {.Interval = 200}
                 AddHandler operatorHand.Tick, Sub()
-                                              If Status() = "WaitingForDisconnect" AndAlso m_device.PortNumber <> 0 AndAlso plugged = 1 Then
-                                                  m_device.Stop()
-                                              ElseIf Status() = "Programming" AndAlso m_device.PortNumber = 0 Then
-                                                  m_device.Start("X13", PORT, motFile:=NewMotorFile(1002))
-                                                  plugged += 1
+                                              If (Status() = "WaitingForDisconnect" AndAlso swaps = 0) OrElse (Status() = "Programming" AndAlso swaps = 1) Then
+                                                  m_device.SwapMotor()
+                                                  swaps += 1
                                               End If
                                           End Sub
                 operatorHand.Start()
                 ProgramMotors(2)
             End Using
 
-            Assert.Equal(2, plugged)
+            Assert.Equal(2, swaps)
             Assert.Equal(2, Member(Of ProgressBar)(m_form, "pbBatchProgress").Value)
             Assert.Equal("WaitingForDisconnect", Status())
             Dim second As UserMemory = ReadMotor(UserMemory.ProductTypes.X13)

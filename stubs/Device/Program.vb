@@ -1,16 +1,19 @@
 ' Stand-in for the TIB and motor: the program. It opens the device end of a pseudo-terminal
 ' pair (the host program has the other end as COM<n>) and plays the programming interface and
-' one X13 test-mode motor behind it. with-device.sh starts it; by hand:
+' one X13 test-mode motor at a time behind it. with-device.sh starts it; by hand:
 '
 '   mono DeviceStandIn.exe --device PTY --lines FIFO [--host PTY] [--product NAME] [--mpt CODE]
-'                          [--mot FILE] [--tib-version N] [--cable-open] [--trace]
+'                          [--mot FILE]... [--tib-version N] [--cable-open] [--trace]
 '
 '   --device       the stand-in's end of the pair
-'   --lines        FIFO to create, on which the preloaded library reports the host's RTS/DTR
+'   --lines        FIFO to create, on which the preloaded library reports the host's RTS/DTR;
+'                  an "M" written to it takes the motor off the interface, the next "M" plugs
+'                  the next motor on (after the last, the first again)
 '   --host         the host's end; held open so that the pair lives on while the host closes it
 '   --product      motor product type (Products.vb), default X13
 '   --mpt          product type code the motor reports, instead of the product's own
-'   --mot          Motorola S-record file with the motor's data flash image (addresses as in flash)
+'   --mot          Motorola S-record file with the motor's data flash image (addresses as in flash);
+'                  given several times, one motor for each, plugged on in turn
 '   --tib-version  interface firmware version, default 25
 '   --cable-open   the motor cable is not connected: the cable test fails
 '   --trace        log every exchange on stderr
@@ -29,7 +32,7 @@ Public Module Program
         Dim hostPath As String = Nothing
         Dim productName As String = "X13"
         Dim mptCode As Integer = -1
-        Dim motFile As String = Nothing
+        Dim motFiles As New List(Of String)
         Dim tibVersion As Integer = 25
         Dim cableConnected As Boolean = True
 
@@ -50,7 +53,7 @@ Public Module Program
                             Case "--host" : hostPath = value
                             Case "--product" : productName = value
                             Case "--mpt" : mptCode = Integer.Parse(value)
-                            Case "--mot" : motFile = value
+                            Case "--mot" : motFiles.Add(value)
                             Case "--tib-version" : tibVersion = Integer.Parse(value)
                             Case Else : Throw New ArgumentException("unknown option " & name)
                         End Select
@@ -72,7 +75,8 @@ Public Module Program
         End If
         If mptCode >= 0 Then product.Code = mptCode
 
-        Dim tib As New Tib(New Motor(product, motFile), CByte(tibVersion), cableConnected)
+        If motFiles.Count = 0 Then motFiles.Add(Nothing)
+        Dim tib As New Tib(motFiles.ConvertAll(Function(f) New Motor(product, f)), CByte(tibVersion), cableConnected)
 
         Dim deviceFd As Integer = SysOpen(devicePath, O_RDWR Or O_NOCTTY Or O_NONBLOCK)
         If deviceFd < 0 Then Return Fatal("cannot open " & devicePath)
@@ -124,6 +128,8 @@ Public Module Program
                                 Send(deviceFd, New Reply(0, tib.Reset()), "reset")
                             End If
                             rts = False
+                        Case Asc("M")
+                            Trace(If(tib.SwapMotor(), "motor plugged on", "motor taken off"))
                     End Select
                 Next
             End If

@@ -1,13 +1,15 @@
 ' Stand-in for the TIB and motor: the programming interface (TIB/PI). In command mode it
 ' answers its own commands; after "r" it passes the bytes through to the motor until the host
-' resets it with an RTS pulse.
+' resets it with an RTS pulse. The motors are plugged onto it one at a time.
 
 Friend Class Tib
 
     Private Const CR As Byte = &HD
     Private Const SW_SENSED As Byte = &H40
 
-    Private ReadOnly m_motor As Motor
+    Private ReadOnly m_motors As List(Of Motor)
+    Private m_motor As Motor
+    Private m_plugged As Integer
     Private ReadOnly m_version As Byte
     Private ReadOnly m_cableConnected As Boolean
 
@@ -18,8 +20,9 @@ Friend Class Tib
     Private m_pwmMode As Byte
     Private m_pwmAmplitude As Byte
 
-    Public Sub New(ByVal motor As Motor, ByVal version As Byte, ByVal cableConnected As Boolean)
-        m_motor = motor
+    Public Sub New(ByVal motors As List(Of Motor), ByVal version As Byte, ByVal cableConnected As Boolean)
+        m_motors = motors
+        m_motor = motors(0)
         m_version = version
         m_cableConnected = cableConnected
     End Sub
@@ -29,6 +32,23 @@ Friend Class Tib
             Return m_passthrough
         End Get
     End Property
+
+    ''' <summary>
+    ''' The operator's hand: takes the motor off the interface (it loses power and leaves its
+    ''' modes) or, when none is on, plugs the next one on. Returns True when a motor is on.
+    ''' </summary>
+    Public Function SwapMotor() As Boolean
+        If m_motor IsNot Nothing Then
+            m_motor.TestMode = False
+            m_motor.FlashMode = False
+            m_motor.Running = False
+            m_motor = Nothing
+        Else
+            m_plugged = (m_plugged + 1) Mod m_motors.Count
+            m_motor = m_motors(m_plugged)
+        End If
+        Return m_motor IsNot Nothing
+    End Function
 
     ''' <summary>
     ''' The end of the RTS reset pulse: the interface restarts in command mode with its outputs
@@ -96,13 +116,18 @@ Friend Class Tib
                 replies.Add(New Reply(0, {cmd(0), m_pwmMode, m_pwmAmplitude, CR}))
             Case Asc("C")
                 ' The SW line reads back high only when the cable carries the full PWM level.
-                Dim sensed As Boolean = m_cableConnected AndAlso m_pwmAmplitude = &HFF
+                Dim sensed As Boolean = m_cableConnected AndAlso m_motor IsNot Nothing AndAlso m_pwmAmplitude = &HFF
                 replies.Add(New Reply(0, {cmd(0), m_switches, If(sensed, SW_SENSED, CByte(0)), m_pwmAmplitude, CR}))
         End Select
         Return True
     End Function
 
     Private Function TakeMotorFrame(ByVal buffer As List(Of Byte), ByVal replies As List(Of Reply)) As Boolean
+        ' With no motor on the interface the bytes reach no one.
+        If m_motor Is Nothing Then
+            buffer.Clear()
+            Return True
+        End If
         Dim n As Integer = m_motor.FrameLength(buffer)
         If n < 0 Then Return False
         If n = 0 Then

@@ -5,14 +5,17 @@
 # side, runs the given command with LD_PRELOAD set to the library, and ends what it started.
 #
 #   with-device.sh [options] [--] command [args...]   run command against a stand-in
-#   with-device.sh [options] --serve                  keep a stand-in up until stdin closes
+#   with-device.sh [options] --serve                  keep a stand-in up until stdin closes; each
+#                                                     line read takes the motor off the interface
+#                                                     or plugs the next one on (see --mot)
 #   with-device.sh --no-device [--] command [args...] only build and set LD_PRELOAD (for a test
 #                                                     run whose fixtures start their own stand-ins)
 # options:
 #   --port N         COM number (default: $COMMPORT, else 1)
 #   --product NAME   motor product type (X13, ECM_3_0, ECM_WD, ECM_5_0, SYMAX_I56; default X13)
 #   --mpt CODE       product type code the motor reports
-#   --mot FILE       Motorola S-record file with the motor's data flash image
+#   --mot FILE       Motorola S-record file with the motor's data flash image; given several
+#                    times, one motor for each, plugged on in turn
 #   --tib-version N  programming interface version (default 25)
 #   --cable-open     the motor cable is not connected
 #   --trace          the stand-in logs every exchange on stderr
@@ -100,7 +103,7 @@ fi
 
 if [ "$SERVE" = 1 ]; then
   echo "READY COM$PORT"
-  cat >/dev/null || true
+  while read -r _; do printf M >"$LINES"; done
   exit 0
 fi
 
