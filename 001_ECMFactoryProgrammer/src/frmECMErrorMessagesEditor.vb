@@ -30,6 +30,7 @@ Public Class frmECMErrorMessagesEditor
         ' separator) are skipped.
         Dim ErrorNumbers() As String = Split(_DisplayedError.GetErrorNumbers, "|")
 
+        cboErrorNumber.Items.Clear()
         For Each value As String In ErrorNumbers
             If value <> "" Then cboErrorNumber.Items.Add(value)
         Next
@@ -39,6 +40,7 @@ Public Class frmECMErrorMessagesEditor
     Private Sub LoadErrorCategories()
         Dim arrCategories() As String = [Enum].GetNames(GetType(MELVAVELErrorMessage.ErrorMessageCategory))
 
+        cboErrorCategory.Items.Clear()
         For Each strCategory As String In arrCategories
             cboErrorCategory.Items.Add(strCategory)
         Next
@@ -47,6 +49,7 @@ Public Class frmECMErrorMessagesEditor
     Private Sub LoadErrorIcons()
         Dim arrIcons() As String = [Enum].GetNames(GetType(MELVAVELErrorMessage.ErrorMessageIcon))
 
+        cboErrorIcon.Items.Clear()
         For Each strIcon As String In arrIcons
             cboErrorIcon.Items.Add(strIcon)
         Next
