@@ -41,7 +41,9 @@ Public Class ProgramJobTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_device.Dispose()
-        ProgramGlobals.Settings.Reload()
+        ' dlgSettings' OK saves the settings: back to their defaults.
+        ProgramGlobals.Settings.Reset()
+        ECM_ComPort_IO_Lib.My.MySettings.Default.Reset()
         Directory.Delete(m_folder, True)
     End Sub
 
@@ -215,6 +217,37 @@ Public Class ProgramJobTests
 
             Assert.Contains(",Failure,", results)
             Assert.Contains("programmed before", results)
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AllowReprogramYesFromSettingsLetsStartReprogramAMotor()
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
+            ' The motor holds Blower 2 already.
+            SelectProgram("Blowers~Blower 2")
+            Dim motFile As String = Path.Combine(m_folder, "motor.mot")
+            Member(Of ECM_Model)(m_form, "MtrPgm").EE.RecalculateStoredChecksums()
+            Member(Of ECM_Model)(m_form, "MtrPgm").EE.SaveToMotorolaHexFile(motFile)
+            m_device.Start("X13", PORT, motFile:=motFile)
+            Member(Of ComboBox)(m_form, "cboProgram").SelectedItem = "Blowers~Blower 1"
+            With ProgramGlobals.Settings
+                .PRINT_LABEL = False
+                .LICENCE_PATH = m_folder
+                .LABEL_INFO_FILE_PATH = m_folder
+            End With
+            ' The port the dialog offers and saves is the stand-in's.
+            ECM_ComPort_IO_Lib.My.MySettings.Default.COMMPORT = PORT
+            Using answerer As Timer = AnswerMessageBoxes(), settings As New dlgSettings
+                settings.Show()
+                Member(Of ComboBox)(settings, "cboAllowReprogram").Text = "Yes"
+                Member(Of Button)(settings, "cmdOk").PerformClick()
+            End Using
+
+            ProgramMotors(1)
+
+            Assert.Equal("WaitingForDisconnect", Status())
+            Assert.Equal(Member(Of ECM_Model)(m_form, "MtrPgm").EE.GUID_ee, ReadMotor(UserMemory.ProductTypes.X13).GUID_ee)
         End Sub)
     End Sub
 
