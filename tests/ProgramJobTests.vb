@@ -252,6 +252,22 @@ Public Class ProgramJobTests
     End Sub
 
     <Fact>
+    Public Sub FrenchSavedFromSettingsRelabelsTheMenus()
+        OnUiThread(Sub()
+            ProgramGlobals.Settings.LANGUAGE = "FRENCH"
+            Dim mnuFile As MenuItem = Member(Of MenuItem)(m_form, "mnuFile")
+
+            ' InitializeApplication checks the settings with a dlgSettings, which takes up the
+            ' language, then relabels the form and its menus.
+            Call New dlgSettings().Dispose()
+            UserInterface.UpdateInterfaceMenu(mnuFile, "ECM_FactoryProgrammer.frmMain", GetType(frmMain).Assembly)
+
+            Assert.Equal("&Fichier", mnuFile.Text)
+            Assert.Equal("&Quitter", mnuFile.MenuItems(1).Text)
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ProgramOfAnotherProductTypeIsRefused()
         OnUiThread(Sub()
             WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
