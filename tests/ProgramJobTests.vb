@@ -268,6 +268,22 @@ Public Class ProgramJobTests
     End Sub
 
     <Fact>
+    Public Sub FrenchChosenInSettingsRelabelsTheDialogAtItsSize()
+        OnUiThread(Sub()
+            Using settings As New dlgSettings
+                settings.Show()
+                Dim size As Drawing.Size = settings.ClientSize
+
+                Member(Of ComboBox)(settings, "cboLanguageSelection").Text = "FRENCH"
+
+                Assert.Equal("FRANÇAISE", Member(Of ComboBox)(settings, "cboLanguageSelection").Text)
+                Assert.Equal("NON", Member(Of ComboBox)(settings, "cboAllowReprogram").Text)
+                Assert.Equal(size, settings.ClientSize)
+            End Using
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ProgramOfAnotherProductTypeIsRefused()
         OnUiThread(Sub()
             WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")

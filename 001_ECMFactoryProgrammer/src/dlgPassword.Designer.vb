@@ -54,6 +54,7 @@ Partial Class dlgPassword
         'dlgPassword
         '
         Me.AcceptButton = Me.cmdOk
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         resources.ApplyResources(Me, "$this")
         Me.CancelButton = Me.cmdCancel
         Me.ControlBox = False

@@ -415,6 +415,7 @@ Partial Class dlgSettings
         '
         'dlgSettings
         '
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         resources.ApplyResources(Me, "$this")
         Me.ControlBox = False
         Me.Controls.Add(Me.GroupBox2)

@@ -593,6 +593,7 @@ Partial Class frmECMErrorMessagesEditor
         '
         'frmECMErrorMessagesEditor
         '
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         resources.ApplyResources(Me, "$this")
         Me.Controls.Add(Me.btnRestoreAllMessages)
         Me.Controls.Add(Me.btnRestoreMessage)
