@@ -254,7 +254,7 @@ Public Class ProgramJobTests
     <Fact>
     Public Sub FrenchSavedFromSettingsRelabelsTheMenus()
         OnUiThread(Sub()
-            ProgramGlobals.Settings.LANGUAGE = "FRENCH"
+            ProgramGlobals.Settings.LANGUAGE = "FRANÇAISE"
             Dim mnuFile As MenuItem = Member(Of MenuItem)(m_form, "mnuFile")
 
             ' InitializeApplication checks the settings with a dlgSettings, which takes up the
