@@ -1,6 +1,7 @@
 ' What the tests that begin behind the licence check share: an ECMApplication made without its
 ' constructor (whose licence search would prompt) and given what a passed check leaves it, a blank
-' licence included (no licence file is made), and reflection on the program's own members.
+' licence included (no licence file is made), reflection on the program's own members, and a UI
+' thread for the program's forms.
 
 Imports System.Reflection
 Imports System.Resources
@@ -39,6 +40,22 @@ Friend Module BehindTheLicenceCheck
         Else
             obj.GetType().GetField(name, ANY).SetValue(obj, value)
         End If
+    End Sub
+
+    ''' <summary>Runs the job on an STA thread of its own, as the program's UI thread, and throws what it threw.</summary>
+    Friend Sub OnStaThread(ByVal job As Action)
+        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Dim ui As New Threading.Thread(Sub()
+                                           Try
+                                               job()
+                                           Catch ex As Exception
+                                               failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                                           End Try
+                                       End Sub)
+        ui.SetApartmentState(Threading.ApartmentState.STA)
+        ui.Start()
+        ui.Join()
+        If failure IsNot Nothing Then failure.Throw()
     End Sub
 
     Friend Function CallMember(ByVal obj As Object, ByVal name As String, ParamArray args() As Object) As Object

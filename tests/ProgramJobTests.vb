@@ -49,22 +49,15 @@ Public Class ProgramJobTests
 
     ''' <summary>Runs the job on a UI thread of its own, with the form made behind the licence check.</summary>
     Private Sub OnUiThread(ByVal job As Action)
-        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
-        Dim ui As New Threading.Thread(Sub()
-                                           Try
-                                               m_form = ProgramBehindTheLicenceCheck()
-                                               job()
-                                           Catch ex As Exception
-                                               failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
-                                           Finally
-                                               ProgramGlobals.App.ComPort.Disconnect()
-                                               If m_form IsNot Nothing Then m_form.Dispose()
-                                           End Try
-                                       End Sub)
-        ui.SetApartmentState(Threading.ApartmentState.STA)
-        ui.Start()
-        ui.Join()
-        If failure IsNot Nothing Then failure.Throw()
+        OnStaThread(Sub()
+                        Try
+                            m_form = ProgramBehindTheLicenceCheck()
+                            job()
+                        Finally
+                            ProgramGlobals.App.ComPort.Disconnect()
+                            If m_form IsNot Nothing Then m_form.Dispose()
+                        End Try
+                    End Sub)
     End Sub
 
     ''' <summary>
