@@ -67,7 +67,7 @@ Public Class dlgSettings
         txtFilter.Text = Globals.Settings.PROGRAMS_FILTER
 
         'Select appropriate index 
-        If Globals.Settings.SELECTED_LABEL_INDEX < cboLanguageSelection.Items.Count() Then
+        If Globals.Settings.SELECTED_LABEL_INDEX < cboLabelSelection.Items.Count() Then
             cboLabelSelection.SelectedIndex = Globals.Settings.SELECTED_LABEL_INDEX
         Else
             cboLabelSelection.SelectedIndex = 0
