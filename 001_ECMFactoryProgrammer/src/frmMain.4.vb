@@ -65,7 +65,7 @@ Partial Public Class frmMain
                     ' 1 gives FirstString "A~M1" at position 0 and SecondString "A~M1" at position
                     ' 1, which counts as a duplicate.
                     SecondString = programList(programList.IndexOf(FirstString) + 1)
-                    If FirstString.Equals(SecondString) Then
+                    If FirstString.Equals(SecondString) OrElse programList.IndexOf(FirstString, Index) >= 0 Then
                         ' Sub-folder search stays off after this, so later populates only look in
                         ' the top folder.
                         Globals.Settings.INCLUDE_SUB_FOLDERS = False
@@ -685,7 +685,7 @@ Partial Public Class frmMain
             Return True
         Else
             ' Load a password dialog
-            Dim dlgPasswordForm As New dlgPassword()
+            Using dlgPasswordForm As New dlgPassword()
 
             ' Prompt the user for a password
             If dlgPasswordForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
@@ -693,6 +693,7 @@ Partial Public Class frmMain
             Else
                 Return False
             End If
+            End Using
         End If
     End Function
 
