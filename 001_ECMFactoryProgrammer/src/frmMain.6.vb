@@ -52,6 +52,7 @@ Partial Public Class frmMain
 		Else
 			Call C1.EnterPIPassthroughMode(False)
 			If C1.ErrorMessage.Length > 0 Then
+				C1.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(resManager.GetString("strUnableToEstablishCommunicationsWithTheMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
@@ -108,6 +109,8 @@ Partial Public Class frmMain
 			' already been shown.
 			If Not (blnOK_Motor_Specific And blnOK_Application_Specific And blnOK_Production And blnOK_Extended) Then
 				Call Logger.LogEvent(cLogger.EventCategory.ErrorEntry, cLogger.ErrorCategory.MotorError, , Me.MtrPgm.MdlName, , resManager.GetString("strTheConnectedMotorContainsInvalidData"))
+				C1.Disconnect()
+				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Return resManager.GetString("strApplicationDataStoredInMotorMayBeCorrupted")
 			End If
 
@@ -466,6 +469,7 @@ Partial Public Class frmMain
                         group = dlg.Group.ToUpper()
                         serial = dlg.SerialNumber.ToUpper()
                         dlg.Close()
+                        dlg.Dispose()
 
                         ' This must match the salvage file name written after a good verification,
                         ' upper case included, or the file is reported as not found.
@@ -484,6 +488,7 @@ Partial Public Class frmMain
                             Exit Do
                         End If
                     Else
+                        dlg.Dispose()
                         Exit Do
                     End If
                 Loop
@@ -631,7 +636,7 @@ Partial Public Class frmMain
 		If MtrPgm.MotorProductType = SyvaRa.UserMemory.ProductTypes.MPT_29 Then
 			' For MPT_29 programs, EE is a UserMemory_MPT_29.
 			If CType(Me.MtrPgm.EE, SyvaRa.UserMemory_MPT_29).GetFieldAdjustableTaps Then
-				If Not Me.MtrPgm.EE.Field_Adjust_Mode_Allowed Then
+				If Not Me.UserMemoryMotor.Field_Adjust_Mode_Allowed Then
 					ErrMsg = resManager.GetString("strYourCurrentApplicationProgramRequiresOperatingInAdjustMode") + vbLf + _
 							resManager.GetString("strWriteMotorOperationHasBeenAborted")
 				End If
