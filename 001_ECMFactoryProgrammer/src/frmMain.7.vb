@@ -157,6 +157,7 @@ Partial Public Class frmMain
                         LowLevelProgrammingFile = New IO.FileInfo(sFilePath & sFileName)
                         If LowLevelProgrammingFile.Exists() Then
                             LowLevelProgrammingStream = New IO.StreamReader(sFilePath & sFileName)
+                            Try
                             sEncryptionType = LowLevelProgrammingStream.ReadLine()
                             ByteIndex = 0
                             sValue = LowLevelProgrammingStream.ReadLine()
@@ -182,7 +183,9 @@ Partial Public Class frmMain
                                 ByteIndex += 1
                                 sValue = LowLevelProgrammingStream.ReadLine()
                             Loop
-                            LowLevelProgrammingStream.Close()
+                            Finally
+                                LowLevelProgrammingStream.Close()
+                            End Try
                             Continue For
                         Else
                             If System.Windows.Forms.MessageBox.Show(resManager.GetString("strFileDoesNotExist") & ": " & sFileName & _
@@ -202,31 +205,32 @@ Partial Public Class frmMain
                         ' Sixteen ASCII bytes in the form MM-DD-YYYY HH:MM, since
                         ' 2+1+2+1+4+1+2+1+2 = 16, which fills the field's whole page. Month, day,
                         ' hour and minute are zero-padded to two digits.
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 0) = Asc(Format(Now.Month, "00").Substring(0, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 1) = Asc(Format(Now.Month, "00").Substring(1, 1))
+                        Dim dtArchiveNow As DateTime = Now
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 0) = Asc(Format(dtArchiveNow.Month, "00").Substring(0, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 1) = Asc(Format(dtArchiveNow.Month, "00").Substring(1, 1))
 
                         DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 2) = Asc("-")
 
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 3) = Asc(Format(Now.Day, "00").Substring(0, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 4) = Asc(Format(Now.Day, "00").Substring(1, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 3) = Asc(Format(dtArchiveNow.Day, "00").Substring(0, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 4) = Asc(Format(dtArchiveNow.Day, "00").Substring(1, 1))
 
                         DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 5) = Asc("-")
 
                         ' The year must have at least four digits for Substring(3, 1).
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 6) = Asc(DateAndTime.Now.Year.ToString.Substring(0, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 7) = Asc(DateAndTime.Now.Year.ToString.Substring(1, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 8) = Asc(DateAndTime.Now.Year.ToString.Substring(2, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 9) = Asc(DateAndTime.Now.Year.ToString.Substring(3, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 6) = Asc(dtArchiveNow.Year.ToString.Substring(0, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 7) = Asc(dtArchiveNow.Year.ToString.Substring(1, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 8) = Asc(dtArchiveNow.Year.ToString.Substring(2, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 9) = Asc(dtArchiveNow.Year.ToString.Substring(3, 1))
 
                         DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 10) = Asc(" ")
 
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 11) = Asc(Format(Now.Hour, "00").Substring(0, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 12) = Asc(Format(Now.Hour, "00").Substring(1, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 11) = Asc(Format(dtArchiveNow.Hour, "00").Substring(0, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 12) = Asc(Format(dtArchiveNow.Hour, "00").Substring(1, 1))
 
                         DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 13) = Asc(":")
 
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 14) = Asc(Format(Now.Minute, "00").Substring(0, 1))
-                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 15) = Asc(Format(Now.Minute, "00").Substring(1, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 14) = Asc(Format(dtArchiveNow.Minute, "00").Substring(0, 1))
+                        DirectCast(UserMemoryMotor, UserMemory3P0).UserAreaPageByte(Index, 15) = Asc(Format(dtArchiveNow.Minute, "00").Substring(1, 1))
                     ElseIf .ArchiveInfoFieldType(Index) = SyvaRa.ECM_Archive_Field.ArchiveFieldValueTypes.MotorSerialNumberValue Then
                         ' One ASCII byte per character of the base-36 serial number. Bytes past
                         ' its length keep their previous values.
@@ -504,8 +508,8 @@ Partial Public Class frmMain
 
         If PromptUserForPassword() Then
 
+            Dim SettingsDlg As dlgSettings = Nothing
             Try
-                Dim SettingsDlg As dlgSettings
 
                 'setting the cursor to waitcursor to indicate to the user that the operation is still in progress
                 Me.Cursor = Cursors.WaitCursor
@@ -536,7 +540,9 @@ Partial Public Class frmMain
                 End If
 
             Catch ex As Exception
+                System.Windows.Forms.MessageBox.Show(ex.Message)
             Finally
+                If SettingsDlg IsNot Nothing Then SettingsDlg.Dispose()
                 RestartListPopulateTimer(1000)
 
                 'restoring the default cursor
