@@ -113,8 +113,9 @@ Partial Public Class frmMain
     Private Sub mnuToolsEditECMErrorMessages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolsEditECMErrorMessages.Click
         ' The editor opens only after a correct password, and modally.
         If PromptUserForPassword() Then
-            Dim frmEditMsgs As New frmECMErrorMessagesEditor
-            frmEditMsgs.ShowDialog()
+            Using frmEditMsgs As New frmECMErrorMessagesEditor
+                frmEditMsgs.ShowDialog()
+            End Using
         End If
     End Sub
 
