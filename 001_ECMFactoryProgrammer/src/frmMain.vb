@@ -59,10 +59,10 @@ Partial Public Class frmMain
     Dim MtrPgm As ECM_Model
 
     ''' <summary>
-    ''' This is resolved when the form is constructed, before the constructor body sets
+    ''' This is resolved in the constructor, after the constructor body sets
     ''' CurrentUICulture.
     ''' </summary>
-    Public PgmSuccessMsg As String = resManager.GetString("strSuccessfullyProgrammedMotor")
+    Public PgmSuccessMsg As String
 
     ''' <summary>
     ''' Contains motor data to be programmed
@@ -127,6 +127,9 @@ Partial Public Class frmMain
 #Region "v6.15.247.0"
         SingleInstance.Release()
 #End Region '"v6.15.247.0"
+        Logger?.LogEvent(cLogger.EventCategory.SystemEntry, cLogger.ErrorCategory.SystemError, "", "", "", "Unhandled exception. " & e.Exception.Message)
+        MessageBox.Show(e.Exception.Message)
+        Environment.Exit(1)
     End Sub
 
 #End Region '"Exit Handlers"
@@ -180,6 +183,7 @@ Partial Public Class frmMain
                     Thread.CurrentThread.CurrentUICulture = CultureInfo.InstalledUICulture
 #End Region '"JIC - If auto-detect doesn't work"
             End Select
+            PgmSuccessMsg = resManager.GetString("strSuccessfullyProgrammedMotor")
 
             InitializeComponent() 'THIS IS APPARENTLY WHERE THE INVISIBLE STUFF GOES CREAZT
 #End Region '"Initialize App"
