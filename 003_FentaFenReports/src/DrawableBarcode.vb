@@ -281,8 +281,8 @@ Public Class DrawableBarcode
             ' coordinate lines then overwrite.
             Symbology = CType(.GetValue("Symbology", GetType(Integer)), ZALVOLORSymbologies)
             Code = CStr(.GetValue("Code", GetType(String)))
-            ' CanResize is read only when a value comes back; otherwise the default True stays.
-            If .GetValue("CanResize", GetType(Boolean)) IsNot Nothing Then
+            ' CanResize is read only when the key is present; otherwise the default True stays.
+            If HasSavedValue(Info, "CanResize") Then
                 CanResize = .GetValue("CanResize", GetType(Boolean))
             End If
             ' The stored name is compared in upper case, so case does not matter. Any name not
@@ -314,12 +314,20 @@ Public Class DrawableBarcode
             FillColorArgb = .GetValue("FillColorArgb", GetType(Integer))
             ForeColorArgb = .GetValue("ForeColorArgb", GetType(Integer))
 
-            PaddingLeft = .GetValue("PaddingLeft", GetType(Integer))
-            PaddingRight = .GetValue("PaddingRight", GetType(Integer))
-            PaddingTop = .GetValue("PaddingTop", GetType(Integer))
-            PaddingBottom = .GetValue("PaddingBottom", GetType(Integer))
+            If HasSavedValue(Info, "PaddingLeft") Then PaddingLeft = .GetValue("PaddingLeft", GetType(Integer))
+            If HasSavedValue(Info, "PaddingRight") Then PaddingRight = .GetValue("PaddingRight", GetType(Integer))
+            If HasSavedValue(Info, "PaddingTop") Then PaddingTop = .GetValue("PaddingTop", GetType(Integer))
+            If HasSavedValue(Info, "PaddingBottom") Then PaddingBottom = .GetValue("PaddingBottom", GetType(Integer))
         End With
     End Sub
+
+    Private Shared Function HasSavedValue(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal name As String) As Boolean
+        Dim entries As System.Runtime.Serialization.SerializationInfoEnumerator = info.GetEnumerator()
+        While entries.MoveNext()
+            If entries.Name = name Then Return True
+        End While
+        Return False
+    End Function
     Private mOriginalWidth As Double = 0
     Private mOriginalHeight As Double = 0
 
@@ -397,10 +405,10 @@ Public Class DrawableBarcode
         Dim cobQRCode As New C1.Win.C1BarCode.C1QRCode
         SetBarCodePropertiesC1(cobCode, cobQRCode)
 
+        ' Get the bar code image.
+        Dim BCImage As Image = Nothing
+        Dim BarCodeImage As Bitmap = Nothing
         Try
-            ' Get the bar code image.
-            Dim BCImage As Image = Nothing
-            Dim BarCodeImage As Bitmap = Nothing
 
             ' DataMatrix is rendered by BarcodeProfessional at the item's DPI, QR by C1QRCode, and
             ' every other symbology by C1BarCode. Any exception from rendering, such as characters
@@ -486,24 +494,35 @@ Public Class DrawableBarcode
 
         Catch ex As Exception
             ' The error text includes the current Code and is drawn at X1, Y1 turned by Rotation.
-            ' This transform stays active until ResetTransform at the end of Draw.
+            ' This transform is undone once the text is drawn.
             Dim strError As String = String.Format("Invalid Character(s) For Bar Code:{0}[{1}]", Environment.NewLine, Code)
 
             Dim SF As New StringFormat
             SF.Alignment = StringAlignment.Near
             SF.LineAlignment = StringAlignment.Near
             SF.Trimming = StringTrimming.Character
-            Dim taille = g.MeasureString(strError, New Font("Tahoma", 12, FontStyle.Regular), New PointF(0.0F, 0.0F), SF)
+            Dim errFont As New Font("Tahoma", 12, FontStyle.Regular)
+            Dim taille = g.MeasureString(strError, errFont, New PointF(0.0F, 0.0F), SF)
             Dim Pen1 As New SolidBrush(Color.Black)
 
             ' Just show the bounding box.
             Dim BoundingBox = Me.GetBoundsF()
 
             ' rotate
+            Dim gs As GraphicsState = g.Save()
             g.TranslateTransform(X1, Y1)
             g.RotateTransform(Rotation)
-            g.DrawString(strError, New Font("Tahoma", 12, FontStyle.Regular), Pen1, 0, 0, SF)
+            g.DrawString(strError, errFont, Pen1, 0, 0, SF)
+            g.Restore(gs)
             Pen1.Dispose()
+            errFont.Dispose()
+            SF.Dispose()
+        Finally
+            If BarCodeImage IsNot Nothing Then BarCodeImage.Dispose()
+            If BCImage IsNot Nothing Then BCImage.Dispose()
+            barcode.Dispose()
+            cobCode.Dispose()
+            cobQRCode.Dispose()
         End Try
 
 

@@ -24,6 +24,7 @@ Namespace Neodynamic.WinControls.BarcodeProfessional
     End Enum
 
     Public Class BarcodeProfessional
+        Inherits System.ComponentModel.Component
         ' Kept as given; this stand-in checks no licence.
         Public Shared LicenseOwner As String = ""
         Public Shared LicenseKey As String = ""
