@@ -207,22 +207,22 @@ Public Class DrawableEllipse
 	''' </summary>
 	Public Overrides Sub Draw( g As Graphics, _
 	                           Optional DrawScale As Single = 1.0F )
-		' Drawing rewrites the stored corners. X2 is forced to at least X1+10 px, and likewise Y2,
-		' so after a draw X1,Y1 is the top-left corner and the size is never under 10 px.
-		If	X2 < X1 + 10 Then
-			X2 = X1 + 10
+		' Drawing may rewrite the stored corners. X2 is moved to at least 10 px from X1 on its own
+		' side, and likewise Y2, so the corners keep their order and the size is never under 10 px.
+		If	Math.Abs(X2 - X1) < 10 Then
+			If X2 < X1 Then X2 = X1 - 10 Else X2 = X1 + 10
 		End If
 
-		If	Y2 < Y1 + 10 Then
-			Y2 = Y1 + 10
+		If	Math.Abs(Y2 - Y1) < 10 Then
+			If Y2 < Y1 Then Y2 = Y1 - 10 Else Y2 = Y1 + 10
 		End If
 
 		Dim sngBounds As RectangleF = GetBoundsF()
 
 		Dim sb as New SolidBrush( FillColor )
-		' Translating before rotating makes the rotation pivot on the X1,Y1 corner, which is why
+		' Translating before rotating makes the rotation pivot on the top-left corner, which is why
 		' the shape is drawn at 0,0. Swapping the two calls would rotate the offset as well.
-		g.TranslateTransform( X1, Y1 )
+		g.TranslateTransform( Math.Min(X1, X2), Math.Min(Y1, Y2) )
 		g.RotateTransform( Rotation )
 		g.FillEllipse( sb, 0, 0, sngBounds.Width, sngBounds.Height )
 		sb.Dispose()
