@@ -407,8 +407,10 @@ Public Class DrawableImage
             ' Image, so that placeholder is what ImageBase64 then saves.
             If EditMode Then
                 Dim textSize = g.MeasureString(DataFieldName, font, New PointF(0, 0), format)
-                Me.Image = New Bitmap(Convert.ToInt32(textSize.Width), Convert.ToInt32(textSize.Height))
-                Graphics.FromImage(Me.Image).DrawString(DataFieldName, font, brush, 0, 0, format)
+                ReplaceImage(New Bitmap(Convert.ToInt32(textSize.Width), Convert.ToInt32(textSize.Height)))
+                Using textGraphics As Graphics = Graphics.FromImage(Me.Image)
+                    textGraphics.DrawString(DataFieldName, font, brush, 0, 0, format)
+                End Using
 
             Else
                 Dim ImageFile As String = ""
@@ -424,7 +426,9 @@ Public Class DrawableImage
                     Try
                         ' A file that exists but cannot be loaded is reported as text in the field
                         ' instead of throwing out of Draw.
-                        Me.Image = System.Drawing.Image.FromFile(ImageFile)
+                        Using fileImage As System.Drawing.Image = System.Drawing.Image.FromFile(ImageFile)
+                            ReplaceImage(New Bitmap(fileImage))
+                        End Using
                     Catch ex As Exception
                         ErrorMessage = "Invalid" & vbNewLine & "ImageFile"
                     End Try
@@ -436,11 +440,16 @@ Public Class DrawableImage
                 ' field.
                 If Not String.IsNullOrEmpty(ErrorMessage) Then
                     Dim textSize = g.MeasureString(ErrorMessage, font, New PointF(0, 0), format)
-                    Me.Image = New Bitmap(Convert.ToInt32(textSize.Width), Convert.ToInt32(textSize.Height))
-                    Graphics.FromImage(Me.Image).DrawString(ErrorMessage, font, brush, 0, 0, format)
+                    ReplaceImage(New Bitmap(Convert.ToInt32(textSize.Width), Convert.ToInt32(textSize.Height)))
+                    Using errorGraphics As Graphics = Graphics.FromImage(Me.Image)
+                        errorGraphics.DrawString(ErrorMessage, font, brush, 0, 0, format)
+                    End Using
                 End If
             End If
 
+            format.Dispose()
+            font.Dispose()
+            brush.Dispose()
         End If
 
         ' With no image, only the background is painted, plus the border and grab handles below.
@@ -476,9 +485,9 @@ Public Class DrawableImage
                     Dim ztx As Single = Bounds.Width / 2 - zrect.Width / 2 + Bounds.Left 'translate x by A
                     Dim zty As Single = Bounds.Height / 2 - zrect.Height / 2 + Bounds.Top 'translate y by B
 
-                    ' The image is drawn at the translated origin at the proportionally scaled
-                    ' size.
-                    g.DrawImage(Me.Image, 0, 0, zrect.Width, zrect.Height)
+                    ' The image is drawn at the centring offset, less the Bounds corner the frame
+                    ' already stands on, at the proportionally scaled size.
+                    g.DrawImage(Me.Image, ztx - Bounds.Left, zty - Bounds.Top, zrect.Width, zrect.Height)
 
                 Case SizeModes.StretchImage
                     ' StretchImage will distort the image (expand or shrink it horizontally and/or vertically)
@@ -521,7 +530,7 @@ Public Class DrawableImage
                         Dim pcx As Single = Bounds.Width / 2 - Convert.ToSingle(Me.Image.Width) / 2 + Bounds.Left 'translate x
                         Dim pcy As Single = Bounds.Height / 2 - Convert.ToSingle(Me.Image.Height) / 2 + Bounds.Top 'translate y
 
-                        g.DrawImage(Me.Image, 0, 0, Me.Image.Width, Me.Image.Height)
+                        g.DrawImage(Me.Image, pcx - Bounds.Left, pcy - Bounds.Top, Me.Image.Width, Me.Image.Height)
                     Else
                         Dim w As Single = Me.Image.Width
                         Dim h As Single = Me.Image.Height
@@ -559,8 +568,8 @@ Public Class DrawableImage
                                 x = Bounds.Left
                             End If
 
-                            'since Bounds is adjusted to the top left corner of the Translation, here (0,0) works fine
-                            g.DrawImage(bmNew, 0, 0, w, h)
+                            'the frame stands on the top left corner of Bounds, so that corner is taken off x and y
+                            g.DrawImage(bmNew, x - Bounds.Left, y - Bounds.Top, w, h)
                         End Using
                     End If
             End Select
@@ -607,6 +616,15 @@ Public Class DrawableImage
 
     <System.Xml.Serialization.XmlIgnore()> _
     Private mImageBitmap As Bitmap
+
+    ''' <summary>
+    ''' Sets the drawn image and disposes the one it replaces.
+    ''' </summary>
+    Private Sub ReplaceImage(newImage As Bitmap)
+        Dim oldImage As Bitmap = mImageBitmap
+        mImageBitmap = newImage
+        If oldImage IsNot Nothing AndAlso oldImage IsNot newImage Then oldImage.Dispose()
+    End Sub
 
     ''' <summary>
     ''' Key names and types must match the private constructor. ContentType is saved by name, so its
