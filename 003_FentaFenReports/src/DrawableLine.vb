@@ -167,7 +167,7 @@ Public Class DrawableLine
     Public Property Bottom As Double
         Get
             'Convert from pixels to inches - there are 96 pixels in an inch
-            Return Math.Round(Math.Max(Y1, Y2) / 96, 2)
+            Return Math.Round(Math.Max(Y1, Y2) / 96, 4)
         End Get
         Set(value As Double)
             ' Only the current bottom end moves, as in Right.
