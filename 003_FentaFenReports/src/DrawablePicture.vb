@@ -458,9 +458,9 @@ Public Class DrawablePicture
                             d.Y2 = firstPos
                         Next
                     Case AlignmentDirection.ToBottom
-                        ' This is the bottom of the page in drawing units, taken from the rounded
-                        ' DrawingSize: a 1.5 height gives 2 * 96 = 192.
-                        Dim firstPos As Integer = DrawingSize.Height * 96
+                        ' This is the bottom of the page in drawing units, taken from the page
+                        ' height: a 1.5 height gives 1.5 * 96 = 144.
+                        Dim firstPos As Integer = PageSettings_Height * 96
                         For Each d As Drawable In TargetList
                             d.Y1 = firstPos - (d.Y2 - d.Y1)
                             d.Y2 = firstPos
