@@ -174,23 +174,22 @@ End Sub
 #End Region
 
 Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, Optional ByVal DrawScale As Single = 1.0!)
-    ' Draw rewrites the stored coordinates so that X2 is at least 10 pixels right of X1 and Y2 at
-    ' least 10 below Y1. If X2 lies left of X1, the rectangle becomes 10 pixels wide starting at
-    ' X1.
-    If Me.X2 < Me.X1 + 10 Then
-        Me.X2 = Me.X1 + 10
+    ' Draw rewrites the stored coordinates so that X2 is at least 10 pixels from X1 and Y2 at
+    ' least 10 from Y1, keeping the side of the anchor on which the second corner lies.
+    If Math.Abs(Me.X2 - Me.X1) < 10 Then
+        Me.X2 = Me.X1 + If(Me.X2 < Me.X1, -10, 10)
     End If
 
-    If Me.Y2 < Me.Y1 + 10 Then
-        Me.Y2 = Me.Y1 + 10
+    If Math.Abs(Me.Y2 - Me.Y1) < 10 Then
+        Me.Y2 = Me.Y1 + If(Me.Y2 < Me.Y1, -10, 10)
     End If
 
     Dim r As RectangleF = Me.GetBoundsF()
     Dim brush As New SolidBrush(Me.FillColor)
 
-    ' Translating to (X1, Y1) before rotating makes the rotation pivot on that corner, and the
-    ' shape is drawn at the origin.
-    g.TranslateTransform(X1, Y1)
+    ' Translating to the top-left corner before rotating makes the rotation pivot on that corner,
+    ' and the shape is drawn at the origin.
+    g.TranslateTransform(Math.Min(X1, X2), Math.Min(Y1, Y2))
     g.RotateTransform(Me.Rotation)
 
     g.FillRectangle(brush, 0, 0, r.Width, r.Height)
