@@ -146,6 +146,10 @@ Public Property FontToBase64() As String
         End Try
     End Get
     Set(ByVal value As String)
+        If String.IsNullOrEmpty(value) Then
+            Me.Font = Nothing
+            Exit Property
+        End If
         Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         ' The binder limits which types the font bytes can create. Invalid Base64 throws
         ' FormatException from Convert.FromBase64String.
@@ -374,13 +378,14 @@ Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, Optional ByVal Dra
         If bFittedInBox Then
             g.DrawString(Me.Text, Me.Font, brush, New System.Drawing.RectangleF(0, 0, sizeF.Width, sizeF.Height), sf)
         Else
-            g.DrawString(Me.Text, Me.Font, brush, New System.Drawing.RectangleF(0, 0, CType(size.Width, Single), CType(size.Height, Single)), sf)
+            g.DrawString(Me.Text, Me.Font, brush, New System.Drawing.RectangleF(0, 0, sizeF.Width, sizeF.Height), sf)
         End If
     Else
         g.DrawString(Me.Text, Me.Font, brush, 0, 0, sf)
     End If
 
     brush.Dispose()
+    sf.Dispose()
 
     If Me.EditMode AndAlso Me.IsSelected Then
         Me.DrawGrabRect(g, rectf)
