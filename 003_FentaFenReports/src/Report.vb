@@ -489,7 +489,8 @@ Public Class Report
                 Else
 
                     'if needed creates the folders
-                    Directory.CreateDirectory(Path.GetDirectoryName(filePath))
+                    Dim folderPath As String = Path.GetDirectoryName(filePath)
+                    If Not String.IsNullOrEmpty(folderPath) Then Directory.CreateDirectory(folderPath)
 
                     ' Reached only when the file does not exist. The folder chain is created
                     ' first.
