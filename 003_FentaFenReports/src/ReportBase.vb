@@ -141,7 +141,7 @@ Partial Public Class ReportBase
 
         Set(ByVal Value As SizeF)
             SetPageSize()
-            RaiseEvent PageSizedChanged(_PageSize.Width, _PageSize.Height, pnlCanvasBackdrop.Width, pnlCanvasBackdrop.Height, IsLandscape)
+            RaiseEvent PageSizedChanged(PageSize.Width, PageSize.Height, pnlCanvasBackdrop.Width, pnlCanvasBackdrop.Height, IsLandscape)
 
         End Set
     End Property
@@ -187,6 +187,7 @@ Partial Public Class ReportBase
         Set(ByVal Value As Integer)
             ' Setting 1 with Scale 8 stores 0.125.
             _GridLineInterval = Value / Scale
+            If Drawing IsNot Nothing Then SetMarginsAndGrids()
             If _ShowGridlines Then pbCanvas.Invalidate()
         End Set
     End Property
@@ -414,10 +415,12 @@ Partial Public Class ReportBase
         Dim fScale As Single
         ' If the window is relatively flatter than the page, height is the limit. For a 400x300
         ' area and an 8.5x11 page, 0.75 < 1.29, so the scale is 96 * 11 / 300 = 3.52.
-        If iHeight / iWidth < PageSize.Height / PageSize.Width Then
-            fScale = (DefaultDpiY * PageSize.Height) / iHeight
+        Dim fPageWidth As Single = If(IsLandscape, PageSize.Height, PageSize.Width)
+        Dim fPageHeight As Single = If(IsLandscape, PageSize.Width, PageSize.Height)
+        If iHeight / iWidth < fPageHeight / fPageWidth Then
+            fScale = (DefaultDpiY * fPageHeight) / iHeight
         Else
-            fScale = DefaultDpiX * PageSize.Width / iWidth
+            fScale = DefaultDpiX * fPageWidth / iWidth
         End If
         ScaleMode = ScaleModeOptions.Window
         PageScaleFactor = fScale
@@ -497,7 +500,7 @@ Partial Public Class ReportBase
         Dim EY As Single = iHeight - iBottomMargin
         ' At 0.125 inch and 96 dpi the step is 12 pixels. The For loops below step by this value,
         ' so it must come out to at least one pixel.
-        Dim iInterval As Integer = _GridLineInterval * iDpiX
+        Dim iInterval As Integer = Math.Max(1, CInt(_GridLineInterval * iDpiX))
         Dim X As Integer
         ' _GridLinesHorizontal holds lines of constant X, stepped across the area between the
         ' margins.
@@ -586,7 +589,7 @@ Partial Public Class ReportBase
         'Implement next/previous page scrolling.
         If e.KeyData = Keys.PageDown Then
             If ScrollerV.Enabled Then
-                ScrollerV.Value = Math.Min(ScrollerV.Maximum, ScrollerV.Value + ScrollerV.LargeChange)
+                ScrollerV.Value = Math.Min(ScrollerV.Maximum - ScrollerV.LargeChange, ScrollerV.Value + ScrollerV.LargeChange)
                 ' Setting Value does not raise Scroll, so the backdrop is moved here.
                 UpdateScrollPositionFromScroller()
             End If
@@ -759,6 +762,8 @@ Partial Public Class ReportBase
                 MessageBox.Show("There was a problem viewing the print preview.", "Printing Alert", MessageBoxButtons.OK)
             End Try
 
+            PreviewDialog1.Document.Dispose()
+            PreviewDialog1.Dispose()
             PreviewDialog1 = Nothing
         Catch ex As Exception
             MessageBox.Show("Print Preview could not be opened due to the following problem:" & vbCrLf & ex.Message, "Print Preview Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -890,11 +895,11 @@ Partial Public Class ReportBase
         Drawing.PageSettings_MarginTop = marginTop
         Drawing.PageSettings_MarginBottom = marginBottom
         Drawing.PageSettings_Landscape = isLandscape
-        PageSetupDialog1.PageSettings.PaperSize = New PaperSize("ZALVOLOR Custom Label", width, height)
-        PageSetupDialog1.PageSettings.Margins.Left = marginLeft
-        PageSetupDialog1.PageSettings.Margins.Right = marginRight
-        PageSetupDialog1.PageSettings.Margins.Top = marginTop
-        PageSetupDialog1.PageSettings.Margins.Bottom = marginBottom
+        PageSetupDialog1.PageSettings.PaperSize = New PaperSize("ZALVOLOR Custom Label", CInt(width * 100), CInt(height * 100))
+        PageSetupDialog1.PageSettings.Margins.Left = CInt(marginLeft * 100)
+        PageSetupDialog1.PageSettings.Margins.Right = CInt(marginRight * 100)
+        PageSetupDialog1.PageSettings.Margins.Top = CInt(marginTop * 100)
+        PageSetupDialog1.PageSettings.Margins.Bottom = CInt(marginBottom * 100)
         PageSetupDialog1.PageSettings.Landscape = isLandscape
 
         ' As in PrintSetup, Drawing has to be updated before this assignment, because the setter
@@ -962,7 +967,9 @@ Partial Public Class ReportBase
                 sf.LineAlignment = StringAlignment.Near
                 sf.Trimming = StringTrimming.Character
 
-                Dim szTxt As SizeF = g2.MeasureString("TEST LABEL PRINT", New Font("Tahoma", 18), New PointF(0, 0), sf)
+                Dim measureFont As New Font("Tahoma", 18)
+                Dim szTxt As SizeF = g2.MeasureString("TEST LABEL PRINT", measureFont, New PointF(0, 0), sf)
+                measureFont.Dispose()
                 Dim textSize As Size = szTxt.ToSize()
 
                 Dim textDrawable As DrawableText
