@@ -41,9 +41,9 @@ Public Class Scaling
         ' Only one axis is centered. CenterV is ignored whenever the CenterH branch runs. Both
         ' conditions test OrigRect, not DestRect.
         If CenterH AndAlso (OrigRect.Width > result.Width) Then
-            result.X = CInt(result.X + (Math.Abs((OrigRect.Width - result.Width) / 2)))
+            result.X = CInt(result.X + (Math.Abs((DestRect.Width - result.Width) / 2)))
         ElseIf CenterV AndAlso (OrigRect.Height > result.Height) Then
-            result.Y = CInt(result.Y + (Math.Abs((OrigRect.Height - result.Height) / 2)))
+            result.Y = CInt(result.Y + (Math.Abs((DestRect.Height - result.Height) / 2)))
         End If
 
         Return result
@@ -67,10 +67,10 @@ Public Class Scaling
             result.Width = DestRect.Height * OrigRect.Width / OrigRect.Height
         End If
 
-        If CenterH AndAlso (OrigRect.Width > result.Width) Then
+        If CenterH AndAlso (DestRect.Width > result.Width) Then
             ' Example: DestRect 100 wide with a result 50 wide shifts X by 25.
             result.X = result.X + (Math.Abs((DestRect.Width - result.Width) / 2))
-        ElseIf CenterV AndAlso (OrigRect.Height > result.Height) Then
+        ElseIf CenterV AndAlso (DestRect.Height > result.Height) Then
             result.Y = result.Y + (Math.Abs((DestRect.Height - result.Height) / 2))
         End If
         Return result
