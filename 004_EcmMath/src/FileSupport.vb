@@ -8,9 +8,10 @@ Module FileSupport
     Public Function SaveTextToFile(ByVal TextData As String, ByVal FullPath As String) As Boolean
         SaveTextToFile = False
         Try
-            Dim writer As New StreamWriter(FullPath)
-            writer.Write(TextData)
-            writer.Close()
+            Using writer As New StreamWriter(FullPath)
+                writer.Write(TextData)
+                writer.Close()
+            End Using
             SaveTextToFile = True
         Catch ex As Exception
         End Try
