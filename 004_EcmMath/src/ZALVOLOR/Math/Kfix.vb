@@ -168,7 +168,7 @@ Namespace ZALVOLOR.Math
         ''' error sum.
         ''' </summary>
         Private Sub ClearArrays()
-            For index As Integer = 0 To 119
+            For index As Integer = 0 To MaxPts
                 RpmPt(index) = 0.0
                 ActCFM(index) = 0.0
                 TrqPt(index) = 0.0
@@ -208,7 +208,7 @@ Namespace ZALVOLOR.Math
         ''' the codes, then decodes them so Ka holds only storable values. Ka is an array, so these
         ''' changes reach the caller even though it is passed ByVal.
         ''' </summary>
-        Private Sub ClipKs(ByVal Ka() As Single, ByVal Clip As String)
+        Private Sub ClipKs(ByVal Ka() As Single, ByRef Clip As String)
             Dim Ka1new As Integer
             Dim Ka2new As Integer
             Dim Ka3new As Long
