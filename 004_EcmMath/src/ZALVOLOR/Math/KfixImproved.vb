@@ -185,7 +185,7 @@ Namespace ZALVOLOR.Math
         ''' Index 0 is never a point. Weights start at 1 so each point counts fully.
         ''' </summary>
         Private Sub ClearArrays()
-            For index As Integer = 0 To 119
+            For index As Integer = 0 To MaxPts
                 RpmPt(index) = 0.0
                 ActCFM(index) = 0.0
                 TrqPt(index) = 0.0
@@ -237,7 +237,7 @@ Namespace ZALVOLOR.Math
             Loop
 
             Dim remain As Integer = 0
-            remain = byteMask - gran
+            remain = gran - byteMask
             Return (CInt(number + remain / 2) And byteMask)
         End Function
 
