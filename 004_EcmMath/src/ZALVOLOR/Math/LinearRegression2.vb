@@ -379,6 +379,7 @@ Partial Public Class LinearRegression2
             i += 1
         Loop While (i <= 2)
         A_Inv = New Matrix(A)
+        Me._WarningMessage = ""
 
 
         ' A small determinant means the points barely vary in ln speed or ln airflow; this is a
