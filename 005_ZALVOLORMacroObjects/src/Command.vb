@@ -370,11 +370,12 @@ Public Class Command
                 'the byte array.
                 Dim frmPrompt As New frmPromptValues()
 
+                expressionArgs.Clear()
                 For Each arg As Argument In Me.Arguments
                     Dim nv As New NamedValue()
                     nv.Name = arg.Name
 
-                    ' Entries are appended and never replaced, and only RemoveExpressionPrompts
+                    ' Entries from an earlier prompt are replaced here, and RemoveExpressionPrompts
                     ' empties the list. While it holds entries, Argument and Formula bytes take
                     ' their values from it instead of arg.Value, in every mode.
                     expressionArgs.Add(nv)
