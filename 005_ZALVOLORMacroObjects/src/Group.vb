@@ -107,7 +107,7 @@ Public Class Group : Implements ICloneable
     ''' EditedBy stays Nothing until Name or Notes changes.
     ''' </summary>
     Sub New()
-        _lastEdited = Now.ToString(CultureInfo.InvariantCulture)
+        _lastEdited = Now.ToString
     End Sub
 
 End Class
