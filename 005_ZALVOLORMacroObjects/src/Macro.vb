@@ -17,7 +17,7 @@ Public Class Macro
     ''' <summary>
     ''' Stored as text. LastEdited converts it back to a Date on every read.
     ''' </summary>
-    Private _lastEdited As String = Now.ToString(CultureInfo.InvariantCulture)
+    Private _lastEdited As String = Now.ToString
     Private _editedBy As String
     Private WithEvents myCommands As New CommandCollection
 
