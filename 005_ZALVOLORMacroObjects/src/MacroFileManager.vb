@@ -73,6 +73,7 @@ Public Class MacroFileManager
             xmlSer.Serialize(sw, grp)
             sw.Close()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -166,7 +167,7 @@ Public Class MacroFileManager
         Dim serializer As New XmlSerializer(GetType(Macro))
         ' FileShare.Read lets other readers open the file meanwhile but blocks writers until the
         ' reader is closed.
-        Dim fs As New IO.FileStream(fname, FileMode.Open, FileAccess.Read, FileShare.Read)
+        Using fs As New IO.FileStream(fname, FileMode.Open, FileAccess.Read, FileShare.Read)
         fs.Position = 0
         Dim macrdr As New Xml.XmlTextReader(fs)
         ' With no resolver, DTDs and external entities referenced in a file are not fetched.
@@ -174,6 +175,7 @@ Public Class MacroFileManager
         Dim mc As Macro = CType(serializer.Deserialize(macrdr), Macro)
         macrdr.Close()
         Return mc
+        End Using
     End Function
 
     Public Function GetGroup(ByVal fname As String) As Group
@@ -182,13 +184,14 @@ Public Class MacroFileManager
 
     Private Function DeserializeGroup(ByVal fname As String) As Group
         Dim serializer As New XmlSerializer(GetType(Group))
-        Dim fs As New IO.FileStream(fname, FileMode.Open, FileAccess.Read, FileShare.Read)
+        Using fs As New IO.FileStream(fname, FileMode.Open, FileAccess.Read, FileShare.Read)
         fs.Position = 0
         Dim macrdr As New Xml.XmlTextReader(fs)
         macrdr.XmlResolver = Nothing
         Dim grp As Group = CType(serializer.Deserialize(macrdr), Group)
         macrdr.Close()
         Return grp
+        End Using
     End Function
 
 End Class
