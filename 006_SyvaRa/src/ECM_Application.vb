@@ -71,9 +71,10 @@ Public Class ECM_Application
     ''' <remarks></remarks>
     Public Function GetXML(Optional ByVal MotorProgramName As String = "") As String
 
-        ' Info.MotorProductType is a string, so a non-numeric value makes this enum conversion
-        ' throw.
-        If SupportsNewXMLMethod.Contains(CType(Info.MotorProductType, UserMemory.ProductTypes)) Then
+        ' Info.MotorProductType is a string, so it is parsed before the enum conversion, and a
+        ' non-numeric value takes the original path.
+        Dim ProductTypeInt As Integer = -1
+        If Integer.TryParse(Info.MotorProductType, ProductTypeInt) AndAlso SupportsNewXMLMethod.Contains(CType(ProductTypeInt, UserMemory.ProductTypes)) Then
 
             ' The new layout always takes the schema version from the compiler for the product
             ' type and never falls back to the file's own value.
@@ -185,6 +186,7 @@ Public Class ECM_Application
     Public Sub Save(ByVal strPath As String, Optional ByVal MotorProgramName As String = "", Optional ByVal strNewGUID As String = "")
         Dim strXML As String = String.Empty
         Dim sw As New StreamWriter(strPath)
+        Try
 
         ' The flag stays False if building or writing the XML throws, and becomes True only after
         ' the whole text has been written.
@@ -206,7 +208,9 @@ Public Class ECM_Application
 
         m_IsValidApp = True
 
-        sw.Close()
+        Finally
+            sw.Close()
+        End Try
 
     End Sub
     Public Sub SaveXML(ByVal strPath As String, ByVal XMLString As String, Optional ByVal MotorProgramName As String = "")
@@ -214,9 +218,10 @@ Public Class ECM_Application
         sw = New StreamWriter(strPath)
         Try
             m_IsValidApp = False
-            ' The flag is True only once Write has returned. An error while closing is ignored and
-            ' does not change the flag.
+            ' The flag is True only once Write and Close have returned. An error while closing is
+            ' reported as a failed save.
             sw.Write(XMLString)
+            sw.Close()
             m_IsValidApp = True
         Catch exc As Exception
             ' The rethrown exception carries only the original message and stack trace as text,
@@ -438,7 +443,7 @@ Public Class ECM_Application_Info
         End If
         oAppNode = Nothing
 
-        If Integer.Parse(m_schemaversion) >= 7 Then
+        If m_schemaversion <> "" AndAlso Integer.Parse(m_schemaversion) >= 7 Then
             m_customer = UserMemory.Decode(m_customer)
         End If
 
@@ -448,7 +453,7 @@ Public Class ECM_Application_Info
 
         ' Shown only if the caller's filter is empty or equals the file's filter, ignoring case.
         ' The file must also have both a customer and a schema version.
-        If m_plantfilter.ToLower = strPlantFilter.ToLower Or strPlantFilter Is Nothing Or strPlantFilter = "" Then
+        If strPlantFilter Is Nothing OrElse strPlantFilter = "" OrElse m_plantfilter.ToLower = strPlantFilter.ToLower Then
             If m_customer.Length > 0 And m_schemaversion.Length > 0 Then
                 ' ZALVOLOR users should be able to see all apps
                 If ECM_ModelFileCompiler.ForeignProgramAllowed Or ECM_ModelFileCompiler.ZALVOLORUser Then
