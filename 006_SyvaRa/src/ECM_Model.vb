@@ -1674,6 +1674,7 @@ Public MustInherit Class ECM_Model
 
         Dim SchemaVer As Integer = 0
         Dim xtr As New XmlTextReader(strPath)
+        Try
         ' With no resolver, external DTDs and entities are not fetched.
         xtr.XmlResolver = Nothing
         xtr.MoveToContent()
@@ -1685,7 +1686,7 @@ Public MustInherit Class ECM_Model
                     If (xtr.Name.ToLower = "schemaver") Then
                         ' A non-integer schemaver value makes this read throw.
                         SchemaVer = xtr.ReadElementContentAsInt
-                        xtr.Read()
+                        If xtr.NodeType <> XmlNodeType.Element Then xtr.Read()
 
                     ElseIf (xtr.Name.ToLower = "motorprogram") Then
                         'skip all the element that do not match the specified element ID value
@@ -1714,6 +1715,9 @@ Public MustInherit Class ECM_Model
                     xtr.Read()
             End Select
         Loop
+        Finally
+            xtr.Close()
+        End Try
 
 
     End Sub
