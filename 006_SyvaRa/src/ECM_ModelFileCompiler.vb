@@ -434,7 +434,7 @@ Public Class ECM_ModelFileCompiler
                 TempStr = txtRdr.ReadToEnd
                 ' The first file whose text holds the GUID at an index above zero is taken.
                 If TempStr.IndexOf(GUIDValue) > 0 Then
-                    AppFileName = fileInfo.Name
+                    AppFileName = fileInfo.FullName
                     txtRdr.Close()
                     Exit For
                 End If
@@ -447,9 +447,9 @@ Public Class ECM_ModelFileCompiler
             End If
 
             Dim appInf As New ECM_Application_Info
-            ' Only the file name is passed on. LoadApplicationInfo searches again from Path and
-            ' takes the first file it finds with that name.
-            appInf = LoadApplicationInfo(Path, AppFileName, "")
+            ' The folder and name of the file that holds the GUID are passed on, so that exact
+            ' file is loaded.
+            appInf = LoadApplicationInfo(System.IO.Path.GetDirectoryName(AppFileName), System.IO.Path.GetFileName(AppFileName), "")
 
             Return appInf
 
