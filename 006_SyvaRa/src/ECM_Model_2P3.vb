@@ -523,7 +523,7 @@ Public Class ECM_Model_2P3
                 tempAuxOutState = 0
         End Select
 
-        If (lines.Count > 38) Then
+        If (lines.Count > 38) AndAlso lines(38).Length > 0 Then
             Integer.TryParse(lines(38)(0), tempVSpdFlag21)
         End If
 
@@ -1191,7 +1191,7 @@ Public Class ECM_Model_2P3
                     ' The range is inclusive at both ends: 0 and 15 pass, while -0.1 and 15.5
                     ' fail.
                     If (0 <= nextFloatVal) AndAlso (nextFloatVal <= 15) Then        'Demand Floor should be between 0 and 15
-                        DemandFloor = nextFloatVal.ToString()
+                        DemandFloor = Math.Round(nextFloatVal).ToString()
                     Else
                         successful = False
                     End If
@@ -1268,7 +1268,8 @@ Public Class ECM_Model_2P3
         ' Each line holds pre-run time, pre-run demand, short-run time, short-run demand,
         ' off-delay time and off-delay demand. A field that fails to parse stops the loop, and
         ' values already written to earlier profiles and fields remain.
-        For j As Integer = 0 To Profiles.Count - 1    'Profile A to F are in line 21 to 26 in .hex file
+        Dim j As Integer
+        For j = 0 To Profiles.Count - 1    'Profile A to F are in line 21 to 26 in .hex file
             linesSplit = lines(lineNumbers(j))
             If (linesSplit.Count = 6) Then
                 Dim currentProfile As Profile = Profiles(profileTypes(j))
@@ -1286,6 +1287,11 @@ Public Class ECM_Model_2P3
                 currentProfile(Profile.Profile_Run.OffDelay).Demand = demand
             End If
         Next
+
+        If j < Profiles.Count Then
+            _importErrorMsg = "Invalid value for Profile data"
+            Return False
+        End If
 
         Return True
     End Function
@@ -1421,6 +1427,10 @@ Public Class ECM_Model_2P3
             End If
         End If
 
+        If Not successful Then
+            _importErrorMsg = "Invalid value for Adjust Factor values"
+        End If
+
         Return successful
     End Function
 
@@ -1428,11 +1438,12 @@ Public Class ECM_Model_2P3
     ''' Byte.TryParse accepts whole numbers 0-255. On failure demandVal keeps whatever value it had.
     ''' </summary>
     Private Function TryParseDemandLevel(ByVal demandStr As String, ByRef demandVal As Byte) As Boolean
-        Dim successful As Boolean = True
+        Dim successful As Boolean = False
 
         Dim outVal As Byte
         If Byte.TryParse(demandStr, outVal) Then
             demandVal = outVal
+            successful = True
         End If
 
         Return successful
@@ -2212,6 +2223,8 @@ Public Class ECM_Model_2P3
         ' The name is upper-cased, so case does not matter. Any name not listed throws
         ' InvalidEnumArgumentException.
         Select Case strHP.ToUpper()
+            Case "ONEFIFTH"
+                Return CShort(UserMemory.HP.OneFifth)
             Case "ONETHIRD"
                 Return Convert.ToInt16(3)
             Case "ONEHALF"
