@@ -698,7 +698,7 @@ Public Class ECM_Model_42fr
             Spaces &= " "
         Next
 
-        _xml = Spaces & "<motorProgram id=" & Chr(34) & ID.ToString & Chr(34) & " name=" & Chr(34) & MdlName & Chr(34) & ">" & vbNewLine
+        _xml = Spaces & "<motorProgram id=" & Chr(34) & ID.ToString & Chr(34) & " name=" & Chr(34) & System.Security.SecurityElement.Escape(MdlName) & Chr(34) & ">" & vbNewLine
         Select Case Me.PublicationStatus
             Case PubState.Undefined : XMLLine(_xml, "publicationStatus", "Undefined", IndentSpaces + 2)
             Case PubState.Deleted : XMLLine(_xml, "publicationStatus", "Deleted", IndentSpaces + 2)
@@ -1153,7 +1153,7 @@ Public Class ECM_Model_42fr
 
     ''' <summary>
     ''' Appends one "&lt;name&gt;value&lt;/name&gt;" line with IndentSpaces leading spaces. pValue
-    ''' is appended as given, with no escaping.
+    ''' is appended with its XML special characters escaped.
     ''' </summary>
     Private Sub XMLLine(ByRef strXML As String, ByVal pName As String, ByVal pValue As String, Optional ByVal IndentSpaces As Int16 = 0)
         Dim cntr As Int16
@@ -1162,7 +1162,7 @@ Public Class ECM_Model_42fr
             strXML &= " "
         Next
 
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbNewLine
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbNewLine
     End Sub
 
     ''' <summary>
