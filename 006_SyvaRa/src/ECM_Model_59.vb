@@ -654,11 +654,12 @@ Public Class ECM_Model_59
         m_EE.PWMRotation = CType(RotDir(Me.VSpdRotDir), UserMemory.Rotation_Direction)
         ' With NumberStyles.Any and the en-US format, "1,200" parses as 1200 and "12.0" as 12.
         ' "12.5" fails to parse.
-        If Not String.IsNullOrEmpty(AirflowDemandMax) Then Short.TryParse(AirflowDemandMax, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, CType(m_EE, UserMemory59).AirflowDemandMax)
-        If Not String.IsNullOrEmpty(VSpdMinDemand) Then Short.TryParse(VSpdMinDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, m_EE.PWMDemand(UserMemory.PWMDemandLevel.Min))
-        If Not String.IsNullOrEmpty(VSpdMaxDemand) Then Short.TryParse(VSpdMaxDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, m_EE.PWMDemand(UserMemory.PWMDemandLevel.Max))
-        If Not String.IsNullOrEmpty(VSpdOn) Then Short.TryParse(VSpdOn, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, m_EE.PWMTurnOnPoint)
-        If Not String.IsNullOrEmpty(VSpdOff) Then Short.TryParse(VSpdOff, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, m_EE.PWMTurnOffPoint)
+        Dim parsedValue As Short
+        If Not String.IsNullOrEmpty(AirflowDemandMax) AndAlso Short.TryParse(AirflowDemandMax, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then CType(m_EE, UserMemory59).AirflowDemandMax = parsedValue
+        If Not String.IsNullOrEmpty(VSpdMinDemand) AndAlso Short.TryParse(VSpdMinDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then m_EE.PWMDemand(UserMemory.PWMDemandLevel.Min) = parsedValue
+        If Not String.IsNullOrEmpty(VSpdMaxDemand) AndAlso Short.TryParse(VSpdMaxDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then m_EE.PWMDemand(UserMemory.PWMDemandLevel.Max) = parsedValue
+        If Not String.IsNullOrEmpty(VSpdOn) AndAlso Short.TryParse(VSpdOn, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then m_EE.PWMTurnOnPoint = parsedValue
+        If Not String.IsNullOrEmpty(VSpdOff) AndAlso Short.TryParse(VSpdOff, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then m_EE.PWMTurnOffPoint = parsedValue
         ' Boolean.TryParse accepts only "True" or "False", in any letter case. ReadFromEE produces
         ' exactly those, so the value round-trips; "1" or "0" does not parse.
         If Not String.IsNullOrEmpty(MotorOffAtZeroDC) Then Boolean.TryParse(MotorOffAtZeroDC, CType(m_EE, UserMemory59).MotorOffAtZeroDC)
