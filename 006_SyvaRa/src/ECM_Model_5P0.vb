@@ -1062,14 +1062,16 @@ Public Class ECM_Model_5P0
     Private Sub WriteContModeToEE()
         Dim tempRegMode As UserMemory.RegulationMode
         tempRegMode = GetContMode(ContMode)
-        ' Only the CFM branch touches Constant_CFM_Mode. It sets the flag true only when
-        ' Constant_CFM_Mode_Allowed is true. Any other mode leaves the flag as it was.
+        ' The CFM branch sets Constant_CFM_Mode true only when Constant_CFM_Mode_Allowed is
+        ' true. Any other mode clears the flag.
         If tempRegMode = UserMemory.RegulationMode.CFM Then
             If m_EE.Constant_CFM_Mode_Allowed = True Then
                 m_EE.Constant_CFM_Mode = True
             Else
                 m_EE.Constant_CFM_Mode = False
             End If
+        Else
+            m_EE.Constant_CFM_Mode = False
         End If
     End Sub
 
@@ -1606,6 +1608,13 @@ Public Class ECM_Model_5P0
                     TestMode = DecodeText(node.InnerText, b64)
                 Case "overrides"
                     LoadOverridesFromXML(node)
+                    If b64 Then
+                        For c As Integer = 0 To mOverrides.Count - 1
+                            Dim ovDec As Override = DirectCast(mOverrides.Item(c), Override)
+                            ovDec.AttribName = UserMemory.Decode(ovDec.AttribName)
+                            ovDec.AttribValue = UserMemory.Decode(ovDec.AttribValue)
+                        Next
+                    End If
                 Case "profiles"
                     ' A fresh collection replaces any earlier one. ProfilesToFields then copies it
                     ' into the profile.* fields, so the fields and the collection agree after
