@@ -622,7 +622,7 @@ Public Class ECM_Model_CR142_ICE
         For i As Int16 = 0 To IndentSpaces - 1
             strXML &= " "
         Next i
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbCrLf
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbCrLf
     End Sub
 
 
@@ -648,7 +648,7 @@ Public Class ECM_Model_CR142_ICE
         For j As Int16 = 0 To IndentSpaces - 1
             Spacer &= " "
         Next j
-        strXML = Spacer & "<motorProgram id=""" & ID.ToString & """ name=""" & MdlName & """>" & vbCrLf
+        strXML = Spacer & "<motorProgram id=""" & ID.ToString & """ name=""" & System.Security.SecurityElement.Escape(MdlName) & """>" & vbCrLf
 
         ' A status outside these five writes no publicationStatus element.
         Select Case PublicationStatus
@@ -1257,7 +1257,7 @@ Public Class ECM_Model_CR142_ICE
         ' An unknown or empty operating mode is written as 1, the same code as TSTAT, rather
         ' than rejected.
         EE.OpMode = GetOpMode(Me.OpMode)
-        tmpStr = GetContMode(Me.ContMode).ToString
+        tmpStr = CType(GetContMode(Me.ContMode), UserMemory.RegulationMode).ToString
         Select Case tmpStr
             Case SyvaRa.UserMemory.RegulationMode.SPEED.ToString
                 EE.Constant_Speed_Mode = True
