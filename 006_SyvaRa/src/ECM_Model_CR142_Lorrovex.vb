@@ -704,13 +704,13 @@ Public Class ECM_Model_CR142_Lorrovex
     ''' <summary>
     ''' Appends a single element line to strXML, which is passed ByRef. For example, ("notes",
     ''' "abc", 2) appends two spaces, then &lt;notes&gt;abc&lt;/notes&gt; and CRLF. The value is
-    ''' concatenated as is, and nothing here escapes it.
+    ''' escaped for XML before it is concatenated.
     ''' </summary>
     Private Sub XMLLine(ByRef strXML As String, ByVal pName As String, ByVal pValue As String, Optional ByVal IndentSpaces As Short = 0)
         For i As Short = 0 To IndentSpaces - 1
             strXML = strXML & " "
         Next
-        strXML = strXML & "<" & pName & ">" & pValue & "</" & pName & ">" & vbCrLf
+        strXML = strXML & "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbCrLf
     End Sub
 
     ''' <summary>
@@ -738,7 +738,7 @@ Public Class ECM_Model_CR142_Lorrovex
             strIndent = strIndent & " "
         Next
         ' ID and MdlName go into the double-quoted attributes as is.
-        strRtn = strIndent & "<motorProgram id=" & Chr(34) & ID.ToString & Chr(34) & " name=" & Chr(34) & MdlName & Chr(34) & ">" & vbCrLf
+        strRtn = strIndent & "<motorProgram id=" & Chr(34) & ID.ToString & Chr(34) & " name=" & Chr(34) & System.Security.SecurityElement.Escape(MdlName) & Chr(34) & ">" & vbCrLf
 
         'Add publication status flag
         Select Case PublicationStatus
