@@ -312,7 +312,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
             strXML &= " "
         Next
 
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbNewLine
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbNewLine
     End Sub
 #End Region
 
@@ -345,7 +345,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
             strIndent &= " "
         Next
 
-        strValue = strIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & MdlName & """>" & vbNewLine
+        strValue = strIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & System.Security.SecurityElement.Escape(MdlName) & """>" & vbNewLine
 
         ' A status not listed here writes no publicationStatus element at all.
         Select Case PublicationStatus
@@ -375,7 +375,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
         ' MotorProgramName stamps no program.
         If MotorProgramName <> "" And MdlName = MotorProgramName Then
             XMLLine(strValue, "editedBy", strUserName, IndentSpaces + 2)
-            XMLLine(strValue, "lastEdited", Now, IndentSpaces + 2)
+            XMLLine(strValue, "lastEdited", Now.ToString(cultureInvariant), IndentSpaces + 2)
         Else
             XMLLine(strValue, "editedBy", Editor, IndentSpaces + 2)
             If LastEdited <> Nothing Then
