@@ -214,14 +214,14 @@ Public Class ECM_Model_CR59_Lorrovex
 
     End Function
     ''' <summary>
-    ''' pValue is inserted verbatim between the tags. An IndentSpaces of zero or less writes no
+    ''' pValue is XML-escaped and inserted between the tags. An IndentSpaces of zero or less writes no
     ''' indent.
     ''' </summary>
     Private Sub XMLLine(ByRef strXML As String, ByVal pName As String, ByVal pValue As String, Optional ByVal IndentSpaces As Short = 0)
         For i As Short = 0 To IndentSpaces - 1
             strXML &= " "
         Next i
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbNewLine
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbNewLine
     End Sub
     Public Overrides ReadOnly Property MemoryMapType As Integer
         Get
@@ -240,7 +240,7 @@ Public Class ECM_Model_CR59_Lorrovex
             sTmp = sTmp & " "
         Next i
 
-        retStr = sTmp & "<motorProgram id=""" & ID.ToString & """" & " name=""" & MdlName & """>" & vbNewLine
+        retStr = sTmp & "<motorProgram id=""" & ID.ToString & """" & " name=""" & System.Security.SecurityElement.Escape(MdlName) & """>" & vbNewLine
 
         'Set the publication status value.
         'This tag was not added until schema version 4.
