@@ -54,7 +54,7 @@ Public Class ECM_Model_Leapfrog : Inherits ECM_Model
             ' An IndentSpaces of zero or less adds no spaces.
             strXML = strXML & " "
         Next
-        strXML = strXML & "<" & pName & ">" & pValue & "</" & pName & ">" & vbCrLf
+        strXML = strXML & "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbCrLf
 
     End Sub
 
@@ -75,7 +75,7 @@ Public Class ECM_Model_Leapfrog : Inherits ECM_Model
         Next
 
 
-        strXML = strIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & Me.MdlName & """>" & vbCrLf
+        strXML = strIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & System.Security.SecurityElement.Escape(Me.MdlName) & """>" & vbCrLf
         ' A state other than these five writes no publicationStatus element.
         Select Case PublicationStatus
             Case ECM_Model.PubState.Undefined : XMLLine(strXML, "publicationStatus", "Undefined", IndentSpaces + 2)
@@ -101,9 +101,8 @@ Public Class ECM_Model_Leapfrog : Inherits ECM_Model
         'last edited information.
         If MotorProgramName <> "" And MdlName = MotorProgramName Then
             XMLLine(strXML, "editedBy", strName, IndentSpaces + 2)
-            ' CStr formats with the current culture, unlike the invariant format used below
-            ' when no date is stored.
-            XMLLine(strXML, "lastEdited", CStr(Now()), IndentSpaces + 2)
+            ' Formatted with the same invariant format used below when no date is stored.
+            XMLLine(strXML, "lastEdited", Now.ToString(cultureInvariant), IndentSpaces + 2)
         Else
             XMLLine(strXML, "editedBy", Editor, IndentSpaces + 2)
             ' An unset LastEdited is written as the current time.
