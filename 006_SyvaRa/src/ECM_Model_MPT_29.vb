@@ -793,10 +793,10 @@ Public Class ECM_Model_MPT_29
 
         ' Empty A1 and A3 default to 1, and empty A2 and A4 default to 0. Every other numeric
         ' field defaults to 0.
-        mpt29_ee.A1 = If(String.IsNullOrEmpty(A1), 1D, Double.Parse(A1))
-        mpt29_ee.A2 = If(String.IsNullOrEmpty(A2), 0D, Double.Parse(A2))
-        mpt29_ee.A3 = If(String.IsNullOrEmpty(A3), 1D, Double.Parse(A3))
-        mpt29_ee.A4 = If(String.IsNullOrEmpty(A4), 0D, Double.Parse(A4))
+        mpt29_ee.A1 = If(String.IsNullOrEmpty(A1), 1D, Double.Parse(A1, numberFormatEnUS))
+        mpt29_ee.A2 = If(String.IsNullOrEmpty(A2), 0D, Double.Parse(A2, numberFormatEnUS))
+        mpt29_ee.A3 = If(String.IsNullOrEmpty(A3), 1D, Double.Parse(A3, numberFormatEnUS))
+        mpt29_ee.A4 = If(String.IsNullOrEmpty(A4), 0D, Double.Parse(A4, numberFormatEnUS))
 
 #End Region
 
