@@ -258,7 +258,7 @@ Public Class ECM_Model_SAMM
         For ctr = 0 To IndentSpaces - 1
             strXML &= " "
         Next
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbCrLf
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbCrLf
     End Sub
 
     'Overridden Functions
@@ -283,7 +283,7 @@ Public Class ECM_Model_SAMM
         Next
 
         'Export the motorProgram
-        strXML = Indent & "<motorProgram id=" & Chr(34) & ID.ToString & Chr(34) & " name=" & Chr(34) & MdlName & Chr(34) & ">" & vbCrLf
+        strXML = Indent & "<motorProgram id=" & Chr(34) & ID.ToString & Chr(34) & " name=" & Chr(34) & System.Security.SecurityElement.Escape(MdlName) & Chr(34) & ">" & vbCrLf
 
         'Add the Publication Status
         Select Case PublicationStatus
@@ -735,11 +735,14 @@ Public Class ECM_Model_SAMM
                 EE.OutputState = UserMemory.Output_Mode.Output_Tach
         End Select
         strTmp = Poles
-        ' Poles and Pulses have no empty check. CShort on empty text throws, so both must hold
-        ' a number before writing.
-        CType(EE, UserMemorySAMM).NumPoles = CShort(strTmp)
+        ' An empty Poles or Pulses keeps the current EE value.
+        If Not strTmp = "" Then
+            CType(EE, UserMemorySAMM).NumPoles = CShort(strTmp)
+        End If
         strTmp = Pulses
-        CType(EE, UserMemorySAMM).NumPulses = CShort(strTmp)
+        If Not strTmp = "" Then
+            CType(EE, UserMemorySAMM).NumPulses = CShort(strTmp)
+        End If
         strTmp = t0Demand
         ' An empty demand keeps the current EE value. Text outside the Int16 range throws
         ' OverflowException.
