@@ -136,7 +136,7 @@ Public Class ECM_Model_SpaECM
         For i As Short = 0 To IndentSpaces - 1
             strXML &= " "
         Next
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbCrLf
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbCrLf
     End Sub
 
 #Region "Getter"
@@ -155,7 +155,7 @@ Public Class ECM_Model_SpaECM
             strIndent &= " "
         Next
 
-        strXML = strIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & MdlName & """>" & vbCrLf
+        strXML = strIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & System.Security.SecurityElement.Escape(MdlName) & """>" & vbCrLf
 
         'Respect IndentSpaces
         Select Case Me.PublicationStatus
