@@ -545,7 +545,7 @@ Public Class ECM_Model_X13
         For i As Int16 = 0 To IndentSpaces - 1
             strXML &= " "
         Next
-        strXML &= "<" & pName & ">" & pValue & "</" & pName & ">" & vbCrLf
+        strXML &= "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & vbCrLf
     End Sub
 
 #End Region
@@ -582,7 +582,7 @@ Public Class ECM_Model_X13
             StrIndent &= " "
         Next i
 
-        myXML = StrIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & MdlName & """>" & vbCrLf
+        myXML = StrIndent & "<motorProgram id=""" & ID.ToString & """ name=""" & System.Security.SecurityElement.Escape(MdlName) & """>" & vbCrLf
 
         Select Case PublicationStatus
             Case PubState.Undefined
@@ -1073,10 +1073,9 @@ Public Class ECM_Model_X13
             m_EE.Horsepower = CType(GetHorsePower(strVal), UserMemory.HP)
         End If
 
-        ' Only "ac" and "dc" change the control source, in any case. Other text is ignored. Input
-        ' must not be Nothing here, because ToLower would throw; InitFields sets it to
-        ' String.Empty.
-        strVal = Me.Input.ToLower()
+        ' Only "ac" and "dc" change the control source, in any case. Other text is ignored. LCase
+        ' returns Nothing for Nothing, which matches no Case, so Input may be Nothing here.
+        strVal = LCase(Me.Input)
         Select Case strVal
             Case "ac"
                 m_EE.ControlPowerSource = UserMemory.Ctl_Voltage.AC
@@ -1084,7 +1083,7 @@ Public Class ECM_Model_X13
                 m_EE.ControlPowerSource = UserMemory.Ctl_Voltage.DC
         End Select
 
-        strVal = Me.Output.ToLower()
+        strVal = LCase(Me.Output)
         Select Case strVal
             Case "output_off"
                 m_EE.OutputState = UserMemory.Output_Mode.Output_OFF
