@@ -922,6 +922,7 @@ Public Class ECM_Model_Xterior
                 Case "lastedited" : LastEdited = iNode.InnerText
                 Case "notes" : Notes = iNode.InnerText
                 Case "oemprtnbr" : OEMPartNumber = iNode.InnerText
+                Case "rpnbr" : RPartNumber = iNode.InnerText
                 Case "checksum" : Checksum = iNode.InnerText
                 Case "horsepower" : HorsePower = iNode.InnerText
                 Case "operatingmode" : OpMode = DecodeText(iNode.InnerText, firstImportedEE)
