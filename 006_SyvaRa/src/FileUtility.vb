@@ -57,9 +57,10 @@ Public Class FileUtility
 
             Dim line As String
             Dim str() As String
-            ' "a$b$" splits into "a", "b" and "", so three lines are written and the last one is
-            ' empty.
+            ' "a$b$" splits into "a", "b" and "", and the empty last piece is dropped, so two
+            ' lines are written.
             str = FlatLine.Split("$"c)
+            If str(str.Length - 1) = "" Then ReDim Preserve str(str.Length - 2)
             For i = 0 To str.GetLength(0) - 1
                 line = str(i)
                 line = line.Replace(SUBSTITUTE_STRING, "$")
