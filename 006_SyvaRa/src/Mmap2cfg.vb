@@ -247,12 +247,12 @@ Public Module Mmap2cfg
         For r = 1 To 6 ' Test these times
             ycount = 0
             Do
-                If PreRunT(r) = ytest(r) Then PRT(r) = ycount
-                If ShRunT(r) = ytest(r) Then SRT(r) = ycount
-                If OffDeT(r) = ytest(r) Then ODT(r) = ycount
-                If PreRunL(r) = xtest(r) Then PRL(r) = ycount
-                If ShRunL(r) = xtest(r) Then SRL(r) = ycount
-                If OffDeL(r) = xtest(r) Then ODL(r) = ycount
+                If PreRunT(r) = ytest(ycount) Then PRT(r) = ycount
+                If ShRunT(r) = ytest(ycount) Then SRT(r) = ycount
+                If OffDeT(r) = ytest(ycount) Then ODT(r) = ycount
+                If PreRunL(r) = xtest(ycount) Then PRL(r) = ycount
+                If ShRunL(r) = xtest(ycount) Then SRL(r) = ycount
+                If OffDeL(r) = xtest(ycount) Then ODL(r) = ycount
                 ycount = ycount + 1
             Loop While ycount <= 15
         Next
