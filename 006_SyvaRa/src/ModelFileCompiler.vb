@@ -384,7 +384,7 @@ Public Class ModelFileCompiler
         Dim reader As TextReader = theFile.OpenText()
 
         'Check whether the file contains the GUID
-        If reader.ReadToEnd().IndexOf(GUIDValue) > 0 Then
+        If reader.ReadToEnd().IndexOf(GUIDValue) >= 0 Then
           SearchGUIDValue = theFile.FullName
           reader.Close()
           Exit For
