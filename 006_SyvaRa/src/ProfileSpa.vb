@@ -167,11 +167,12 @@ Public Class ProfileSpa
                 PathAndFileName = PathAndFileName & "." & ProfileFileType
             End If
             ' Opening with StreamWriter replaces any existing file at this path.
-            Dim strmWriteTo As New StreamWriter(PathAndFileName)
+            Using strmWriteTo As New StreamWriter(PathAndFileName)
             XML = XML & "<?xml version=""1.0""?>" & vbCrLf
             XML = XML & GetXML(7)
             strmWriteTo.Write(XML)
             strmWriteTo.Close()
+            End Using
         Catch ex As Exception
             ' The original exception is folded into the message text with its stack trace; callers
             ' get a plain Exception with no InnerException.
