@@ -92,7 +92,7 @@ Public Class SecondaryMemoryMap
         ' Attempt to decrypt the XML for our memory map into a usable DataTable
         Try
             ' Create file stream from encrypted XML
-            Dim xmlStream As New System.IO.FileStream(encryptedFile & ".bin1", System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
+            Using xmlStream As New System.IO.FileStream(encryptedFile & ".bin1", System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
 
             ' Read IV array from beginning of file
             Dim IV(Rijndael.IV.Length - 1) As Byte
@@ -117,6 +117,7 @@ Public Class SecondaryMemoryMap
 
             ' Close the file stream
             xmlStream.Close()
+            End Using
 
         Catch ex As Exception
             ' Handle exception here
