@@ -244,9 +244,9 @@ Public MustInherit Class SecondaryUserMemory
 
         Try
             HextoBase36 = ""
-            ' And &H7F000000 drops bit 31, so for a negative input the sign bit is put back as 128
-            ' in the top byte.
-            If Hexval < 0 Then
+            ' And &H7F000000 drops bit 31, so when bit 31 is set or the input is negative the sign
+            ' bit is put back as 128 in the top byte.
+            If Hexval < 0 OrElse (Hexval And &H80000000L) <> 0 Then
                 S = CByte((Hexval And &H7F000000) / 16777216 + 128)
             Else
                 S = CByte((Hexval And &H7F000000) / 16777216)
@@ -405,11 +405,11 @@ Public MustInherit Class SecondaryUserMemory
     ''' </summary>
     Public Function LookupGroup(ByVal fPath As String, ByVal ContRev As Short, ByVal ContType As Short, ByVal Volt As Short) As String
         Dim ds As DataSet = New DataSet()
+        Dim xmlFile As Xml.XmlTextReader = Nothing
         Try
             'Get the data file path
             If fPath = "" Then fPath = Application.StartupPath
             fPath = IO.Path.Combine(fPath, "GroupLookup.xml")
-            Dim xmlFile As Xml.XmlTextReader
             xmlFile = New Xml.XmlTextReader(fPath)
             ' With no resolver, the reader does not fetch external resources referenced by the
             ' file.
@@ -435,6 +435,9 @@ Public MustInherit Class SecondaryUserMemory
             ds.Dispose()
         Catch ex As Exception
             LookupGroup = "-----"
+        Finally
+            If xmlFile IsNot Nothing Then xmlFile.Close()
+            ds.Dispose()
         End Try
     End Function
 
