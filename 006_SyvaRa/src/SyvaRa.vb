@@ -132,12 +132,13 @@ Public Class ECM_Archive_Info
     ''' values are saved by SaveData.
     ''' </summary>
     Public Sub SaveFormat(ByVal PathAndFileName As String)
+        Dim xmlOut As System.Xml.XmlTextWriter = Nothing
         Try
             ' The file type is appended unless the name already ends with it, so "a" and
             ' "a.ECM_ArchiveFormat" reach the same file. LoadFormat applies the same rule.
             If Not PathAndFileName.EndsWith("." & ArchiveFormatFileType) Then PathAndFileName &= "." & ArchiveFormatFileType
             ' Passing Nothing as the encoding makes XmlTextWriter write UTF-8.
-            Dim xmlOut As New System.Xml.XmlTextWriter(PathAndFileName, Nothing)
+            xmlOut = New System.Xml.XmlTextWriter(PathAndFileName, Nothing)
             xmlOut.Formatting = Formatting.Indented
             xmlOut.Indentation = 2
             xmlOut.WriteStartDocument()
@@ -167,6 +168,8 @@ Public Class ECM_Archive_Info
             ' Callers get a plain Exception whose message carries the original message and
             ' stack trace.
             Throw New Exception("Save failed. " & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
+        Finally
+            If xmlOut IsNot Nothing Then xmlOut.Close()
         End Try
 
     End Sub
@@ -345,10 +348,11 @@ Public Class ECM_Archive_Info
     ''' <param name="PathAndFileName">Full path and filename for the file to be saved.</param>
     ''' <remarks></remarks>
     Public Sub SaveData(ByVal PathAndFileName As String)
+        Dim strWriter As StreamWriter = Nothing
         Try
             Dim strXML As String = String.Empty
             If Not PathAndFileName.EndsWith("." & ArchiveDataFileType) Then PathAndFileName &= "." & ArchiveDataFileType
-            Dim strWriter As New StreamWriter(PathAndFileName)
+            strWriter = New StreamWriter(PathAndFileName)
             strXML &= "<?xml version=""1.0""?>" & vbCrLf
             strXML &= "<archiveExport>" & vbCrLf
             strXML &= "  <fileVersion>" & FileVersion.ToString & "</fileVersion>" & vbCrLf
@@ -361,6 +365,8 @@ Public Class ECM_Archive_Info
             strWriter.Close()
         Catch ex As Exception
             Throw New Exception("Save failed. " & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
+        Finally
+            If strWriter IsNot Nothing Then strWriter.Close()
         End Try
     End Sub
 
@@ -541,7 +547,7 @@ Public Class ECM_Archive_Info
                                             Me.FieldType(i16) = CType(faEl.FirstChild.Value, ECM_Archive_Field.ArchiveFieldValueTypes)
                                         End If
                                     Else
-                                        Me.FieldType(i16) = CType(String.Empty, ECM_Archive_Field.ArchiveFieldValueTypes)
+                                        Me.FieldType(i16) = ECM_Archive_Field.ArchiveFieldValueTypes.FixedValue
                                     End If
                                 Case "value"
                                     If faEl.HasChildNodes Then
@@ -675,7 +681,6 @@ Public Class ECM_Groups
             reader.XmlResolver = Nothing
             dsGroups.ReadXml(reader)
             reader.Close()
-            result = True
 
             For Each row As DataRow In dsGroups.Tables("dtGroupLookup").Rows
                 Dim newGroup As New ECM_Group(row)
@@ -683,6 +688,7 @@ Public Class ECM_Groups
                 ' group all share "Unknown", and only the first of them is kept.
                 If Not ContainsKey(newGroup.Name) Then Add(newGroup.Name, newGroup)
             Next
+            result = True
         Catch ex As Exception
         End Try
 
