@@ -15,10 +15,12 @@ Public Class UserInterface
         Dim resFormToUpdateScope As ResourceManager = New ResourceManager(strFormToUpdateName, objAssemblyType)
 
         ' Menus are keyed by Tag, not Name. Only direct submenus are updated, not deeper levels.
-        mnuMenuToUpdate.Text = resFormToUpdateScope.GetString(mnuMenuToUpdate.Tag & ".Text")
+        Dim strMenuText As String = resFormToUpdateScope.GetString(mnuMenuToUpdate.Tag & ".Text")
+        If Not strMenuText Is Nothing Then mnuMenuToUpdate.Text = strMenuText
 
         For Each mnuSubMenu As MenuItem In mnuMenuToUpdate.MenuItems
-            mnuSubMenu.Text = resFormToUpdateScope.GetString(mnuSubMenu.Tag & ".Text")
+            strMenuText = resFormToUpdateScope.GetString(mnuSubMenu.Tag & ".Text")
+            If Not strMenuText Is Nothing Then mnuSubMenu.Text = strMenuText
         Next
 
     End Sub
