@@ -324,7 +324,7 @@ Public Class UserMemorySpa
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
 
@@ -460,42 +460,42 @@ Public Class UserMemorySpa
             ' carries the slew-off code.
             Select Case TapNo
                 Case UserMemory.Tap.T1
-                    ByteValueAt("_nvSr1") = CByte(byteTmp Or (ByteValueAt("_nvSr1") And &H0))
+                    ByteValueAt("_nvSr1") = CByte(byteTmp Or (ByteValueAt("_nvSr1") And &HF0))
                 Case UserMemory.Tap.T2
-                    ByteValueAt("_nvSr2") = CByte(byteTmp Or (ByteValueAt("_nvSr2") And &H0))
-                    ByteValueAt("_nvSr3") = CByte(byteTmp Or (ByteValueAt("_nvSr3") And &H0))
+                    ByteValueAt("_nvSr2") = CByte(byteTmp Or (ByteValueAt("_nvSr2") And &HF0))
+                    ByteValueAt("_nvSr3") = CByte(byteTmp Or (ByteValueAt("_nvSr3") And &HF0))
                     If ControlPowerSource = Ctl_Voltage.DC Then
-                        ByteValueAt("_nvSr4") = CByte(byteTmp Or (ByteValueAt("_nvSr4") And &H0))
-                        ByteValueAt("_nvSr5") = CByte(byteTmp Or (ByteValueAt("_nvSr5") And &H0))
+                        ByteValueAt("_nvSr4") = CByte(byteTmp Or (ByteValueAt("_nvSr4") And &HF0))
+                        ByteValueAt("_nvSr5") = CByte(byteTmp Or (ByteValueAt("_nvSr5") And &HF0))
                     End If
                 Case UserMemory.Tap.T3
                     If ControlPowerSource <> Ctl_Voltage.DC Then
-                        ByteValueAt("_nvSr4") = CByte(byteTmp Or (ByteValueAt("_nvSr4") And &H0))
-                        ByteValueAt("_nvSr5") = CByte(byteTmp Or (ByteValueAt("_nvSr5") And &H0))
+                        ByteValueAt("_nvSr4") = CByte(byteTmp Or (ByteValueAt("_nvSr4") And &HF0))
+                        ByteValueAt("_nvSr5") = CByte(byteTmp Or (ByteValueAt("_nvSr5") And &HF0))
                     End If
                 Case UserMemory.Tap.T4
-                    ByteValueAt("_nvSr6") = CByte(byteTmp Or (ByteValueAt("_nvSr6") And &H0))
-                    ByteValueAt("_nvSr7") = CByte(byteTmp Or (ByteValueAt("_nvSr7") And &H0))
-                    ByteValueAt("_nvSr8") = CByte(byteTmp Or (ByteValueAt("_nvSr8") And &H0))
-                    ByteValueAt("_nvSr9") = CByte(byteTmp Or (ByteValueAt("_nvSr9") And &H0))
-                    ByteValueAt("_nvSr10") = CByte(byteTmp Or (ByteValueAt("_nvSr10") And &H0))
-                    ByteValueAt("_nvSr11") = CByte(byteTmp Or (ByteValueAt("_nvSr11") And &H0))
+                    ByteValueAt("_nvSr6") = CByte(byteTmp Or (ByteValueAt("_nvSr6") And &HF0))
+                    ByteValueAt("_nvSr7") = CByte(byteTmp Or (ByteValueAt("_nvSr7") And &HF0))
+                    ByteValueAt("_nvSr8") = CByte(byteTmp Or (ByteValueAt("_nvSr8") And &HF0))
+                    ByteValueAt("_nvSr9") = CByte(byteTmp Or (ByteValueAt("_nvSr9") And &HF0))
+                    ByteValueAt("_nvSr10") = CByte(byteTmp Or (ByteValueAt("_nvSr10") And &HF0))
+                    ByteValueAt("_nvSr11") = CByte(byteTmp Or (ByteValueAt("_nvSr11") And &HF0))
                     If ControlPowerSource = Ctl_Voltage.DC Then
-                        ByteValueAt("_nvSr12") = CByte(byteTmp Or (ByteValueAt("_nvSr12") And &H0))
-                        ByteValueAt("_nvSr13") = CByte(byteTmp Or (ByteValueAt("_nvSr13") And &H0))
-                        ByteValueAt("_nvSr14") = CByte(byteTmp Or (ByteValueAt("_nvSr14") And &H0))
-                        ByteValueAt("_nvSr15") = CByte(byteTmp Or (ByteValueAt("_nvSr15") And &H0))
-                        ByteValueAt("_nvSr16") = CByte(byteTmp Or (ByteValueAt("_nvSr16") And &H0))
-                        ByteValueAt("_nvSr17") = CByte(byteTmp Or (ByteValueAt("_nvSr17") And &H0))
+                        ByteValueAt("_nvSr12") = CByte(byteTmp Or (ByteValueAt("_nvSr12") And &HF0))
+                        ByteValueAt("_nvSr13") = CByte(byteTmp Or (ByteValueAt("_nvSr13") And &HF0))
+                        ByteValueAt("_nvSr14") = CByte(byteTmp Or (ByteValueAt("_nvSr14") And &HF0))
+                        ByteValueAt("_nvSr15") = CByte(byteTmp Or (ByteValueAt("_nvSr15") And &HF0))
+                        ByteValueAt("_nvSr16") = CByte(byteTmp Or (ByteValueAt("_nvSr16") And &HF0))
+                        ByteValueAt("_nvSr17") = CByte(byteTmp Or (ByteValueAt("_nvSr17") And &HF0))
                     End If
                 Case UserMemory.Tap.T5
                     If ControlPowerSource <> Ctl_Voltage.DC Then
-                        ByteValueAt("_nvSr12") = CByte(byteTmp Or (ByteValueAt("_nvSr12") And &H0))
-                        ByteValueAt("_nvSr13") = CByte(byteTmp Or (ByteValueAt("_nvSr13") And &H0))
-                        ByteValueAt("_nvSr14") = CByte(byteTmp Or (ByteValueAt("_nvSr14") And &H0))
-                        ByteValueAt("_nvSr15") = CByte(byteTmp Or (ByteValueAt("_nvSr15") And &H0))
-                        ByteValueAt("_nvSr16") = CByte(byteTmp Or (ByteValueAt("_nvSr16") And &H0))
-                        ByteValueAt("_nvSr17") = CByte(byteTmp Or (ByteValueAt("_nvSr17") And &H0))
+                        ByteValueAt("_nvSr12") = CByte(byteTmp Or (ByteValueAt("_nvSr12") And &HF0))
+                        ByteValueAt("_nvSr13") = CByte(byteTmp Or (ByteValueAt("_nvSr13") And &HF0))
+                        ByteValueAt("_nvSr14") = CByte(byteTmp Or (ByteValueAt("_nvSr14") And &HF0))
+                        ByteValueAt("_nvSr15") = CByte(byteTmp Or (ByteValueAt("_nvSr15") And &HF0))
+                        ByteValueAt("_nvSr16") = CByte(byteTmp Or (ByteValueAt("_nvSr16") And &HF0))
+                        ByteValueAt("_nvSr17") = CByte(byteTmp Or (ByteValueAt("_nvSr17") And &HF0))
                     End If
             End Select
         End Set
@@ -1055,9 +1055,9 @@ Public Class UserMemorySpa
                 End If
             ElseIf TapActive(tapNo) = TapState.output Then
                 If tapNo = UserMemory.Tap.T4 Then
-                    Return "+12v"
-                ElseIf tapNo = UserMemory.Tap.T5 Then
                     Return "Output"
+                ElseIf tapNo = UserMemory.Tap.T5 Then
+                    Return "+12v"
                 Else
                     Return ""
                 End If
@@ -1095,8 +1095,8 @@ Public Class UserMemorySpa
     End Sub
 
     Private Function GetDSITimeout() As Timeout_Mode
-        ' Only bit 0 of _nvFlg3 decides the timeout state that is read back.
-        If ((Me.ByteValueAt("_nvFlg3") And &H1) = 0) Then
+        ' Only bit 4 of _nvFlg3 decides the timeout state that is read back.
+        If ((Me.ByteValueAt("_nvFlg3") And &H10) = 0) Then
             Return Timeout_Mode.Timeout_OFF
         Else
             Return Timeout_Mode.Timeout_ON
