@@ -324,7 +324,7 @@ Public Class UserMemory3P0
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
 
@@ -1709,9 +1709,9 @@ Public Class UserMemory3P0
                 End If
             ElseIf TapActive(tapNo) = TapState.output Then
                 If tapNo = Tap.T4 Then
-                    Return "+12v"
-                ElseIf tapNo = Tap.T5 Then
                     Return "Output"
+                ElseIf tapNo = Tap.T5 Then
+                    Return "+12v"
                 Else
                     Return ""
                 End If
@@ -2002,7 +2002,9 @@ Public Class UserMemory3P0
         WordValueAt("_nvMaxCFM") = value
         ' CalcMultAuxOutBlink is its own inverse for a fixed factor: 2560 / ((2560 / (x·k)) · k) =
         ' x. The same call therefore encodes a blink count into the byte and decodes it back out.
-        desiredBlink = CalcMultAuxOutBlink(currentBlink)
+        If currentBlink <> 0 Then
+            desiredBlink = CalcMultAuxOutBlink(currentBlink)
+        End If
 
         Try
 
