@@ -392,7 +392,7 @@ Public Class UserMemory42fr
 
    Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
       Get
-         Return 13
+         Return 6
       End Get
    End Property
 
