@@ -257,7 +257,7 @@ Public Class UserMemory59
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow As Byte
         Get
-            Return &HD
+            Return &H6
         End Get
     End Property
 
@@ -1329,7 +1329,7 @@ Public Class UserMemory59
     ''' <returns>Timeout_Mode</returns>
     Private Function GetDSITimeout() As Timeout_Mode
 
-        If (Me.ByteValueAt("_nvFlg3") And &H1) = 0 Then
+        If (Me.ByteValueAt("_nvFlg3") And &H10) = 0 Then
             Return Timeout_Mode.Timeout_OFF
         Else
             Return Timeout_Mode.Timeout_ON
