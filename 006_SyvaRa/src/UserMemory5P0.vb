@@ -475,9 +475,9 @@ Public Class UserMemory5P0
             Case SyvaRa.UserMemory.HP.ThreeQuarterSpecial
                 Return 64
             Case SyvaRa.UserMemory.HP.OneSpecial
-                Return 41
-            Case SyvaRa.UserMemory.HP.OneExtraSpecial
                 Return 75
+            Case SyvaRa.UserMemory.HP.OneExtraSpecial
+                Return 41
             Case Else
                 Return 0
         End Select
