@@ -347,7 +347,7 @@ Partial Public Class UserMemoryCR142ICE
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
 
