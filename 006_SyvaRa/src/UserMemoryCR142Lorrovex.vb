@@ -271,7 +271,7 @@ Public Class UserMemoryCR142Lorrovex
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
 
