@@ -250,7 +250,7 @@ Public Class UserMemoryCR59ICE
         'Low byte of number of bytes to copy from user memory to EE for 2nd RW instruction.
 
         Get
-            Return &HD
+            Return &H6
         End Get
     End Property
 
@@ -428,8 +428,9 @@ Public Class UserMemoryCR59ICE
         ''' <remarks>Documentation on TapState not processed by 
         ''' class-module builder - must be added by hand</remarks>
         Select Case NumTaps
-            ' With NumTaps 0, only T0 is reported active, whatever demands are stored.
+            ' With NumTaps 0, the tap count is taken from the stored demands.
             Case 0  '''''' Get number of taps automatically
+                If Taps > 0 Then Return TapActive(tapNo, Taps)
                 Select Case tapNo
                     Case Tap.T0  'Tap 0 is always active on CR59
                         Return TapState.active
@@ -550,11 +551,12 @@ Public Class UserMemoryCR59ICE
 
             DirectoryPath = System.IO.Path.Combine(DirectoryPath, "GroupLookup.xml")
 
-            Dim xr As New System.Xml.XmlTextReader(DirectoryPath)
-            ' This keeps the reader from resolving external references named inside
-            ' GroupLookup.xml.
-            xr.XmlResolver = Nothing
-            ds.ReadXml(xr)
+            Using xr As New System.Xml.XmlTextReader(DirectoryPath)
+                ' This keeps the reader from resolving external references named inside
+                ' GroupLookup.xml.
+                xr.XmlResolver = Nothing
+                ds.ReadXml(xr)
+            End Using
 
             ' Set up the filter
             Dim filter As String
