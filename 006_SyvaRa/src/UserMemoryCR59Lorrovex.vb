@@ -183,7 +183,7 @@ Public Class UserMemoryCR59Lorrovex
     End Property
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return &HD
+            Return &H6
         End Get
     End Property
     ''' <summary>
@@ -416,10 +416,11 @@ Public Class UserMemoryCR59Lorrovex
             End If
 
             xmlPath = System.IO.Path.Combine(xmlPath, "GroupLookup.xml")
-            Dim xr As New System.Xml.XmlTextReader(xmlPath)
-            ' With no resolver, DTDs and external entities named in the file are not fetched.
-            xr.XmlResolver = Nothing
-            ds.ReadXml(xr)
+            Using xr As New System.Xml.XmlTextReader(xmlPath)
+                ' With no resolver, DTDs and external entities named in the file are not fetched.
+                xr.XmlResolver = Nothing
+                ds.ReadXml(xr)
+            End Using
 
             ' Values are compared as quoted text because ReadXml without a schema loads columns as
             ' strings. Each value is an integer from a single byte, so no quote escaping is
