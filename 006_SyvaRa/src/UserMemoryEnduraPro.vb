@@ -694,11 +694,11 @@ Public Class UserMemoryEnduraPro
 
     Public Function TorqueInByte(demand As Short) As Short
         ' The result is capped at the 255 byte limit.
-        Return Math.Min(Convert.ToInt16(demand * DemandConvFactor + 0.5), 255)
+        Return Math.Min(Convert.ToInt16(Int(demand * DemandConvFactor + 0.5)), 255)
     End Function
 
     Public Function AirflowInByte(demand As Short) As Short
-        Return Math.Min(Convert.ToInt16(demand * DemandConvFactor + 0.5), 255)
+        Return Math.Min(Convert.ToInt16(Int(demand * DemandConvFactor + 0.5)), 255)
     End Function
 
     Public ReadOnly Property DemandMaxPWM() As Short
