@@ -298,7 +298,7 @@ Public Class UserMemorySAMM
     ''' <remarks></remarks>
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
     ''' <summary>
@@ -504,7 +504,7 @@ Public Class UserMemorySAMM
 
     Public Overrides ReadOnly Property RptTorque(ByVal tapNo As UserMemory.Tap) As String
         Get
-            If Me.TapActive(tapNo) = TapState.inactive Then
+            If Me.TapActive(tapNo) = TapState.active Then
                 If Me.Demand(tapNo) Then
                     ' Demand is taken as a fraction of 255 and multiplied by the full output. For
                     ' example, demand 128 with a full output of 30 gives "15.06".
@@ -822,7 +822,7 @@ Public Class UserMemorySAMM
 
     Public Overrides ReadOnly Property RptPctFullOutput(ByVal tapNo As UserMemory.Tap) As String
         Get
-            If TapActive(tapNo) = TapState.inactive Then
+            If TapActive(tapNo) = TapState.active Then
                 If Me.Demand(tapNo) Then
                     ' Demand is shown as a percentage of 255. For example, 128 gives "50.20".
                     Return Format(Me.Demand(tapNo) / &HFF * 100.0, "0.00")
