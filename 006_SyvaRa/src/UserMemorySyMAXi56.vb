@@ -123,13 +123,14 @@ Public Class UserMemorySyMAXi56
             End If
             pathName = System.IO.Path.Combine(pathName, "GroupLookup.xml")
 
-            Dim xmlFile As New XmlTextReader(pathName)
-            ' No external resources named in the file are fetched while it is read.
-            xmlFile.XmlResolver = Nothing
+            Using xmlFile As New XmlTextReader(pathName)
+                ' No external resources named in the file are fetched while it is read.
+                xmlFile.XmlResolver = Nothing
 
-            ' ReadXml infers the schema, so every column is text. That is why every value in the
-            ' filter is quoted and must match the file's text exactly.
-            dsGroup.ReadXml(xmlFile)
+                ' ReadXml infers the schema, so every column is text. That is why every value in the
+                ' filter is quoted and must match the file's text exactly.
+                dsGroup.ReadXml(xmlFile)
+            End Using
             ' Example: CtrlRev 3, CtrlType 12 and Voltage 1 give "CtrlRev = '3' and CtrlType =
             ' '12' and Voltage = '1'".
             rowFilter = "CtrlRev = '" & ctrlRev & "' and "
