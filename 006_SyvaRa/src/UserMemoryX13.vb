@@ -828,7 +828,7 @@ Public Class UserMemoryX13
                 If Value = "460v" Or m_PgmVolts = "460v" Then 'Include OLD value to RESET the defaults
                     Dim saveSpdLim As Byte = ByteValueAt("_nvLospdLim")
                     'Reset the defaults if necessary
-                    Map = New MemoryMap(ProductTypes.X13HV, Path)
+                    Map = New MemoryMap(If(Value = "460v", ProductTypes.X13HV, ProductTypes.X13), Path)
                     ' With ReInitialize False the map changes but memory keeps its current bytes.
                     ' The restore below still runs.
                     If ReInitialize Then InitDefaults()             'Re-initialize the object if called for
@@ -1271,7 +1271,7 @@ Public Class UserMemoryX13
                 Else
                     If offDelayInMinutes > 26.0 Then
                         Return "27"
-                    ElseIf offDelayInMinutes > 23.0 Then
+                    ElseIf offDelayInMinutes > 21.0 Then
                         Return "23"
                     ElseIf offDelayInMinutes > 13.0 Then
                         Return "15"
