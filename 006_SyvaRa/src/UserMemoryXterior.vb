@@ -657,7 +657,7 @@ Public Class UserMemoryXterior : Inherits UserMemory
     ''' <remarks>May be used for input validation.  Bytes either have their valid data in bytes 0 through 255 or bytes 256 through 1023.  Not both.</remarks>
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
     ''' <summary>
@@ -801,6 +801,9 @@ Public Class UserMemoryXterior : Inherits UserMemory
     Public Overrides ReadOnly Property RptHorsepower() As String
         Get
             Select Case Horsepower
+                Case HP.One
+                    Return "1"
+
                 Case HP.OneSpecial
                     Return "1 (Up to 1800 RPM)"
 
