@@ -368,7 +368,7 @@ Public Class UserMemory_MPT_28
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return &H24
+            Return &H6
         End Get
     End Property
 
@@ -1406,13 +1406,13 @@ Public Class UserMemory_MPT_28
                     Return ""
                 End If
             ElseIf Me.TapActive(tapNo) = TapState.output Then
-                ' In this column T4 prints "+12v" and T5 prints "Output". RptOnDelay and
-                ' RptOffDelay use the opposite labels.
+                ' In this column T4 prints "Output" and T5 prints "+12v". RptOnDelay and
+                ' RptOffDelay use the same labels.
                 Select Case tapNo
                     Case Tap.T4
-                        Return "+12v"
-                    Case Tap.T5
                         Return "Output"
+                    Case Tap.T5
+                        Return "+12v"
                     Case Else
                         Return ""
                 End Select
