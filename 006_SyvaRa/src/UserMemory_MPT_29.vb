@@ -508,7 +508,7 @@ Partial Public Class UserMemory_MPT_29
 
     Public Overrides ReadOnly Property ProductionCopyBBytesToReadWriteLow() As Byte
         Get
-            Return 13
+            Return 6
         End Get
     End Property
 
