@@ -164,6 +164,7 @@ Public Class UserMemory_MPT_35
 
         ' Set to English before the ProperDemand calls below, so the values match the oz-ft
         ' labels.
+        Dim savedDemandUnits As UserMemory.UnitsType = DemandUnits
         DemandUnits = UserMemory.UnitsType.English
         ' 255 is full scale; for example, a turn-off point of 51 gives 20.00%.
         Dim dcOff As Double = (PWMTurnOffPoint) / (255) * 100
@@ -188,6 +189,7 @@ Public Class UserMemory_MPT_35
 
         Dim demandMax As Double = ProperDemand(PWMDemand(UserMemory.PWMDemandLevel.Max))
         Dim demandMin As Double = ProperDemand(PWMDemand(UserMemory.PWMDemandLevel.Min))
+        DemandUnits = savedDemandUnits
         ' Passes the two-point line from (0, Min demand) to (DC Max, Max demand), with DC Off as
         ' the x position.
         Dim demandMinCalculated As Double = GetIntercetion(x1:=0, y1:=demandMin, _
