@@ -270,9 +270,12 @@ Public Class SessionFileManager
         Dim filename = System.IO.Path.Combine(Path, oSession.Info.Name + ".ECM_AFSession")
 
         Dim outputFile As StreamWriter = File.CreateText(filename)
-        Dim x As New XmlSerializer(oSession.GetType)
-        x.Serialize(outputFile, oSession)
-        outputFile.Close()
+        Try
+            Dim x As New XmlSerializer(oSession.GetType)
+            x.Serialize(outputFile, oSession)
+        Finally
+            outputFile.Close()
+        End Try
 
     End Sub
     Public Function Load(Info As SessionInfo, path As String) As Session
@@ -291,11 +294,16 @@ Public Class SessionFileManager
         ' The extension is appended here, so callers pass the name without it, matching how Save
         ' builds the path.
         Dim file As FileStream = New FileStream(filename & ".ECM_AFSession", FileMode.Open)
-        file.Position = 0
-        Dim reader As XmlTextReader = New XmlTextReader(file)
-        reader.XmlResolver = Nothing
-        Dim oSession As Session = CType(s.Deserialize(reader), Session)
-        reader.Close()
+        Dim oSession As Session
+        Try
+            file.Position = 0
+            Dim reader As XmlTextReader = New XmlTextReader(file)
+            reader.XmlResolver = Nothing
+            oSession = CType(s.Deserialize(reader), Session)
+            reader.Close()
+        Finally
+            file.Close()
+        End Try
         ' Every loaded session has this flag cleared, whatever the file held.
         oSession.Info.NewAirflowCalcflg = False
         Return oSession
@@ -354,13 +362,13 @@ Public Class SessionFileManager
             Do While sr.Peek > -1
                 lines = sr.ReadLine
                 ' Locals declared without an initializer inside a VB loop keep the previous pass's
-                ' value. A row with fewer numbers therefore reuses earlier numbers.
+                ' value, so each is given an initial value here.
                 Dim colCount As Integer = 0
                 Dim tempstr As String
-                Dim CFM As Double
-                Dim RPM As Double
-                Dim Torque As Double
-                Dim ColumnColor As Double
+                Dim CFM As Double = 0
+                Dim RPM As Double = 0
+                Dim Torque As Double = 0
+                Dim ColumnColor As Double = 0
 
                 Dim nPoint As New Point
                 Dim strResult As System.Drawing.Color
@@ -377,6 +385,7 @@ Public Class SessionFileManager
                         For j As Integer = LBub To UBub
                             If IsNumeric(lines.Substring(j, 1)) Or lines.Substring(j, 1) = "." Then
                                 tempstr = tempstr & lines.Substring(j, 1)
+                                i = j
                             Else
                                 i = j
                                 Exit For
@@ -434,6 +443,8 @@ Public Class SessionFileManager
             nSession.SessionSteps.Add(nSessionStep)
             Return nSession
         Catch ex As Exception
+            sr.Close()
+            fs.Close()
             Throw New ApplicationException(ex.Message)
         End Try
 
@@ -452,11 +463,10 @@ Public Class SessionFileManager
         Dim position As Integer
 
         findString = UCase(findString)
-        ' The search starts at index 1, so a label at the very start of the line is not found and
-        ' the function returns False.
-        position = findString.IndexOf(UCase(value), 1)
+        ' The search starts at index 0, so a label at the very start of the line is found.
+        position = findString.IndexOf(UCase(value), 0)
 
-        If position > 0 Then
+        If position >= 0 Then
             ' Skips the four-character label. For example, in "A1 = 0.5 A2 = 1.2", the text after
             ' "A1 =" is " 0.5 ".
             position = position + 4
@@ -479,7 +489,7 @@ Public Class SessionFileManager
     Private Function FindValueInString(ByVal findString As String, ByVal value As String) As Boolean
 
         findString = UCase(findString)
-        ' As with GetAConstantValue, a match at index 0 is not counted.
+        ' A match at index 0 is not counted.
         If findString.IndexOf(UCase(value), 1) > 0 Then
             Return True
         Else
