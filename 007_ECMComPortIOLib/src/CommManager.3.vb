@@ -217,6 +217,7 @@ Partial Public Class CommManager
       If Not PIPassthroughModeActive Then EnterPIPassthroughMode(True, True) 'enter passthrough mode, if not done so already
 
       BytesRead = 0
+      ClearReceiveBuffer()
       BytesWritten = objPort.Write(cmdMsg, cmdMsg.Length)
 
       ' Fixed delay based on number of bytes returned from the MPC
@@ -583,9 +584,10 @@ Partial Public Class CommManager
             ClearErrorMessage()
             Return True
          Else
-            X13TestModeActive = False
+            X13TestModeActive = True
             LogErrorMessage(ComErr.enter_test_mode_failure)
             ExitX13TestMode()
+            X13TestModeActive = False
             bRetries = CShort(bRetries + 1)
          End If
       Loop
