@@ -295,9 +295,10 @@ Partial Public Class CommManager
                         Protocol_X13.Checksum(RcvBuf, (NumBytesRead - 3), chkSumLow, chkSumHi)
 
                         ' Check if this response byte count is what we were expecting..
-                        If (NumBytesRead = 8) And (replyBuffer(0) = OpcWriteFlash) Then
-                            ' Exactly 8 completion bytes with the opcode in byte 0 is the only
-                            ' success path; the checksum computed just above is not compared.
+                        If (NumBytesRead = 8) And (replyBuffer(0) = OpcWriteFlash) And _
+                            (RcvBuf(NumBytesRead - 1) = chkSumHi) And (RcvBuf(NumBytesRead - 2) = chkSumLow) Then
+                            ' Exactly 8 completion bytes with the opcode in byte 0 and a matching
+                            ' checksum in the last two bytes is the only success path.
                             WriteSingleByteSecMem = True : Return (WriteSingleByteSecMem)
                         Else
                             If NumRetries = 2 Then
