@@ -130,8 +130,8 @@ Partial Public Class CommManager
             MsgInvalid = True
         End If
         ' This pass tries every Response-mode command of the macro on the same bytes to name what
-        ' arrived. MsgOK is passed by reference, so a match here is what the function then
-        ' returns.
+        ' arrived. A match here only names the reply for the log; MsgOK is cleared afterwards, so
+        ' the send is still reported as failed.
         If MsgInvalid Then
             logMsg = "Unexpected Response: "
             For Each cmdResponse As CommandResponse In cmd.CommandReponses
@@ -144,6 +144,7 @@ Partial Public Class CommManager
                     Next
                 End If
             Next
+            MsgOK = False
         End If
 
         Log(ComPortLogControl.ComPortLogControl.LogClass.Response, logMsg, RcvBuf, Convert.ToInt16(BytesRead), ComPortLogControl.ComPortLogControl.CommandType.nonMacro)
@@ -355,8 +356,8 @@ Partial Public Class CommManager
             mpt = CType(-1, UserMemory.ProductTypes)
         Else
             Dim tempVal As Integer = -1
-            ' Only lengths 5 and 8 are parsed. A reply of 6, 7 or more than 8 bytes leaves mpt,
-            ' rev and type as the caller passed them.
+            ' Only lengths 5 and 8 are parsed. A reply of 6, 7 or more than 8 bytes sets mpt to
+            ' -1 and leaves rev and type as the caller passed them.
             If (RcvBuf.Length = 5) Then
                 'might be something else...
                 'do I need to check the "length" payload
@@ -381,6 +382,8 @@ Partial Public Class CommManager
                 If (mpt = 0) Then
                     mpt = DetermineMPTFromRev(rev)
                 End If
+            Else
+                mpt = CType(-1, UserMemory.ProductTypes)
             End If
         End If
 
