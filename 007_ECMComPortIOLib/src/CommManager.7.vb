@@ -374,7 +374,7 @@ Partial Public Class CommManager
         Dim buffer(0 To 256) As Byte
 
         Dim iResult As Integer
-        Dim dResult As Int16
+        Dim dResult As Single
 
         ' Use the PI passthrough buffer mode to send messages to the controller
         If Connected = False Then
@@ -396,8 +396,8 @@ Partial Public Class CommManager
             iResult = RcvBuf(5)
             iResult = iResult * 256
             iResult = iResult Or RcvBuf(4)
-            ' Converts the raw value back to percent of 0 to 65535. The result is stored in an
-            ' Int16, so it comes back as a whole percent. For example, 32768 gives 50.
+            ' Converts the raw value back to percent of 0 to 65535. The result is stored in a
+            ' Single, so fractions of a percent are kept. For example, 32768 gives about 50.
             dResult = 100 * (iResult / 65535)
             Return dResult
         End If
@@ -467,7 +467,7 @@ Partial Public Class CommManager
             LogFalse("Request Temperature Failure")
             Return 0
         Else
-            iTemp = CInt((CInt(RcvBuf(5)) << 8 Or RcvBuf(4) Or RcvBuf(4) + 1070) / 353.08)
+            iTemp = CInt(((CInt(RcvBuf(5)) << 8 Or RcvBuf(4)) + 1070) / 353.08)
             C = iTemp
             Return C
         End If
