@@ -91,7 +91,7 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        Return Convert.ToInt32(((CInt(strMsgBack(6)) << 8 Or strMsgBack(5)) Or 1070 + strMsgBack(5)) / 353.08)
+        Return Convert.ToInt32(((CInt(strMsgBack(6)) << 8 Or strMsgBack(5)) + 1070) / 353.08)
 
     End Function
 
