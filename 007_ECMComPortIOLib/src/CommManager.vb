@@ -114,6 +114,7 @@ Partial Public Class CommManager
 
         'Initialize the port object
         m_connected = False
+        If objPort IsNot Nothing AndAlso objPort.IsOpen Then objPort.Close()
         objPort = New SerialPort
         ClearReceiveBuffer()
 
@@ -151,6 +152,7 @@ Partial Public Class CommManager
 
         'Initialize the port object
         m_connected = False
+        If objPort IsNot Nothing AndAlso objPort.IsOpen Then objPort.Close()
         objPort = New SerialPort
         ClearReceiveBuffer()
 
