@@ -523,7 +523,7 @@ Public Class ECMProgramMgr
                     m_Status_String = "Reading recovery program file."
                     ' Only IOException is caught here; a malformed number in the file makes
                     ' Convert throw out to the caller.
-                    Dim objReader As New System.IO.StreamReader(myFileStream)
+                    Using objReader As New System.IO.StreamReader(myFileStream)
                     myFileLine = objReader.ReadLine()
                     programVersion = myFileLine
                     ' Get the memory structure information
@@ -547,6 +547,7 @@ Public Class ECMProgramMgr
                         counter = counter + 1
                     End While
                     objReader.Close()
+                    End Using
                 Catch ex As System.IO.IOException
                     ' Create error variables.
                     m_Status_Code = 350
@@ -1149,6 +1150,7 @@ Public Class ECMProgramMgr
                     Return False
                 End If
                 ' Now check if anything is there
+                iTemp = 0
                 If (CInt(m_SetArray.Count) > 1) Then
                     iTemp = m_MapTypeIndex
                 End If
@@ -1634,7 +1636,7 @@ Public Class ECMProgramMgr
                     ' Recovery file format, read back by RecoverMotor: a version line ("X13"
                     ' here), the byte count, the base address high and low, then one decimal value
                     ' per image byte. StreamWriter replaces any file of that name.
-                    Dim objWriter As New System.IO.StreamWriter(myFileStream)
+                    Using objWriter As New System.IO.StreamWriter(myFileStream)
                     ' Write the program version
                     objWriter.WriteLine("X13")
                     ' Let's now write the number of memory bytes 
@@ -1651,6 +1653,7 @@ Public Class ECMProgramMgr
                         counter = counter + 1
                     End While
                     objWriter.Close()
+                    End Using
 
                     ' memory updated
                     strErrorInString &= "Program Memory Map Finished" & vbCr
@@ -2182,7 +2185,7 @@ Write_Mem:
                         End If
 
                         ' A row with a single entry applies to every map type.
-                        If My235MemoryMap.Count > 1 Then iTemp = m_MapTypeIndex
+                        If My235MemoryMap.Count > 1 Then iTemp = m_MapTypeIndex Else iTemp = 0
 
                         ' Decode line
                         If (DecodeLine(My235MemoryMap(iTemp).ToString.Trim(), m_SetArray, m_DelimCharPosition)) Then
@@ -2341,7 +2344,7 @@ Write_Mem:
                 If (Not blnSkipToLookAtControlTypeNumber) Then
                     ' No.
                     If (refCommManager.ErrorMessage.Length > 0 _
-                    And refCommManager.ErrorMessage.IndexOf("cable_connections_failure", 1) < 0) Then
+                    AndAlso refCommManager.ErrorMessage.IndexOf("cable_connections_failure", 1) < 0) Then
                         m_Status_Code = 99
                         m_Status_String = refCommManager.ErrorMessage
                         Return False
@@ -3349,13 +3352,13 @@ WRONG_MODE:
             ' Don't call OutByte because the test mode also calls Outbyte and trashes sErrMsg
 
             If sErrMsg = "" Then
+                blnOn = False
 CONT_MODE1:
                 sErrMsg = ""
                 If (Not refCommManager.TIB_Uppercase_H_Command()) Then
                     ' No.
                     sErrMsg = "Cannot change to read/write mode"
                 End If
-                blnOn = False
 
                 If sErrMsg = "" Then
                     GoTo CONT_MODE2
@@ -3544,7 +3547,7 @@ CONT_MODE1:
                 ' No.
                 sErrMsg = "Cannot change to read/write mode"
             End If
-            blnOn = False
+            If sErrMsg = "" Then blnOn = False
 
             If sErrMsg <> "" Then
 
