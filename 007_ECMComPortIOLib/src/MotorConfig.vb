@@ -51,7 +51,7 @@ Public Class MotorConfig
         End If
 
         ComManager.Disconnect(False)
-        ComManager = Nothing
+        _commManager = Nothing
 
         Return True
     End Function
@@ -100,6 +100,7 @@ Public Class MotorConfig
                 .ConnectToPI(True, mptFluidType)
                 .EnterPIPassthroughMode(False, mptFluidType)
                 If .ErrorMessage.Length > 0 Then
+                    .Disconnect(False)
                     MessageBox.Show("Unable to establish communications with the motor." & vbLf & .ErrorMessage, "Read from Motor", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return Nothing
                 End If     ' If .ErrorMessage.Length > 0 Then
@@ -420,6 +421,7 @@ Public Class MotorConfig
             ' The message shows both ComManager's error text and the exception text.
             ComManager.Disconnect(False)
             MessageBox.Show("Error reading data from motor." & vbLf & ComManager.ErrorMessage & vbLf & ex.Message, "Read from Motor", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return Nothing
         End Try
 
         Return Memory
