@@ -95,7 +95,7 @@ Public Class MotorControlTM
         ' Int(65535 / 22) is 2978. The percent below is RPM * 22 / 65535 * 100, so 2978 RPM gives
         ' about 99.97 and 1489 RPM gives about 49.99.
         If RPM > Int(65535 / 22) Then
-            RPM = 0
+            RPM = Int(65535 / 22)
         End If
         '3. Convert RPM to a percent of the max test mode RPM value.
         _demand = Convert.ToSingle(RPM * 22 / 65535 * 100)
