@@ -368,10 +368,10 @@ Public Class SerialPort
                         Exit For  'Leave inner loop
                     Else
                         'the two bytes matched
-                        If possBuf(bCtr) = cmpBuf(bCtr) And bCtr = ndx Then
+                        If possBuf(bCtr) = cmpBuf(bCtr) And bCtr = ndx And ndx = possBuf.Length - 1 Then
                             ' Exit Do leaves both For loops and the Do at once, so reading stops
                             ' as soon as one remaining prospect agrees with every received byte
-                            ' from 0 through ndx.
+                            ' from 0 through ndx and ndx is its last byte.
                             Exit Do 'Leave inner AND outer loop
                         End If
                     End If
