@@ -50,7 +50,7 @@ Module bs
     End Sub
 
     Function IsBitReset(myValue As Byte, myBit As bBitFlags) As Boolean
-        If myBit > [Enum].GetValues(GetType(bBitFlags)).Cast(Of bBitFlags).Max() Then Return False
+        If myBit > [Enum].GetValues(GetType(bBitFlags)).Cast(Of bBitFlags).Aggregate(Function(a, b) a Or b) Then Return False
         ' With a combined mask this is True only when none of the mask's bits are set.
         Return (myValue And myBit) = 0
     End Function
@@ -60,7 +60,7 @@ Module bs
     End Function
 
     Function IsBitSet(myValue As Byte, myBit As bBitFlags) As Boolean
-        If myBit > [Enum].GetValues(GetType(bBitFlags)).Cast(Of bBitFlags).Max() Then Return False
+        If myBit > [Enum].GetValues(GetType(bBitFlags)).Cast(Of bBitFlags).Aggregate(Function(a, b) a Or b) Then Return False
         ' With a combined mask this is True only when every bit in the mask is set, e.g. 12 And
         ' &HC = &HC.
         Return (myValue And myBit) = myBit
@@ -78,14 +78,14 @@ Module bs
     Function SetBit(myValue As Byte, myBit As bBitFlags) As Byte
         Dim numberBits As Integer = CInt(Math.Log(System.[Byte].MaxValue, 2))
         ' Unlike IsBitSet, an out-of-range flag throws here instead of returning False.
-        If myBit > [Enum].GetValues(GetType(bBitFlags)).Cast(Of bBitFlags).Max() Then Throw New ArgumentOutOfRangeException("myBit", myBit, "Value greater than maximum")
+        If myBit > [Enum].GetValues(GetType(bBitFlags)).Cast(Of bBitFlags).Aggregate(Function(a, b) a Or b) Then Throw New ArgumentOutOfRangeException("myBit", myBit, "Value greater than maximum")
         myValue = CByte(myValue Or myBit)
         Return myValue
     End Function
 
     Function SetBit(myValue As Short, myBit As sBitFlags) As Short
         Dim numberBits As Integer = CInt(Math.Log(System.[Byte].MaxValue, 2))
-        If myBit > [Enum].GetValues(GetType(sBitFlags)).Cast(Of sBitFlags).Max() Then Throw New ArgumentOutOfRangeException("myBit", myBit, "Value greater than maximum")
+        If myBit > [Enum].GetValues(GetType(sBitFlags)).Cast(Of sBitFlags).Aggregate(Function(a, b) a Or b) Then Throw New ArgumentOutOfRangeException("myBit", myBit, "Value greater than maximum")
         myValue = myValue Or myBit
         Return myValue
     End Function
