@@ -509,8 +509,12 @@ Public Class ECMApplication
 
         Catch ex As Exception
             ' Log writes nothing until LogControl is set, and the constructor calls this before
-            ' that can happen. A save failure at start-up therefore goes unreported.
-            Log("Couldn't save settings. File was corrupted.")
+            ' that can happen. A save failure at start-up is therefore shown in a message box.
+            If m_log Is Nothing Then
+                MessageBox.Show("Couldn't save settings. File was corrupted.", "Application Configuration Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Else
+                Log("Couldn't save settings. File was corrupted.")
+            End If
         End Try
 
     End Sub
@@ -847,13 +851,16 @@ Public Class ECMApplication
                     Dim docNew As New XDocument
                     Dim oldDate As DateTime = DateTime.MinValue
                     Dim newDate As DateTime = DateTime.MinValue
-                    ' Loading either file, and reading the source's Macro/LastEdited element, have
-                    ' no Try of their own. A file that is not XML, or that lacks that element,
-                    ' lands in the outer Catch. That stops the remaining files and returns False,
-                    ' with the earlier files already copied.
+                    ' Loading either file has no Try of its own. A file that is not XML lands in
+                    ' the outer Catch. That stops the remaining files and returns False, with the
+                    ' earlier files already copied.
                     Dim doc As XDocument = XDocument.Load(strSourceFile)
                     docNew = XDocument.Load(strDestinationFile)
-                    DateTime.TryParse(doc.Element("Macro").Element("LastEdited").Value, oldDate)
+                    Try
+                        DateTime.TryParse(doc.Element("Macro").Element("LastEdited").Value, oldDate)
+                    Catch
+                        oldDate = DateTime.MinValue
+                    End Try
                     Try
                         newDate = DateTime.Parse(docNew.Element("Macro").Element("LastEdited").Value)
                     Catch
