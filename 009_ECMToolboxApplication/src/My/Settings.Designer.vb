@@ -1092,12 +1092,15 @@ Namespace My
             End Get
         End Property
         
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
         Public Property INCLUDE_SUB_FOLDERS() As Boolean
             Get
-                Return Me._INCLUDE_SUB_FOLDERS
+                Return CType(Me("INCLUDE_SUB_FOLDERS"),Boolean)
             End Get
             Set
-                Me._INCLUDE_SUB_FOLDERS = value
+                Me("INCLUDE_SUB_FOLDERS") = value
             End Set
         End Property
     End Class
