@@ -38,11 +38,10 @@ Public Class Scaling
             result.Width = CInt((DestRect.Height * OrigRect.Width) / OrigRect.Height)
         End If
 
-        ' Only one axis is centered. CenterV is ignored whenever the CenterH branch runs. Both
-        ' conditions test OrigRect, not DestRect.
-        If CenterH AndAlso (OrigRect.Width > result.Width) Then
+        ' Only one axis is centered. CenterV is ignored whenever the CenterH branch runs.
+        If CenterH AndAlso (DestRect.Width > result.Width) Then
             result.X = CInt(result.X + (Math.Abs((DestRect.Width - result.Width) / 2)))
-        ElseIf CenterV AndAlso (OrigRect.Height > result.Height) Then
+        ElseIf CenterV AndAlso (DestRect.Height > result.Height) Then
             result.Y = CInt(result.Y + (Math.Abs((DestRect.Height - result.Height) / 2)))
         End If
 
