@@ -489,7 +489,7 @@ Public Class DrawablePicture
                             d.X2 = firstPos
                         Next
                     Case AlignmentDirection.ToRight
-                        Dim firstPos As Integer = DrawingSize.Width * 96
+                        Dim firstPos As Integer = PageSettings_Width * 96
                         For Each d As Drawable In TargetList
                             d.X1 = firstPos - (d.X2 - d.X1)
                             d.X2 = firstPos
