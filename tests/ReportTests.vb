@@ -118,6 +118,65 @@ Public Class ReportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TextWithAnEmptyFontLoads()
+        Dim dwg As DrawablePicture = Report.Load(Definition.Replace(FontBlob, ""), Nothing)
+        Assert.Equal(5, dwg.Drawables.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ReportSavesToAFileNameWithoutFolder()
+        Dim name As String = "report-save-test.xml"
+        File.Delete(name)
+        Try
+            Assert.True(New Report() With {.Definition = Definition}.Save(name))
+            Assert.True(File.Exists(name))
+        Finally
+            File.Delete(name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ShapesDrawnUpAndLeftKeepTheirSize()
+        Using page As New Bitmap(200, 200), g As Graphics = Graphics.FromImage(page)
+            Dim box As New DrawableRectangle(Color.Black, Color.Green, 1, 100, 100, 40, 60)
+            Dim ring As New DrawableEllipse(Color.Black, Color.Green, 1, 190, 190, 120, 150)
+            box.Draw(g)
+            ring.Draw(g)
+            Assert.Equal(New RectangleF(40, 60, 60, 40), box.GetBoundsF())
+            Assert.Equal(New RectangleF(120, 150, 70, 40), ring.GetBoundsF())
+            Assert.Equal(Color.Green.ToArgb(), page.GetPixel(70, 80).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CenteredImageIsDrawnInTheMiddleOfItsBox()
+        Using red As New Bitmap(20, 20), page As New Bitmap(300, 200), g As Graphics = Graphics.FromImage(page)
+            Using redGraphics As Graphics = Graphics.FromImage(red)
+                redGraphics.Clear(Color.Red)
+            End Using
+            Dim picture As New DrawableImage(red, Color.Black, 0, 100, 50, 160, 110)
+            picture.SizeMode = DrawableImage.SizeModes.CenterImage
+            picture.Draw(g)
+            Assert.Equal(Color.Red.ToArgb(), page.GetPixel(130, 80).ToArgb())
+            Assert.Equal(0, page.GetPixel(105, 55).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AlignToBottomAndRightUseTheUnroundedPageSize()
+        Dim dwg As New DrawablePicture() With {.PageSettings_Width = 3.5F, .PageSettings_Height = 1.5F}
+        Dim both As New DrawableCollection()
+        both.Add(New DrawableRectangle(Color.Black, Color.Green, 1, 10, 10, 50, 40))
+        both.Add(New DrawableRectangle(Color.Black, Color.Green, 1, 60, 20, 90, 30))
+        dwg.Align(both, DrawablePicture.AlignmentDirection.ToBottom)
+        dwg.Align(both, DrawablePicture.AlignmentDirection.ToRight)
+        For Each d As Drawable In both
+            Assert.Equal(144.0F, d.Y2)
+            Assert.Equal(336.0F, d.X2)
+        Next
+    End Sub
+
     ' Presses the left button at one point of the canvas, moves to another and lets go there.
     Private Shared Sub Drag(ByVal canvas As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
         For Each [step] As Object() In {New Object() {"OnMouseDown", x1, y1}, New Object() {"OnMouseMove", x2, y2}, New Object() {"OnMouseUp", x2, y2}}
