@@ -367,18 +367,17 @@ Public Class DrawableImage
 #End Region
 
     ''' <summary>
-    ''' Drawing happens in a frame moved to (X1,Y1) and rotated by Rotation. ResetTransform at the
-    ''' end also clears any transform the caller set beforehand.
+    ''' Drawing happens in a frame moved to the top-left corner and rotated by Rotation.
+    ''' ResetTransform at the end also clears any transform the caller set beforehand.
     ''' </summary>
     Public Overrides Sub Draw(g As Graphics, Optional ByVal drawScale As Single = 1)
-        g.TranslateTransform(Me.X1, Me.Y1)
-        g.RotateTransform(Me.Rotation)
-
         'Minimum size of the field is 10 pixels
-        If Me.X2 < Me.X1 + 10 Then Me.X2 = Me.X1 + 10
-        ' Together with the X check, this also forces the stored corners into left-to-right,
-        ' top-to-bottom order. For example, X1=100 and X2=50 become X2=110.
-        If Me.Y2 < Me.Y1 + 10 Then Me.Y2 = Me.Y1 + 10
+        If Math.Abs(Me.X2 - Me.X1) < 10 Then Me.X2 = Me.X1 + If(Me.X2 < Me.X1, -10, 10)
+        ' The second corner stays on its side of the first: X1=100 and X2=95 become X2=90.
+        If Math.Abs(Me.Y2 - Me.Y1) < 10 Then Me.Y2 = Me.Y1 + If(Me.Y2 < Me.Y1, -10, 10)
+
+        g.TranslateTransform(Math.Min(Me.X1, Me.X2), Math.Min(Me.Y1, Me.Y2))
+        g.RotateTransform(Me.Rotation)
 
         ' Bounds is taken after the 10-pixel minimum has been applied to the stored corners.
         Dim Bounds As RectangleF = Me.GetBoundsF()
@@ -575,9 +574,9 @@ Public Class DrawableImage
             End Select
 
             'Update the image coordinates to the bounds
-            Me.X2 = Bounds.X + Bounds.Width
-            ' Every draw with an image rewrites the far corner from Bounds.
-            Me.Y2 = Bounds.Y + Bounds.Height
+            Me.X2 = If(Me.X2 < Me.X1, Bounds.X, Bounds.X + Bounds.Width)
+            ' Every draw with an image rewrites the second corner from Bounds, on its side.
+            Me.Y2 = If(Me.Y2 < Me.Y1, Bounds.Y, Bounds.Y + Bounds.Height)
         End If
 
         'Draw the border
