@@ -384,10 +384,11 @@ Public Class DrawableBarcode
 
         ' Makes sure the bottom right corner is never directly under the top left corner so the user will always 
         ' be able to grab the bar code in the designer by clicking within the place marker rect.
-        If X2 < (X1 + 10) Then X2 = X1 + 10
-        ' This enforces a minimum size of 10 units on each axis and changes the stored corners.
-        ' After one draw even a zero-size item no longer reports IsEmpty.
-        If Y2 < (Y1 + 10) Then Y2 = Y1 + 10
+        If Math.Abs(X2 - X1) < 10 Then X2 = X1 + If(X2 < X1, -10, 10)
+        ' This enforces a minimum size of 10 units on each axis and changes the stored corners,
+        ' keeping the second corner on its side of the first. After one draw even a zero-size
+        ' item no longer reports IsEmpty.
+        If Math.Abs(Y2 - Y1) < 10 Then Y2 = Y1 + If(Y2 < Y1, -10, 10)
 
 
         ' Get the bounds of this object so we'll know where to draw it.
@@ -481,10 +482,10 @@ Public Class DrawableBarcode
             ' Set the original width and height for reference when resizing
             OriginalHeight = Me.Height
             OriginalWidth = Me.Width
-            ' Padding shrinks the image inside the box, anchored at X1 and Y1. A 200 wide box with
-            ' 10 left and 20 right padding draws 170 wide, starting at X1 + 10.
-            Dim locX As Integer = (X1 + PaddingLeft)
-            Dim locY As Integer = (Y1 + PaddingTop)
+            ' Padding shrinks the image inside the box, anchored at its top-left corner. A 200 wide
+            ' box with 10 left and 20 right padding draws 170 wide, starting 10 right of that corner.
+            Dim locX As Integer = (Math.Min(X1, X2) + PaddingLeft)
+            Dim locY As Integer = (Math.Min(Y1, Y2) + PaddingTop)
             Dim barwidth As Integer = Convert.ToInt32(R.Width) - PaddingLeft - PaddingRight
             Dim barheight As Integer = Convert.ToInt32(R.Height) - PaddingTop - PaddingBottom
             ' Draw the image to the screen
@@ -493,7 +494,8 @@ Public Class DrawableBarcode
             g.DrawImage(BarCodeImage, locX, locY, barwidth, barheight)
 
         Catch ex As Exception
-            ' The error text includes the current Code and is drawn at X1, Y1 turned by Rotation.
+            ' The error text includes the current Code and is drawn at the top-left corner, turned
+            ' by Rotation.
             ' This transform is undone once the text is drawn.
             Dim strError As String = String.Format("Invalid Character(s) For Bar Code:{0}[{1}]", Environment.NewLine, Code)
 
@@ -510,7 +512,7 @@ Public Class DrawableBarcode
 
             ' rotate
             Dim gs As GraphicsState = g.Save()
-            g.TranslateTransform(X1, Y1)
+            g.TranslateTransform(Math.Min(X1, X2), Math.Min(Y1, Y2))
             g.RotateTransform(Rotation)
             g.DrawString(strError, errFont, Pen1, 0, 0, SF)
             g.Restore(gs)
