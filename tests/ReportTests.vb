@@ -141,10 +141,13 @@ Public Class ReportTests
         Using page As New Bitmap(200, 200), g As Graphics = Graphics.FromImage(page)
             Dim box As New DrawableRectangle(Color.Black, Color.Green, 1, 100, 100, 40, 60)
             Dim ring As New DrawableEllipse(Color.Black, Color.Green, 1, 190, 190, 120, 150)
+            Dim frame As New DrawableImage(Nothing, Color.Black, 0, 100, 190, 40, 150)
             box.Draw(g)
             ring.Draw(g)
+            frame.Draw(g)
             Assert.Equal(New RectangleF(40, 60, 60, 40), box.GetBoundsF())
             Assert.Equal(New RectangleF(120, 150, 70, 40), ring.GetBoundsF())
+            Assert.Equal(New RectangleF(40, 150, 60, 40), frame.GetBoundsF())
             Assert.Equal(Color.Green.ToArgb(), page.GetPixel(70, 80).ToArgb())
         End Using
     End Sub
