@@ -68,10 +68,10 @@ Public Class MacroFileManager
 
     Public Sub SaveGroup(ByVal grp As Group)
         Try
-            Dim sw As StreamWriter = File.CreateText(Path.Combine(Me.UserFilesPath, grp.Name & MacroFileManager.GroupExtension))
+            Using sw As StreamWriter = File.CreateText(Path.Combine(Me.UserFilesPath, grp.Name & MacroFileManager.GroupExtension))
             Dim xmlSer As New XmlSerializer(grp.GetType())
             xmlSer.Serialize(sw, grp)
-            sw.Close()
+            End Using
         Catch ex As Exception
             Throw
         End Try
@@ -96,10 +96,10 @@ Public Class MacroFileManager
         End Select
         ' CreateText overwrites a file of the same name. A renamed macro goes to a new file and
         ' the old file stays.
-        Dim sw As StreamWriter = File.CreateText(Path.Combine(fpath, mc.Name & fext))
+        Using sw As StreamWriter = File.CreateText(Path.Combine(fpath, mc.Name & fext))
         Dim xmlSer As New XmlSerializer(mc.GetType())
         xmlSer.Serialize(sw, mc)
-        sw.Close()
+        End Using
     End Sub
 
     Public Function GetGroups() As GroupCollection
