@@ -146,6 +146,40 @@ Public Class MacroTests
     End Sub
 
     <Fact>
+    Public Sub Command_SentTwiceWithPromptsTakesTheSecondValue()
+        Dim c As Command = SetSpeed("200")
+        c.PromptArgs = True
+        Dim typed As Double = 50
+        ' Types the speed into the prompt and confirms it, as the user does.
+        Dim answer As EventHandler = Sub(sender, e)
+                                         Dim f As frmPromptValues = Application.OpenForms.OfType(Of frmPromptValues)().FirstOrDefault(Function(p) p.Visible)
+                                         If f Is Nothing Then Return
+                                         f.Args(0).Value = typed
+                                         f.DialogResult = DialogResult.OK
+                                     End Sub
+        AddHandler Application.Idle, answer
+        Try
+            Assert.Equal(New Byte() {16, 50, 0, 200}, c.CmdToByteArray().Take(4).ToArray())
+            typed = 100
+            Assert.Equal(New Byte() {16, 100, 1, 144}, c.CmdToByteArray().Take(4).ToArray())
+        Finally
+            RemoveHandler Application.Idle, answer
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MacroAndGroup_NewOnesReadTheirEditStampInAnyCulture()
+        Dim previous As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        Try
+            Assert.InRange(New Macro().LastEdited, Now.AddMinutes(-1), Now.AddMinutes(1))
+            Assert.InRange(New Group().LastEdited, Now.AddMinutes(-1), Now.AddMinutes(1))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = previous
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PromptValues_ReturnsTheValuesTypedIn()
         Dim values As New NamedValueCollection
         For Each name As String In {"Speed", "Torque"}
