@@ -73,6 +73,23 @@ Public Class EcmMathTests
     End Sub
 
     <Fact>
+    Public Sub LinearRegression2ClearsTheWarningOfAnEarlierFit()
+        Dim lr As New LinearRegression2()
+        lr.MaxAirflow = 1000
+        lr.CalculationMode = LinearRegression2.CalculationModeOptions.Torque
+        lr.Constants = New CurveConstants(1.5, 0.5, 0.000001, 1.0, 0, False, False)
+        For i As Integer = 0 To Speeds.Length - 1
+            lr.CurvePoints.Add(New CurvePoint(Speeds(i), ModelTorque(Speeds(i), Airflows(i)), Airflows(i), 0, 1))
+        Next
+        lr.MinSolutionDeterminant = Single.MaxValue
+        lr.Calculate()
+        Assert.NotEqual("", lr.WarningMessage)
+        lr.MinSolutionDeterminant = 1
+        lr.Calculate()
+        Assert.Equal("", lr.WarningMessage)
+    End Sub
+
+    <Fact>
     Public Sub LinearRegression2WithoutCalculationModeFails()
         Dim lr As New LinearRegression2()
         lr.MaxAirflow = 1000
