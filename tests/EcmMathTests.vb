@@ -37,6 +37,26 @@ Public Class EcmMathTests
     End Sub
 
     <Fact>
+    Public Sub KfixImprovedFitsTheConstantsOfItsPoints()
+        Dim kf As New KfixImproved()
+        kf.MaxCFM = 1000
+        For i As Integer = 0 To Speeds.Length - 1
+            kf.NumPts += 1
+            kf.RpmPt(kf.NumPts) = Speeds(i)
+            kf.TrqPt(kf.NumPts) = ModelTorque(Speeds(i), Airflows(i))
+            kf.ActCFM(kf.NumPts) = Airflows(i)
+            kf.ColrPt(kf.NumPts) = 1
+        Next
+        kf.RegressKs()
+
+        ' K1, K2 and K4 lie on stored steps; K3 is rounded to the nearest stored code (steps of 16).
+        Assert.Equal(K(1), kf.CoefficientLimits(1).NewK, 6)
+        Assert.Equal(K(2), kf.CoefficientLimits(2).NewK, 6)
+        Assert.InRange(kf.CoefficientLimits(3).NewK / K(3), 0.995, 1.005)
+        Assert.Equal(K(4), kf.CoefficientLimits(4).NewK, 6)
+    End Sub
+
+    <Fact>
     Public Sub KfixWithNoCurveThroughThePointsFails()
         Dim kf As New Kfix()
         kf.MaxCFM = 1000
