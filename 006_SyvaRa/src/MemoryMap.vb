@@ -61,7 +61,7 @@ Public Class MemoryMap
         End If
 
         Try
-            Dim fsrRead As New FileStream(IO.Path.Combine(BinaryDirectory, DestFile & ".bin1"), FileMode.Open, FileAccess.Read, FileShare.Read)
+            Using fsrRead As New FileStream(IO.Path.Combine(BinaryDirectory, DestFile & ".bin1"), FileMode.Open, FileAccess.Read, FileShare.Read)
             ' The file starts with the IV, which is one block long (16 bytes for the default
             ' 128-bit block), and the rest is ciphertext. A 1040-byte file gives a 16-byte IV and
             ' 1024 bytes of ciphertext.
@@ -80,6 +80,7 @@ Public Class MemoryMap
             DecryptedXML = New MemoryStream(ciphertext, 0, CInt(BytesRead))
 
             fsrRead.Close()
+            End Using
 
         Catch ex As System.Exception
             ' Decrypt failures and parse failures raise different messages, and both keep the
