@@ -1189,13 +1189,13 @@ Public Class UserMemory3P0
         ' Rounds demand · (255 / DemandMax) half up, then caps it at 255. Example: at 1/3 HP full
         ' torque 28, demand 14 gives 14 · 9.107 + 0.5 ≈ 128. Demand 28 gives 255.5, which rounds
         ' to 256 and is capped at 255.
-        Return System.Math.Min(Convert.ToInt16((demand * DemandConvFactor) + 0.5F), 255)
+        Return System.Math.Min(Convert.ToInt16(Int((demand * DemandConvFactor) + 0.5F)), 255)
     End Function
 
     Public Function AirflowInByte(demand As Short) As Short
         ' In CFM mode the scale is 255 / AirflowDemandMax. Example: with 2200 as the maximum, 1100
         ' gives 127.5 + 0.5, stored as 128.
-        Return System.Math.Min(Convert.ToInt16((demand * DemandConvFactor) + 0.5F), 255)
+        Return System.Math.Min(Convert.ToInt16(Int((demand * DemandConvFactor) + 0.5F)), 255)
     End Function
 
     Public Function DemandInSpeedUnits(demandInByte As Short) As Short
