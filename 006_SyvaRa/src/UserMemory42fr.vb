@@ -977,7 +977,7 @@ Public Class UserMemory42fr
    Public Overloads Function AirflowInByte(ByVal demand As Short) As Short
       ' Adds 0.5 before Convert.ToInt16 rounds. Example with AirflowDemandMax 2000: 1000 cfm →
       ' 127.5 + 0.5 = 128.
-      Return Math.Min(Convert.ToInt16(demand * DemandConvFactor + 0.5), 255)
+      Return Math.Min(Convert.ToInt16(Int(demand * DemandConvFactor + 0.5)), 255)
    End Function
 #End Region
 
