@@ -869,7 +869,7 @@ Public Class UserMemory59
         ' Adding 0.5 rounds halves up before CShort. Example at 44 oz-in full scale (factor
         ' 5.795): 22 gives 128. There is no lower cap, so a negative demand returns a negative
         ' value.
-        Return CShort(Math.Min(demand * Me.DemandConvFactor + 0.5, 255))
+        Return CShort(Math.Min(Int(demand * Me.DemandConvFactor + 0.5), 255))
     End Function
 
 #End Region
@@ -895,7 +895,7 @@ Public Class UserMemory59
     Public Function AirflowInByte(ByVal demand As Double) As Short
         ' CShort runs before the cap, so a product above 32767 throws OverflowException instead of
         ' returning 255. Example with factor 0.255: 500 CFM gives 127.5 + 0.5 = 128.
-        Return CShort(Math.Min(CShort(demand * Me.DemandConvFactor + 0.5), 255))
+        Return CShort(Math.Min(CShort(Int(demand * Me.DemandConvFactor + 0.5)), 255))
     End Function
 
 #End Region
