@@ -802,7 +802,7 @@ Public Class UserMemoryCR59ICE
     Function TorqueInByte(ByVal demand As Short) As Short
         ' The + 0.5 rounds to the nearest byte, and Math.Min caps the result at 255. Example: 33
         ' oz-in at 1/10 HP gives 33 * 3.864 + 0.5 = 128.
-        Return Math.Min(CShort((demand * DemandConvFactor) + 0.5F), &HFFS)
+        Return Math.Min(CShort(Int((demand * DemandConvFactor) + 0.5F)), &HFFS)
     End Function
 
     Private ReadOnly Property DemandConvFactor() As Single
@@ -823,7 +823,7 @@ Public Class UserMemoryCR59ICE
     End Function
 
     Function AirflowInByte(ByVal demand As Short) As Short      'CR215
-        Return Math.Min(CShort((demand * DemandConvFactor) + 0.5F), &HFFS)
+        Return Math.Min(CShort(Int((demand * DemandConvFactor) + 0.5F)), &HFFS)
     End Function
 
     ''' <summary>
