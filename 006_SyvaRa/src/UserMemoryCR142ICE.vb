@@ -425,7 +425,7 @@ Partial Public Class UserMemoryCR142ICE
     End Property
 
     ''' <summary>
-    ''' HP.One is not listed here and reports "???".
+    ''' An unlisted rating reports "???".
     ''' </summary>
     Public Overrides ReadOnly Property RptHorsepower() As String
         '   ----------------------------------------------------------------------------
@@ -435,6 +435,8 @@ Partial Public Class UserMemoryCR142ICE
         '   ///////////////////////////////////////////////////////////////////////////
         Get
             Select Case Horsepower
+                Case HP.One
+                    Return "1"
                 Case HP.ThreeQuarter
                     Return "3/4"
                 Case HP.OneHalf
