@@ -347,11 +347,12 @@ Public Class UserMemoryCR142Lorrovex
     Public Overrides ReadOnly Property RptHorsepower() As String
         Get
             Select Case Horsepower
+                Case Is = UserMemory.HP.One : Return "1"
                 Case Is = UserMemory.HP.ThreeQuarter : Return "3/4"
                 Case Is = UserMemory.HP.OneHalf : Return "1/2"
                 Case Is = UserMemory.HP.OneThird : Return "1/3"
                 Case Is = UserMemory.HP.OneFifth : Return "1/5"
-                ' Any other horsepower, One included, is reported as "???".
+                ' Any other horsepower is reported as "???".
                 Case Else : Return "???"
             End Select
         End Get
