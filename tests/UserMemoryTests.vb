@@ -133,4 +133,35 @@ Public Class UserMemoryTests
         Assert.Equal(-1S, map.OffsetOfParameter("_nvSpd2"))
     End Sub
 
+    <Fact>
+    Public Sub SlewOffKeepsTheSlewOnOfItsByte()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_WD)
+        ee.SlewOn(UserMemory.Tap.T1) = UserMemory.Slew_Rate.S5
+        ee.SlewOff(UserMemory.Tap.T1) = UserMemory.Slew_Rate.S3
+
+        Assert.Equal(UserMemory.Slew_Rate.S5, ee.SlewOn(UserMemory.Tap.T1))
+        Assert.Equal(UserMemory.Slew_Rate.S3, ee.SlewOff(UserMemory.Tap.T1))
+    End Sub
+
+    <Fact>
+    Public Sub DSITimeoutReadsBackAsSet()
+        Dim ee As UserMemory59 = CType(Globals.NewUserMemory(UserMemory.ProductTypes.ECM_59), UserMemory59)
+        ee.DSITimeoutState = UserMemory.Timeout_Mode.Timeout_ON
+        Assert.Equal(UserMemory.Timeout_Mode.Timeout_ON, ee.DSITimeoutState)
+    End Sub
+
+    <Fact>
+    Public Sub MotorInfoLeavesTheDemandUnits()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.MPT_35)
+        ee.DemandUnits = UserMemory.UnitsType.Percent
+        ee.GetMotorInfo()
+        Assert.Equal(UserMemory.UnitsType.Percent, ee.DemandUnits)
+    End Sub
+
+    <Fact>
+    Public Sub SerialWithTheTopBitSetKeepsItInBase36()
+        ' 2^31 is ZIK0ZK in base 36.
+        Assert.Equal("ZIK0ZK", SecondaryUserMemory.HextoBase36(&H80000000L))
+    End Sub
+
 End Class
