@@ -164,4 +164,14 @@ Public Class UserMemoryTests
         Assert.Equal("ZIK0ZK", SecondaryUserMemory.HextoBase36(&H80000000L))
     End Sub
 
+    <Fact>
+    Public Sub TorqueDemandRoundsToTheNearestByte()
+        Dim ee As UserMemoryEnduraPro = CType(Globals.NewUserMemory(UserMemory.ProductTypes.ENDURA_PRO), UserMemoryEnduraPro)
+        ee.Horsepower = UserMemory.HP.One
+        ee.Constant_CFM_Mode = False
+        ee.Constant_Speed_Mode = False
+        ' 1 of 80 full-scale torque is 255 / 80 = 3.19, stored as 3.
+        Assert.Equal(3S, ee.TorqueInByte(1S))
+    End Sub
+
 End Class
