@@ -745,7 +745,7 @@ Public Class ECM_Model_Xterior
         If MotorProgramName <> "" And MdlName = MotorProgramName Then
             'The Motorprogram's name is the same as current Motoprogram, update the lastedited info
             XMLLine(Result, "editedBy", User, CShort(IndentSpaces + 2), 1)
-            XMLLine(Result, "lastEdited", Now(), CShort(IndentSpaces + 2), 1)
+            XMLLine(Result, "lastEdited", Now.ToString(cultureInvariant), CShort(IndentSpaces + 2), 1)
         Else
             'We are loading a differnt Motoprogram, report the savedby info, don't change anything
             XMLLine(Result, "editedBy", Editor, CShort(IndentSpaces + 2), 1)
