@@ -507,7 +507,7 @@ Public Class ECM_Model_59
         ' Any other export keeps the stored editor and date.
         If Not String.IsNullOrEmpty(MotorProgramName) And MdlName = MotorProgramName Then
             xmlBuilder.AppendXMLElement("editedBy", strUserName)
-            xmlBuilder.AppendXMLElement("lastEdited", Now())
+            xmlBuilder.AppendXMLElement("lastEdited", Now.ToString(cultureInvariant))
         Else
             xmlBuilder.AppendXMLElement("editedBy", Editor)
             If LastEdited <> Nothing Then xmlBuilder.AppendXMLElement("lastEdited", LastEdited)
