@@ -316,9 +316,8 @@ Public Class ECM_Model_SAMM
         ' Otherwise the stored editor and edit time are kept.
         If (MotorProgramName <> "" And MdlName = MotorProgramName) Then
             XMLLine(strXML, "editedBy", user, IndentSpaces + 2)
-            ' This stamp is formatted with the current culture. The fallback at the else
-            ' branch uses the invariant culture.
-            XMLLine(strXML, "lastEdited", CStr(Now()), IndentSpaces + 2)
+            ' Formatted with the same invariant format as the fallback at the else branch.
+            XMLLine(strXML, "lastEdited", Now.ToString(cultureInvariant), IndentSpaces + 2)
         Else
             XMLLine(strXML, "editedBy", Editor, IndentSpaces + 2)
             ' In VB an empty string equals Nothing, so an empty LastEdited also takes the
