@@ -190,14 +190,14 @@ Public Class ECM_Model_Xterior
 
     ''' <summary>
     ''' Appends one element and a CRLF. For example, XMLLine(s, "demand", "50", 2) appends "
-    ''' &lt;demand&gt;50&lt;/demand&gt;" and a line break. Below schema 7 the value goes in as
-    ''' written; from 7 on it passes through UserMemory.Encode.
+    ''' &lt;demand&gt;50&lt;/demand&gt;" and a line break. Below schema 7 the value goes in
+    ''' XML-escaped; from 7 on it passes through UserMemory.Encode.
     ''' </summary>
     Private Sub XMLLine(ByRef strXML As String, ByVal pName As String, ByVal pValue As String, Optional ByVal IndentSpaces As Short = 0, Optional ByVal schemaVersion As Integer = 1)
         'Helper function to write a single line to the XML data
         'Example: XMLLine(strXML, "blah", "foo") <blah>foo</blah>
         If (schemaVersion < 7) Then
-            strXML = strXML & String.Format("{0}<{1}>{2}</{1}>{3}", New String(CChar(" "), IndentSpaces), pName, pValue, vbCrLf)
+            strXML = strXML & String.Format("{0}<{1}>{2}</{1}>{3}", New String(CChar(" "), IndentSpaces), pName, System.Security.SecurityElement.Escape(pValue), vbCrLf)
         Else
             strXML = strXML & String.Format("{0}<{1}>{2}</{1}>{3}", New String(CChar(" "), IndentSpaces), pName, UserMemory.Encode(pValue), vbCrLf)
         End If
@@ -714,7 +714,7 @@ Public Class ECM_Model_Xterior
         Dim strPName As String
         Dim sPre As String = New String(CChar(" "), IndentSpaces)
         'Create the XML
-        Result = String.Format("{0}<motorProgram id=""{1}"" name=""{2}"">{3}", sPre, ID, MdlName, vbCrLf)
+        Result = String.Format("{0}<motorProgram id=""{1}"" name=""{2}"">{3}", sPre, ID, System.Security.SecurityElement.Escape(MdlName), vbCrLf)
 
         'Write the current PublicationState
         Select Case PublicationStatus
