@@ -55,7 +55,7 @@ Public Class ECM_Application
             strXML = strXML & " "
         Next
         If pValue <> "" Then
-            strXML = strXML & "<" & pName & ">" & pValue & "</" & pName & ">" & ControlChars.CrLf
+            strXML = strXML & "<" & pName & ">" & System.Security.SecurityElement.Escape(pValue) & "</" & pName & ">" & ControlChars.CrLf
         Else
              strXML = strXML & "<" & pName & " />" & ControlChars.CrLf
         End If
