@@ -432,8 +432,8 @@ Public Class ECM_ModelFileCompiler
                 Dim txtRdr As TextReader = fileInfo.OpenText
                 Dim TempStr As String
                 TempStr = txtRdr.ReadToEnd
-                ' The first file whose text holds the GUID at an index above zero is taken.
-                If TempStr.IndexOf(GUIDValue) > 0 Then
+                ' The first file whose text holds the GUID anywhere is taken.
+                If TempStr.IndexOf(GUIDValue) >= 0 Then
                     AppFileName = fileInfo.FullName
                     txtRdr.Close()
                     Exit For
