@@ -588,12 +588,12 @@ Public Class ECM_Model_MPT_35
         WriteOutputStateToEE()
 
         If (Not String.IsNullOrEmpty(VSpdRotDir)) Then Me.EE.PWMRotation = CType(RotDir(VSpdRotDir), UserMemory.Rotation_Direction)
-        ' Unparseable text does not throw. TryParse yields zero on failure, and that zero is
-        ' written back through the ByRef property.
-        If (Not String.IsNullOrEmpty(VSpdMinDemand)) Then Short.TryParse(VSpdMinDemand, NumberStyles.Any, numberFormatEnUS, Me.EE.PWMDemand(UserMemory.PWMDemandLevel.Min))
-        If (Not String.IsNullOrEmpty(VSpdMaxDemand)) Then Short.TryParse(VSpdMaxDemand, Me.EE.PWMDemand(UserMemory.PWMDemandLevel.Max))
-        If (Not String.IsNullOrEmpty(VSpdOn)) Then Short.TryParse(VSpdOn, NumberStyles.Any, numberFormatEnUS, Me.EE.PWMTurnOnPoint)
-        If (Not String.IsNullOrEmpty(VSpdOff)) Then Short.TryParse(VSpdOff, NumberStyles.Any, numberFormatEnUS, Me.EE.PWMTurnOffPoint)
+        ' Unparseable text does not throw and keeps the current EE value.
+        Dim parsedValue As Short
+        If (Not String.IsNullOrEmpty(VSpdMinDemand)) AndAlso Short.TryParse(VSpdMinDemand, NumberStyles.Any, numberFormatEnUS, parsedValue) Then Me.EE.PWMDemand(UserMemory.PWMDemandLevel.Min) = parsedValue
+        If (Not String.IsNullOrEmpty(VSpdMaxDemand)) AndAlso Short.TryParse(VSpdMaxDemand, parsedValue) Then Me.EE.PWMDemand(UserMemory.PWMDemandLevel.Max) = parsedValue
+        If (Not String.IsNullOrEmpty(VSpdOn)) AndAlso Short.TryParse(VSpdOn, NumberStyles.Any, numberFormatEnUS, parsedValue) Then Me.EE.PWMTurnOnPoint = parsedValue
+        If (Not String.IsNullOrEmpty(VSpdOff)) AndAlso Short.TryParse(VSpdOff, NumberStyles.Any, numberFormatEnUS, parsedValue) Then Me.EE.PWMTurnOffPoint = parsedValue
 
         'copy archive info from this class to a UserMemory object
         If ArchiveInfo IsNot Nothing Then
