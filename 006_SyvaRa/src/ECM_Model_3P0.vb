@@ -739,7 +739,7 @@ Public Class ECM_Model_3P0
 
     Public Overrides Function GetXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As String
         Dim xb As New XMLBuilder("", IndentSpaces)
-        xb.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, Me.MdlName))
+        xb.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, System.Security.SecurityElement.Escape(Me.MdlName)))
         xb.AppendLine()
         xb.AddIndentLevel()
         xb.AppendXMLElement("publicationStatus", PublicationStatus.ToString)
