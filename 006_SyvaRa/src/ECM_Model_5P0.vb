@@ -1960,7 +1960,7 @@ Public Class ECM_Model_5P0
         Dim xmlBuilder As New XMLBuilder("", IndentSpaces)
 
         ' MdlName is placed into the name attribute as it stands.
-        xmlBuilder.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, MdlName))
+        xmlBuilder.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, System.Security.SecurityElement.Escape(MdlName)))
         xmlBuilder.AppendLine()
         xmlBuilder.AddIndentLevel()
 
