@@ -1029,7 +1029,7 @@ Public Class ECM_Model_DEC_Star_DSI
     Public Overrides Function GetXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As String
         Dim xmlBuilder As New XMLBuilder("", IndentSpaces)
 
-        xmlBuilder.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, MdlName))
+        xmlBuilder.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, System.Security.SecurityElement.Escape(MdlName)))
         xmlBuilder.AppendLine()
         xmlBuilder.AddIndentLevel()
 
