@@ -473,7 +473,7 @@ Public Class ECM_Model_MPT_35
                                 As String
 
         Dim xmlBuilder As New XMLBuilder("", IndentSpaces)
-        xmlBuilder.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, MdlName))
+        xmlBuilder.AppendPlainText(String.Format("<motorProgram id=""{0}"" name=""{1}"">", ID.ToString, System.Security.SecurityElement.Escape(MdlName)))
         xmlBuilder.AppendLine()
         xmlBuilder.AddIndentLevel()
         xmlBuilder.AppendXMLElement("publicationStatus", PublicationStatus.ToString)
