@@ -915,7 +915,7 @@ Public Class ECM_Model_DEC_Star_DSI
                 Case "inputfrequency" : InputFrequency = DecodeText(node.InnerText, encodingOn)
                 Case "outputstate" : OutputState = DecodeText(node.InnerText, encodingOn)
                 Case "testmode" : TestMode = DecodeText(node.InnerText, encodingOn)
-                Case "overrides" : LoadOverridesFromXML(node)
+                Case "overrides" : LoadOverridesFromXML(node, encodingOn)
                 Case "t1rotdir" : t1RotDir = DecodeText(node.InnerText, encodingOn)
                 Case "vspdrotdir" : VSpdRotDir = DecodeText(node.InnerText, encodingOn)
                 ' These four values are always decoded, whatever the schema version, matching
@@ -996,17 +996,17 @@ Public Class ECM_Model_DEC_Star_DSI
 
     ''' <summary>
     ''' Replaces all existing overrides. Each child element becomes one Override, even if it lacks
-    ''' attribName or attribValue, and the text is stored as read, without decoding.
+    ''' attribName or attribValue, and the text is decoded when encoded is True.
     ''' </summary>
-    Private Sub LoadOverridesFromXML(ByVal node As System.Xml.XmlNode)
+    Private Sub LoadOverridesFromXML(ByVal node As System.Xml.XmlNode, ByVal encoded As Boolean)
         Dim o As Override
         mOverrides.Clear()
         For Each child As System.Xml.XmlNode In node.ChildNodes
             o = New Override()
             For Each grandChild As System.Xml.XmlNode In child.ChildNodes
                 Select Case grandChild.Name.ToLower
-                    Case "attribname" : o.AttribName = grandChild.InnerText
-                    Case "attribvalue" : o.AttribValue = grandChild.InnerText
+                    Case "attribname" : o.AttribName = DecodeText(grandChild.InnerText, encoded)
+                    Case "attribvalue" : o.AttribValue = DecodeText(grandChild.InnerText, encoded)
                 End Select
             Next grandChild
             mOverrides.Add(o)
