@@ -773,8 +773,8 @@ Public Class ECM_Model_DEC_Star_DSI
     Private Sub WriteContModeToEE()
         Dim tempvar As UserMemory.RegulationMode = CType(GetContMode(ContMode), UserMemory.RegulationMode)
 
-        ' Only CFM writes anything here: it sets Constant_CFM_Mode when Constant_CFM_Mode_Allowed
-        ' is True and clears it otherwise. SPEED leaves Constant_CFM_Mode as it was.
+        ' CFM sets Constant_CFM_Mode when Constant_CFM_Mode_Allowed is True and clears it
+        ' otherwise. Any other mode clears it.
         Select Case tempvar
             Case UserMemory.RegulationMode.CFM
                 If m_EE.Constant_CFM_Mode_Allowed = True Then
@@ -782,6 +782,8 @@ Public Class ECM_Model_DEC_Star_DSI
                 Else
                     m_EE.Constant_CFM_Mode = False
                 End If 'Constant_CFM_Mode_Allowed = True
+            Case Else
+                m_EE.Constant_CFM_Mode = False
         End Select
     End Sub
 
