@@ -1352,26 +1352,26 @@ Public Class ECM_Model_42fr
 
         ' Matching ignores case. Text matching no case leaves the memory value unchanged; the same
         ' rule applies to Input, InputVoltage and Output below.
-        s = SpeedRange.ToLower
+        s = LCase(SpeedRange)
         Select Case s
             Case "low" : eecast.SpeedRange = UserMemory.Speed_Range.Low
             Case "high" : eecast.SpeedRange = UserMemory.Speed_Range.High
         End Select
 
-        s = Me.Input.ToLower
+        s = LCase(Me.Input)
         Select Case s
             Case "ac" : EE.ControlPowerSource = UserMemory.Ctl_Voltage.AC
             Case "dc" : EE.ControlPowerSource = UserMemory.Ctl_Voltage.DC
         End Select
 
-        s = Me.InputVoltage.ToLower
+        s = LCase(Me.InputVoltage)
         Select Case s
             Case "low" : EE.ProgramExpectedInputVoltage = UserMemory.Ctl_Voltage_Level.Low
             Case "high" : EE.ProgramExpectedInputVoltage = UserMemory.Ctl_Voltage_Level.High
             Case "both" : eecast.ProgramExpectedInputVoltage = UserMemory.Ctl_Voltage_Level.Both
         End Select
 
-        s = Me.Output.ToLower
+        s = LCase(Me.Output)
         Select Case s
             Case "output_off" : EE.OutputState = UserMemory.Output_Mode.Output_OFF
             Case "output_blink" : EE.OutputState = UserMemory.Output_Mode.Output_Blink
@@ -1475,7 +1475,7 @@ Public Class ECM_Model_42fr
         If s <> "" Then EE.PWMRotation = RotDir(s)
 
         ' Only "low" and "high", in any case, change the memory value.
-        s = PWMSignalRange.ToLower
+        s = LCase(PWMSignalRange)
         Select Case s
             Case "low" : eecast.PWMFrequencyRange = UserMemory.PWM_Frequency_Range.Low
             Case "high" : eecast.PWMFrequencyRange = UserMemory.PWM_Frequency_Range.High
