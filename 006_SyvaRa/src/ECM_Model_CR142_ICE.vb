@@ -1277,10 +1277,10 @@ Public Class ECM_Model_CR142_ICE
             EE.Horsepower = GetHorsePower(tmpStr)
         End If
 
-        ' SpeedRange, InputVoltage and PWMSignalRange are lower-cased before matching, so they
-        ' must not be Nothing when this runs. Any value other than low or high, including an
-        ' empty one, leaves the chip setting unchanged.
-        tmpStr = Me.SpeedRange.ToLower
+        ' SpeedRange, InputVoltage and PWMSignalRange are lower-cased before matching. Any value
+        ' other than low or high, including an empty one or Nothing, leaves the chip setting
+        ' unchanged.
+        tmpStr = LCase(Me.SpeedRange)
         Select Case tmpStr
             Case "low"
                 DirectCast(EE, UserMemoryCR142ICE).SpeedRange = UserMemory.Speed_Range.Low
@@ -1298,7 +1298,7 @@ Public Class ECM_Model_CR142_ICE
                 EE.ControlPowerSource = UserMemory.Ctl_Voltage.DC
         End Select
 
-        tmpStr = Me.InputVoltage.ToLower
+        tmpStr = LCase(Me.InputVoltage)
         Select Case tmpStr
             Case "low"
                 EE.ProgramExpectedInputVoltage = UserMemory.Ctl_Voltage_Level.Low
@@ -1408,7 +1408,7 @@ Public Class ECM_Model_CR142_ICE
         tmpStr = Me.VSpdRotDir
         If tmpStr <> "" Then EE.PWMRotation = Me.RotDir(tmpStr)
 
-        tmpStr = Me.PWMSignalRange.ToLower
+        tmpStr = LCase(Me.PWMSignalRange)
         Select Case tmpStr
             Case "low"
                 DirectCast(EE, UserMemoryCR142ICE).PWMFrequencyRange = UserMemory.PWM_Frequency_Range.Low
