@@ -1388,7 +1388,7 @@ Public Class ECM_Model_CR142_Lorrovex
         If strTemp <> "" Then EE.Horsepower = GetHorsePower(strTemp)
 
         'Populate model with speed range
-        strTemp = SpeedRange.ToLower
+        strTemp = LCase(SpeedRange)
         ' Speed range text is matched ignoring case. Any value other than low or high leaves
         ' the stored range unchanged.
         Select Case strTemp
@@ -1397,7 +1397,7 @@ Public Class ECM_Model_CR142_Lorrovex
         End Select
 
         'Assign input voltage
-        strTemp = Input.ToLower
+        strTemp = LCase(Input)
         Try
             Select Case strTemp
                 Case "ac" : EE.ControlPowerSource = UserMemory.Ctl_Voltage.AC
@@ -1419,7 +1419,7 @@ Public Class ECM_Model_CR142_Lorrovex
         End If
 
         'Assign Output State non-parametric
-        strTemp = Output.ToLower
+        strTemp = LCase(Output)
         ' Output text other than output_off or output_on, ignoring case, leaves the stored
         ' output state unchanged.
         Select Case strTemp
@@ -1481,7 +1481,7 @@ Public Class ECM_Model_CR142_Lorrovex
         ' The PWM rotation uses the same CW and CCW mapping as the taps.
         strTemp = VSpdRotDir : If strTemp <> "" Then EE.PWMRotation = RotDir(strTemp)
 
-        Select Case PWMSignalRange.ToLower
+        Select Case LCase(PWMSignalRange)
             Case "low"
             Case "high"
         End Select
