@@ -1250,7 +1250,7 @@ Public Class ECM_Model_Xterior
 
         ' Ranges are compared lowercase, so "Low" and "LOW" both match. Other text leaves the
         ' image alone.
-        strTemp = SpeedRange.ToLower()
+        strTemp = LCase(SpeedRange)
         Select Case strTemp
             Case "low" : m_EEX.SpeedRange = UserMemory.Speed_Range.Low
             Case "high" : m_EEX.SpeedRange = UserMemory.Speed_Range.High
@@ -1263,7 +1263,7 @@ Public Class ECM_Model_Xterior
             Case "DC" : m_EE.ControlPowerSource = UserMemory.Ctl_Voltage.DC
         End Select
 
-        strTemp = InputVoltage.ToLower()
+        strTemp = LCase(InputVoltage)
         Select Case strTemp
             Case "low" : m_EE.ProgramExpectedInputVoltage = UserMemory.Ctl_Voltage_Level.Low
             Case "high" : m_EE.ProgramExpectedInputVoltage = UserMemory.Ctl_Voltage_Level.High
@@ -1340,7 +1340,7 @@ Public Class ECM_Model_Xterior
         ' Units are written here and read back at the end, which normalises the DemandUnits field.
         WriteDemandUnitsToEE()
 
-        Select Case PWMSignalRange.ToLower()
+        Select Case LCase(PWMSignalRange)
             Case "low" : m_EEX.PWMFrequencyRange = UserMemory.PWM_Frequency_Range.Low
             Case "high" : m_EEX.PWMFrequencyRange = UserMemory.PWM_Frequency_Range.High
         End Select
