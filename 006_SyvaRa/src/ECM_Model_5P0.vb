@@ -2513,7 +2513,7 @@ Public Class ECM_Model_5P0
 
         'PWM Frequency Range
 
-        Select Case PWMSignalRange.ToLower
+        Select Case LCase(PWMSignalRange)
             ' The match is case-insensitive. Text other than low or high leaves the frequency
             ' range in memory unchanged.
             Case "low"
