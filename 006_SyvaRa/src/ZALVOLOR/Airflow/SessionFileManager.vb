@@ -489,8 +489,7 @@ Public Class SessionFileManager
     Private Function FindValueInString(ByVal findString As String, ByVal value As String) As Boolean
 
         findString = UCase(findString)
-        ' A match at index 0 is not counted.
-        If findString.IndexOf(UCase(value), 1) > 0 Then
+        If findString.IndexOf(UCase(value), 0) >= 0 Then
             Return True
         Else
             Return False
