@@ -472,7 +472,7 @@ Public Class ECM_Archive_Info
                                             Me.FieldType(i16) = CType(faEl.FirstChild.Value, ECM_Archive_Field.ArchiveFieldValueTypes)
                                         End If
                                     Else
-                                        Me.FieldType(i16) = CType(String.Empty, ECM_Archive_Field.ArchiveFieldValueTypes)
+                                        Me.FieldType(i16) = ECM_Archive_Field.ArchiveFieldValueTypes.FixedValue
                                     End If
                                 Case "values"
                                     ' Values are placed by the order of the child elements. An
