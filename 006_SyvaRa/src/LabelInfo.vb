@@ -359,7 +359,7 @@ Public Class LabelInfo
         Do While i <= 4
             field = "PictureFromFile" & i
             With m_LabelInfoHashTable
-                If .Contains(field.ToUpper) Then
+                If .Contains(field.ToUpper) AndAlso m_tbl.Columns.Contains(field) Then
                     m_tbl.Rows(0).Item(field) = .Item(field.ToUpper)
                 End If
             End With
