@@ -167,7 +167,7 @@ Public Class Profile5P0
                 PathAndFileName &= "." & ProfileFileType
             End If
 
-            Dim strm As New System.IO.StreamWriter(PathAndFileName)
+            Using strm As New System.IO.StreamWriter(PathAndFileName)
 
             Doc.AppendPlainText("<?xml version=""1.0""?>")
             Doc.AppendLine()
@@ -181,6 +181,7 @@ Public Class Profile5P0
 
             strm.Write(Doc)
             strm.Close()
+            End Using
         Catch ex As Exception
             ' The original exception is not kept as InnerException. Only its message and stack
             ' trace survive, as text.
@@ -565,7 +566,7 @@ Partial Public Class ProfileCollection5P0
                 PathAndFileName &= "." & ProfileFileType
             End If
 
-            Dim strm As New System.IO.StreamWriter(PathAndFileName)
+            Using strm As New System.IO.StreamWriter(PathAndFileName)
 
             Doc.AppendPlainText("<?xml version=""1.0""?>")
             Doc.AppendLine()
@@ -579,6 +580,7 @@ Partial Public Class ProfileCollection5P0
 
             strm.Write(Doc)
             strm.Close()
+            End Using
 
         Catch ex As Exception
             ' The original exception is not kept as InnerException. Only its message and stack
