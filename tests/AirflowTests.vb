@@ -60,4 +60,21 @@ Public Class AirflowTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub KFixFileImportsItsConstantsAndPoints()
+        Dim file As String = Path.GetTempFileName()
+        Try
+            IO.File.WriteAllLines(file, {"Blower 1", "1000", "A1 = 1.5 A2 = 0.5 A3 = 0.25 A4 = 1.0", "RPM, Torque, CFM, Color", "800, 0.5, 600, 12", "900, 0.6, 705"})
+
+            Dim st As SessionStep = New SessionFileManager().Import_KFixFile(file).SessionSteps(0)
+
+            Assert.Equal(1.5, st.OriginalConstants.A1)
+            Assert.Equal(2, st.OriginalPoints.Count)
+            Assert.Equal(705.0, st.OriginalPoints(1).ActualAirflow)
+            Assert.Equal(System.Drawing.Color.Black.ToArgb(), st.OriginalPoints(1).Color.ToArgb())
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
 End Class
