@@ -2024,7 +2024,7 @@ Write_Mem:
 
                 ' let's now write the program
                 Try
-                    Dim objWriter As New System.IO.StreamWriter(myFileStream)
+                    Using objWriter As New System.IO.StreamWriter(myFileStream)
                     ' Write the program version
                     objWriter.WriteLine("2.3")
                     ' Let's now write the number of memory bytes 
@@ -2041,6 +2041,7 @@ Write_Mem:
                         counter = counter + 1
                     End While
                     objWriter.Close()
+                    End Using
                 Catch ex As System.IO.IOException
                     ' Create error variables.
                     m_Status_Code = 350
