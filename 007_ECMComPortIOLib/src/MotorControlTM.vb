@@ -138,7 +138,7 @@ Public Class MotorControlTM
             ' Else branch and yields 0.
             _demand = Convert.ToSingle((CFMValue / _maxAirflow) * 100)
         Else
-            _demand = 0
+            _demand = If(_maxAirflow > 0, 100, 0)
         End If
 
         '3. If the motor was already running, the new demand needs to be 
