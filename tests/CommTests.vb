@@ -175,9 +175,10 @@ Public Class CommTests
     ''' <summary>
     ''' A program byte stream for the X13 path of ECMProgramMgr: header fields (cable pattern,
     ''' firmware, MPT, base address, length, checksum blocks of the X13 map, serial and
-    ''' programmed-by offsets), then map rows "hh:ll:mask:value".
+    ''' programmed-by offsets), then map rows "hh:ll:mask:value". With mapTypes, a version 1 stream
+    ''' for those memory map types, one base address for each.
     ''' </summary>
-    Private Shared Function X13ByteStream() As String
+    Private Shared Function X13ByteStream(Optional ByVal mapTypes As String = "") As String
         Dim header(29) As String
         header(0) = "N"
         header(1) = "0:1;10"
@@ -189,6 +190,11 @@ Public Class CommTests
         header(24) = "00:25,00:49,01:04"
         header(25) = "00:10"
         header(26) = "00:16"
+        If mapTypes <> "" Then
+            header(12) = String.Join(",", Enumerable.Repeat("28:00", mapTypes.Split(","c).Length))
+            header(27) = mapTypes
+            header(28) = "1"
+        End If
         Return String.Join("|", header) & "*00:05:FF:07|00:06:0F:03"
     End Function
 
@@ -211,6 +217,19 @@ Public Class CommTests
         Assert.Equal((inMotor.ByteValueAt(6) And &HF0) Or 3, CInt(readBack.ByteValueAt(6)))
         Assert.Equal(8, readBack.ByteValueAt("_nvProgBy"))
         Assert.True(readBack.Checksums_OK)
+    End Sub
+
+    <Fact>
+    Public Sub ProgramManagerProgramsAMotorOfALaterListedMapType()
+        Dim inMotor As UserMemory = Image(UserMemory.ProductTypes.X13, 9)
+        inMotor.RecalculateStoredChecksums()
+        m_device.Start("X13", PORT, motFile:=MotFile(inMotor))
+
+        ' The motor's map type 2 is listed second; the one MPT offset serves every map type.
+        Dim mgr As New ECMProgramMgr()
+        mgr.RecoveryPath = Path.GetTempPath()
+        mgr.ComPort = CShort(PORT)
+        Assert.True(mgr.ProgramMotor(X13ByteStream("5,2")), mgr.Status_String)
     End Sub
 
     <Fact>
