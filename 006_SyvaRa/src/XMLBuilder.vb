@@ -50,8 +50,7 @@ Public Class XMLBuilder
     End Sub
     Public Sub AppendXMLElement(ByVal name As String, ByVal value As String)
         _xmlString.Append(" "c, _indent)
-        ' Name and value are written verbatim, so value must already be XML-escaped.
-        _xmlString.AppendFormat("<{0}>{1}</{0}>", name, value)
+        _xmlString.AppendFormat("<{0}>{1}</{0}>", name, System.Security.SecurityElement.Escape(value))
         _xmlString.AppendLine()
     End Sub
     Public Sub AppendXMLOpenElement(ByVal name As String)
