@@ -199,6 +199,24 @@ Public Class ProgramJobTests
     End Sub
 
     <Fact>
+    Public Sub ProgramsFoundTwiceInSubFoldersAreNotListed()
+        OnUiThread(Sub()
+            WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1", "Blower 2")
+            Dim appFile As String = Path.Combine(m_folder, "Blowers." & ECM_Application.AppFileType)
+            Directory.CreateDirectory(Path.Combine(m_folder, "Old"))
+            File.Copy(appFile, Path.Combine(m_folder, "Old", Path.GetFileName(appFile)))
+            ProgramGlobals.Settings.INCLUDE_SUB_FOLDERS = True
+
+            Using AnswerMessageBoxes()
+                SelectProgram("Blowers~Blower 1")
+            End Using
+
+            Assert.Equal(0, Member(Of ComboBox)(m_form, "cboProgram").Items.Count)
+            Assert.False(ProgramGlobals.Settings.INCLUDE_SUB_FOLDERS)
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub LinkModeProcessesOneLinkModeFile()
         OnUiThread(Sub()
             WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
