@@ -217,6 +217,23 @@ Public Class ProgramJobTests
     End Sub
 
     <Fact>
+    Public Sub FieldAdjustProgramIsRefusedOnAMotorWithoutAdjustMode()
+        OnUiThread(Sub()
+            Dim program As New UserMemory_MPT_29()
+            program.ByteValueAt("_nvFeatureSet") = &HFF
+            program.SetFieldAdjustableTaps(True)
+            SetMember(m_form, "MtrPgm", New ECM_Model_MPT_29(program))
+            Dim motor As New UserMemory_MPT_29()
+            motor.ByteValueAt("_nvFeatureSet") = &HDF ' all but field adjust
+            SetMember(m_form, "UserMemoryMotor", motor)
+
+            Using AnswerMessageBoxes()
+                Assert.False(CBool(CallMember(m_form, "EnsureControlMode", "", "")))
+            End Using
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub LinkModeProcessesOneLinkModeFile()
         OnUiThread(Sub()
             WriteApplication("Blowers", UserMemory.ProductTypes.X13, "Blower 1")
