@@ -128,7 +128,6 @@ Partial Public Class ReportBase
     End Property
 
 
-    Private _PageSize As New SizeF(8.5, 11.0)
     Public Property PageSize() As SizeF
         Get
             ' Returns 0x0 when no drawing is attached.
