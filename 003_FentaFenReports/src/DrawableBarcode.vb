@@ -504,19 +504,15 @@ Public Class DrawableBarcode
             SF.LineAlignment = StringAlignment.Near
             SF.Trimming = StringTrimming.Character
             Dim errFont As New Font("Tahoma", 12, FontStyle.Regular)
-            Dim taille = g.MeasureString(strError, errFont, New PointF(0.0F, 0.0F), SF)
-            Dim Pen1 As New SolidBrush(Color.Black)
-
-            ' Just show the bounding box.
-            Dim BoundingBox = Me.GetBoundsF()
+            Dim errBrush As New SolidBrush(Color.Black)
 
             ' rotate
             Dim gs As GraphicsState = g.Save()
             g.TranslateTransform(Math.Min(X1, X2), Math.Min(Y1, Y2))
             g.RotateTransform(Rotation)
-            g.DrawString(strError, errFont, Pen1, 0, 0, SF)
+            g.DrawString(strError, errFont, errBrush, 0, 0, SF)
             g.Restore(gs)
-            Pen1.Dispose()
+            errBrush.Dispose()
             errFont.Dispose()
             SF.Dispose()
         Finally
