@@ -279,7 +279,6 @@ Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, Optional ByVal Dra
         Return
     End If
 
-    Dim bFittedInBox As Boolean = True
     Dim sf As New System.Drawing.StringFormat()
     sf.Alignment = StringAlignment.Near
     sf.LineAlignment = StringAlignment.Near
@@ -339,12 +338,10 @@ Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, Optional ByVal Dra
 
     Dim sizeF As System.Drawing.SizeF
     If Me.WordWrap Then
-        ' A box past MaxWidth, or with X2 = 0, wraps to the remaining space and is marked as not
-        ' fitted. Otherwise the text wraps within the box width plus 5 pixels, so X1 = 100 and X2
-        ' = 250 wrap at 155.
+        ' A box past MaxWidth, or with X2 = 0, wraps to the remaining space. Otherwise the text
+        ' wraps within the box width plus 5 pixels, so X1 = 100 and X2 = 250 wrap at 155.
         If Me.X2 > Me.MaxWidth OrElse Me.X2 = 0 Then
             sizeF = g.MeasureString(Me.Text, Me.Font, CType(Me.MaxWidth - Me.X1, Integer))
-            bFittedInBox = False
         Else
             sizeF = g.MeasureString(Me.Text, Me.Font, CType(Me.X2 - Me.X1 + 5, Integer))
         End If
@@ -375,11 +372,7 @@ Public Overrides Sub Draw(ByVal g As System.Drawing.Graphics, Optional ByVal Dra
 
 
     If Me.WordWrap Then
-        If bFittedInBox Then
-            g.DrawString(Me.Text, Me.Font, brush, New System.Drawing.RectangleF(0, 0, sizeF.Width, sizeF.Height), sf)
-        Else
-            g.DrawString(Me.Text, Me.Font, brush, New System.Drawing.RectangleF(0, 0, sizeF.Width, sizeF.Height), sf)
-        End If
+        g.DrawString(Me.Text, Me.Font, brush, New System.Drawing.RectangleF(0, 0, sizeF.Width, sizeF.Height), sf)
     Else
         g.DrawString(Me.Text, Me.Font, brush, 0, 0, sf)
     End If
