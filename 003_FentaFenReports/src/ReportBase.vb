@@ -1188,13 +1188,13 @@ Partial Public Class ReportBase
 
         ' The lock uses the bitmap's own pixel format, so the byte layout below depends on how the
         ' bitmap was created.
-        Dim bmDate As BitmapData = bmpImage.LockBits(rBox, ImageLockMode.ReadWrite, bmpImage.PixelFormat)
+        Dim bmData As BitmapData = bmpImage.LockBits(rBox, ImageLockMode.ReadWrite, bmpImage.PixelFormat)
 
-        Dim iPtr As IntPtr = bmDate.Scan0 '//Get the address of the first line
+        Dim iPtr As IntPtr = bmData.Scan0 '//Get the address of the first line
 
         ' Stride is negative for bottom-up bitmaps, so its absolute value is used. The count
         ' includes any row padding.
-        Dim numBytes As Integer = Math.Abs(bmDate.Stride) * bmpImage.Height
+        Dim numBytes As Integer = Math.Abs(bmData.Stride) * bmpImage.Height
         Dim imageBytes(numBytes - 1) As Byte
 
         '//Copy original pixel data
@@ -1222,12 +1222,12 @@ Partial Public Class ReportBase
 
         '//Unlock the original bits and dispose
 
-        bmpImage.UnlockBits(bmDate)
+        bmpImage.UnlockBits(bmData)
 
 
         imageBytes = Nothing
         iPtr = Nothing
-        bmDate = Nothing
+        bmData = Nothing
         rBox = Nothing
     End Sub
 

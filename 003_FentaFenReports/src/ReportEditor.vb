@@ -301,8 +301,8 @@ Imports System.IO
             TextEditorSizer.Location = NewTextEdOrigin
 
             Dim NewSize As Single = TextEditor.Font.Size * ScaleCorrection
-            Dim FontTide As Font = TextEditor.Font
-            Dim NewFont = New Font(FontTide.FontFamily, NewSize, FontTide.Style, FontTide.Unit)
+            Dim OldFont As Font = TextEditor.Font
+            Dim NewFont = New Font(OldFont.FontFamily, NewSize, OldFont.Style, OldFont.Unit)
 
             TextEditor.Font = NewFont
             TextEditorSizer.Font = NewFont
@@ -1069,13 +1069,13 @@ Imports System.IO
             Else
                 ' Diagonal snaps put the same offset on both axes. For example, a length of 100
                 ' gives about 70.7 on X and on Y.
-                Dim ponderSide = length * Math.Sin(45 * Math.PI / 180)
+                Dim diagonalOffset = length * Math.Sin(45 * Math.PI / 180)
                 If IsPointOne Then
-                    line.X1 = CSng(StaticPoint.X + ponderSide * xSign)
-                    line.Y1 = CSng(StaticPoint.Y + ponderSide * ySign)
+                    line.X1 = CSng(StaticPoint.X + diagonalOffset * xSign)
+                    line.Y1 = CSng(StaticPoint.Y + diagonalOffset * ySign)
                 Else
-                    line.X2 = CSng(StaticPoint.X + ponderSide * xSign)
-                    line.Y2 = CSng(StaticPoint.Y + ponderSide * ySign)
+                    line.X2 = CSng(StaticPoint.X + diagonalOffset * xSign)
+                    line.Y2 = CSng(StaticPoint.Y + diagonalOffset * ySign)
                 End If
             End If
         End If
@@ -1126,8 +1126,8 @@ Imports System.IO
             If EditingText Then
                 TextEditor.ForeColor = doubleClickDrawable.ForeColor
                 Dim c As New Point(CInt(doubleClickDrawable.X1 / PageScale), CInt(doubleClickDrawable.Y1 / PageScale))
-                Dim NowhereSpecific As Point = Me.CanvasToWindowPoint(c)
-                MoveTextEditor(NowhereSpecific.X, NowhereSpecific.Y)
+                Dim EditorPoint As Point = Me.CanvasToWindowPoint(c)
+                MoveTextEditor(EditorPoint.X, EditorPoint.Y)
                 SizeTextEditor()
 
                 Drawing.Remove(doubleClickDrawable)
