@@ -516,8 +516,7 @@ Public Class Command
             If Me.CommandMode = CommandModes.Receive Then
                 ' Only the clone's byte definitions are read. Argument values are written back to
                 ' this command's own Arguments.
-                Dim c As New Command
-                c = CType(Me.Clone(), Command)
+                Dim c As Command = CType(Me.Clone(), Command)
 
                 For Each bd As ByteDefinition In c.ByteDefinintions
                     If bd.ByteType = ByteDefinition.ByteTypes.ReceiveValue Then

@@ -236,8 +236,7 @@ Namespace ZALVOLOR.Math
                 gran = gran * 16
             Loop
 
-            Dim remain As Integer = 0
-            remain = gran - byteMask
+            Dim remain As Integer = gran - byteMask
             Return (CInt(number + remain / 2) And byteMask)
         End Function
 
