@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Runtime.Serialization.Formatters.Binary
-Imports System.Globalization
 Imports System.Xml.Serialization
 
 ''' <summary>

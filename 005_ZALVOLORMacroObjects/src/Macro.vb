@@ -1,5 +1,4 @@
 Imports System.Xml.Serialization
-Imports System.Globalization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 ''' <summary>
