@@ -1680,8 +1680,7 @@ Public Class UserMemory42fr
          Return value
       Else
          Dim demandInBaseUnits As Single = ConvertDemandToBaseUnits(value, fromUnits)
-         Dim tmp = ConvertDemandFromBaseUnits(demandInBaseUnits, toUnits)
-         Return tmp
+         Return ConvertDemandFromBaseUnits(demandInBaseUnits, toUnits)
       End If
    End Function
 
