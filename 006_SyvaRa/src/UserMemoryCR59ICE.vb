@@ -471,7 +471,6 @@ Public Class UserMemoryCR59ICE
             ElseIf Me.ByteValueAt("_nvSpd1") <> 0 Then
                 Return 1
             Else
-                Dim x As Byte = Me.ByteValueAt("_nvSpd0")
                 Return 0
             End If
         End Get
