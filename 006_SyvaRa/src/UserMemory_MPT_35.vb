@@ -40,22 +40,22 @@ Public Class UserMemory_MPT_35
     'MPT's stored the full-output-torque in the lookup table.
     'This function simulates the old table.
     Public Overrides Function GetFullOutputTorque() As Double
-        Dim hp3 As Double
+        Dim torque As Double
 
         ' An unlisted horsepower gives 0 torque.
         Select Case Horsepower
             Case UserMemory.HP.One
-                hp3 = 80
+                torque = 80
             Case UserMemory.HP.ThreeQuarterSpecial
-                hp3 = 60
+                torque = 60
             Case UserMemory.HP.OneHalf
-                hp3 = 40
+                torque = 40
             Case UserMemory.HP.OneThird
-                hp3 = 27
+                torque = 27
             Case Else
-                hp3 = 0
+                torque = 0
         End Select
-        Return hp3
+        Return torque
     End Function
 
     Overrides ReadOnly Property MotorProductType() As UserMemory.ProductTypes
