@@ -2226,13 +2226,13 @@ Public Class ECM_Model_2P3
             Case "ONEFIFTH"
                 Return CShort(UserMemory.HP.OneFifth)
             Case "ONETHIRD"
-                Return Convert.ToInt16(3)
+                Return CShort(UserMemory.HP.OneThird)
             Case "ONEHALF"
-                Return Convert.ToInt16(4)
+                Return CShort(UserMemory.HP.OneHalf)
             Case "THREEQUARTER"
-                Return Convert.ToInt16(5)
+                Return CShort(UserMemory.HP.ThreeQuarter)
             Case "ONE"
-                Return Convert.ToInt16(6)
+                Return CShort(UserMemory.HP.One)
             Case Else
                 Throw New ComponentModel.InvalidEnumArgumentException()
         End Select
