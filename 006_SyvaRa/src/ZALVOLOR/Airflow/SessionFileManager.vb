@@ -23,14 +23,13 @@ Public Class SessionFileManager
     ''' returns, which is not guaranteed to be sorted.
     ''' </summary>
     Public Function GetSessionInfos(ByVal directory As String) As ArrayList
-        Dim FileList As ArrayList = New ArrayList()
+        Dim FileList As ArrayList
         Dim SessionInfos As ArrayList = New ArrayList()
         Dim si As SessionInfo
 
         FileList = ListFileNames(directory)
 
         For ct As Integer = 0 To FileList.Count - 1
-            si = New SessionInfo()
             si = GetSessionInfoFromFile(CType(FileList(ct), String))
             SessionInfos.Add(si)
         Next
@@ -254,7 +253,7 @@ Public Class SessionFileManager
         Try
             Dim DirectoryInfo As DirectoryInfo = New DirectoryInfo(directory)
             For Each s As FileInfo In DirectoryInfo.GetFiles("*." & FileExt)
-                FileNames.Add((s.FullName))
+                FileNames.Add(s.FullName)
             Next
             Return FileNames
         Catch ex As Exception
