@@ -313,7 +313,7 @@ Public Class ECM_Archive_Info
         For index As Int16 = 0 To 15
             ' if field value is 255, return null value
             If Byte.TryParse(FieldValue(fieldIdx, index), bVal) Then
-                sb.Append(Format(Convert.ToByte(bVal), "X").PadLeft(2, "0"c))
+                sb.Append(Format(bVal, "X").PadLeft(2, "0"c))
                 If bVal <> 255 Then foundVal = True
             Else
                 sb.Append("FF")
