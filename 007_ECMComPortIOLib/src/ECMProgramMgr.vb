@@ -3063,14 +3063,14 @@ Write_Mem:
 
         ' The checksum count comes from UserMemoryX13.NumberOfChecksums, not from the stream, so
         ' each selected group needs at least that many entries. CrossProgrammingArray and
-        ' MemoryMapArray hold the checksum locations; ChldSumStartAddrArray and ChkSumAddrArray
+        ' MemoryMapArray hold the checksum locations; ChkSumStartAddrArray and ChkSumAddrArray
         ' hold the block starts. No exception is caught here, so a missing entry throws out to
         ' CheckControl and ends as status 350.
         Dim chk0 As Byte
         Dim chk1 As Byte
         Dim MemoryMapArray() As String = Nothing
         Dim CrossProgrammingArray() As String = Nothing
-        Dim ChldSumStartAddrArray() As String = Nothing
+        Dim ChkSumStartAddrArray() As String = Nothing
         Dim ChkSumAddrArray() As String = Nothing
 
         Dim BlockStart, BlockEnd As Short
@@ -3087,7 +3087,7 @@ Write_Mem:
             Return False
         End If
         ' Retrieve block start addresses.
-        If (DecodeLine(m_HeaderValueArray(ByteStream.ChecksumBlockStartAddress).ToString.Trim(), ChldSumStartAddrArray, m_DelimCharCrossProgramming)) Then
+        If (DecodeLine(m_HeaderValueArray(ByteStream.ChecksumBlockStartAddress).ToString.Trim(), ChkSumStartAddrArray, m_DelimCharCrossProgramming)) Then
         Else
             ' Bad news.
             SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse checksum block start address data from byte stream.")
@@ -3110,7 +3110,7 @@ Write_Mem:
             Return False
         End If
         ' Decode the checksum block start addresses from the CheckSumStartAddress Array
-        If (DecodeLine(ChldSumStartAddrArray(intMapTypeIndex), ChkSumAddrArray, m_DelimCharSet)) Then
+        If (DecodeLine(ChkSumStartAddrArray(intMapTypeIndex), ChkSumAddrArray, m_DelimCharSet)) Then
         Else
             ' Bad news.
             SetProgrammingError(320, MELVAVELErrorMessage.ErrorMessageCategory.None, "Could not parse checksum block start addresses from checksum block start address data in the byte stream.")
@@ -3296,7 +3296,7 @@ Write_Mem:
         ' as code 25.
         On Error GoTo ErrorCheck
 
-        Dim sZeroOne As Byte()
+        Dim readReply As Byte()
 
         Dim j As Integer
         Dim k As Integer
@@ -3307,7 +3307,7 @@ Write_Mem:
         Dim spareSumCheckHigh As Short
         Dim xorMismatch As Short
 
-        Dim shpeE22c_Ptr As Integer
+        Dim replyIndex As Integer
 
         Dim blnOn As Boolean = False
 
@@ -3380,8 +3380,8 @@ CONT_MODE1:
             If sErrMsg = "" Then
 CONT_MODE2:
                 sErrMsg = ""
-                sZeroOne = refCommManager.TIB_Uppercase_R_Command(0, &H80)
-                If (sZeroOne Is Nothing) Then
+                readReply = refCommManager.TIB_Uppercase_R_Command(0, &H80)
+                If (readReply Is Nothing) Then
                     ' No.
                     sErrMsg = "Cannot change to read mode"
                 End If
@@ -3413,8 +3413,8 @@ CONT_MODE2:
         ' Copies reply bytes 3..130 and, in the same pass, notes whether all of them are 0x00 or
         ' all are 0xFF.
         For j = 0 To 127
-            shpeE22c_Ptr = j + 3
-            byArray(j) = sZeroOne(shpeE22c_Ptr)
+            replyIndex = j + 3
+            byArray(j) = readReply(replyIndex)
 
             If byArray(j) <> 0 Then bAll00 = False
             If byArray(j) <> 255 Then bAllFF = False
@@ -3494,7 +3494,7 @@ leave:
 
         On Error GoTo ErrorCheck
 
-        Dim sZeroOne As Byte()
+        Dim readReply As Byte()
 
         Dim j As Integer
         Dim k As Integer
@@ -3585,8 +3585,8 @@ CONT_MODE1:
 
             'Verify the EEPROM data.
             sErrMsg = ""
-            sZeroOne = refCommManager.TIB_Uppercase_R_Command(0, &H80)
-            If (sZeroOne Is Nothing) Then
+            readReply = refCommManager.TIB_Uppercase_R_Command(0, &H80)
+            If (readReply Is Nothing) Then
                 ' No
                 sErrMsg = "Error sending read command to verify memory write"
             End If
@@ -3596,7 +3596,7 @@ CONT_MODE1:
             sErrMsg = ""
             For j = 0 To 127
                 k = j + 3 'localindex
-                If byArray(j) <> sZeroOne(k) Then
+                If byArray(j) <> readReply(k) Then
                     sTestArray = "(" + LTrim(Str(j)) + "," + LTrim(Str(vspos)) + "), "
                     sErrMsg = sErrMsg + sTestArray
                 End If
