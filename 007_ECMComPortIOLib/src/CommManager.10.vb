@@ -354,19 +354,19 @@ Partial Public Class CommManager
 #End Region
     Public Function SetRegModeTM(ByVal regMode As SyvaRa.UserMemory.RegulationMode) As Boolean
         'straight 32 bit register write Variables
-        Dim strSubRegConfig As Byte = &H0
+        Dim regConfig As Byte = &H0
         Dim nRegConfig As Byte
 
         ' Regulation Mode straight 32-bit register
         Const btRegIdReg1 As Byte = &HB
 
-        If Not RequestRAMByteTM(btRegIdReg1, strSubRegConfig) Then
+        If Not RequestRAMByteTM(btRegIdReg1, regConfig) Then
             Return False
         End If
         ' &HE7 clears bits 3 and 4 and keeps every other bit. Speed then sets bit 3 and torque
         ' sets bit 4, so &H1F becomes &H07 and then &H0F for speed. The write below only happens
         ' when this changes the byte.
-        nRegConfig = strSubRegConfig And &HE7
+        nRegConfig = regConfig And &HE7
         Select Case regMode
             Case SyvaRa.UserMemory.RegulationMode.SPEED
                 nRegConfig = nRegConfig Or &H8
@@ -378,7 +378,7 @@ Partial Public Class CommManager
         End Select
 
         'Now write the new value only if it is different from the original
-        If strSubRegConfig <> nRegConfig AndAlso Not SetRAMByteTM(btRegIdReg1, CByte(nRegConfig)) Then
+        If regConfig <> nRegConfig AndAlso Not SetRAMByteTM(btRegIdReg1, CByte(nRegConfig)) Then
             Return False
         End If
 
