@@ -447,9 +447,6 @@ Partial Public Class CommManager
         Dim cmdOp As Protocol_V1.t_commands = Protocol_V1.t_commands.Request_Temperature_Measurement
         Dim buffer(0 To 256) As Byte
 
-        Dim iTemp As Integer
-        Dim C As Single
-
         ' Use the PI passthrough buffer mode to send messages to the controller
         If Connected = False Then
             ConnectToPI(True, False)
@@ -467,9 +464,7 @@ Partial Public Class CommManager
             LogFalse("Request Temperature Failure")
             Return 0
         Else
-            iTemp = CInt(((CInt(RcvBuf(5)) << 8 Or RcvBuf(4)) + 1070) / 353.08)
-            C = iTemp
-            Return C
+            Return CInt(((CInt(RcvBuf(5)) << 8 Or RcvBuf(4)) + 1070) / 353.08)
         End If
     End Function
 
