@@ -152,10 +152,10 @@ Partial Public Class frmMain
                 If Not SingleInstance.Acquire() Then
                     ' Send Windows message to restore/activate the existing instance
 #Region "v6.15.253.0"
-                    ' 65535 is HWND_BROADCAST (0xFFFF), so every top-level window gets WM_SHOW_FP.
+                    ' HWND_BROADCAST sends WM_SHOW_FP to every top-level window.
                     ' Only the running copy's WndProc acts on it. Environment.Exit ends the
                     ' process at once, so the Exit Sub below never runs.
-                    NativeMethods.PostMessage(CType(65535, System.IntPtr), NativeMethods.WM_SHOW_FP, System.IntPtr.Zero, System.IntPtr.Zero)
+                    NativeMethods.PostMessage(New IntPtr(NativeMethods.HWND_BROADCAST), NativeMethods.WM_SHOW_FP, System.IntPtr.Zero, System.IntPtr.Zero)
                     Environment.Exit(0)
 #End Region '"v6.15.253.0"
                     Exit Sub 'Not strictly necessary (supposed to be unreachable)
