@@ -185,16 +185,16 @@ Public Class ProgramData
         If (conn.State <> ConnectionState.Open) Then conn.Open()
 
 
-        Dim comand As New OdbcCommand("SELECT m.MODEL_NUMBER " & _
+        Dim command As New OdbcCommand("SELECT m.MODEL_NUMBER " & _
         "FROM FAN.MOTOR_TABLE_29_39 m, FAN.ECM_PROGRAM_TABLE p WHERE p.GUID=m.GUID AND p.APPLICATION_ID " & _
         "IN (SELECT APPLICATION_ID FROM FAN.ECM_APPLICATION_TABLE WHERE APPLICATION_NAME=? AND CUSTOMER=?)", conn)
         ' A Nothing argument is replaced with an empty string so the parameter always carries a
         ' value.
-        comand.Parameters.AddWithValue("@APPLICATION_NAME", If(appName, String.Empty))
-        comand.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
+        command.Parameters.AddWithValue("@APPLICATION_NAME", If(appName, String.Empty))
+        command.Parameters.AddWithValue("@CUSTOMER", If(customer, String.Empty))
 
 
-        Dim adapter As New OdbcDataAdapter(comand)
+        Dim adapter As New OdbcDataAdapter(command)
         Dim ds As New DataSet
         ' The result holds one MODEL_NUMBER column, with one row for each motor row whose GUID
         ' belongs to a program of any application with this name and customer.
