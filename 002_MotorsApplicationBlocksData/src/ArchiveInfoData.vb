@@ -24,8 +24,8 @@ Public Class ArchiveInfoData
     Public Shared Sub SelectAll(ByVal ds As DataSet, ByVal conn As OdbcConnection)
         ' The connection is opened if needed and left open, so the caller still owns closing it.
         If conn.State <> ConnectionState.Open Then conn.Open()
-        Dim sp As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
-        sp.Fill(ds, ARCHIVE_INFO_TABLE)
+        Dim adapter As New OdbcDataAdapter(SELECT_ALL_SQL, conn)
+        adapter.Fill(ds, ARCHIVE_INFO_TABLE)
         ' The key is set after Fill because the adapter creates the table on first use. Later
         ' fills into the same dataset merge rows by (GUID, FIELD_ID) instead of adding duplicates.
         ds.Tables(ARCHIVE_INFO_TABLE).PrimaryKey = New DataColumn() {ds.Tables(ARCHIVE_INFO_TABLE).Columns("GUID"), _
@@ -36,8 +36,8 @@ Public Class ArchiveInfoData
         If conn.State <> ConnectionState.Open Then conn.Open()
         Dim cmd As New OdbcCommand(SELECT_BY_GUID_SQL, conn)
         cmd.Parameters.AddWithValue("@GUID", guid)
-        Dim sp As New OdbcDataAdapter(cmd)
-        sp.Fill(ds, ARCHIVE_INFO_TABLE)
+        Dim adapter As New OdbcDataAdapter(cmd)
+        adapter.Fill(ds, ARCHIVE_INFO_TABLE)
         ' Rows from repeated calls with different GUIDs accumulate in one table under the same
         ' composite key.
         ds.Tables(ARCHIVE_INFO_TABLE).PrimaryKey = New DataColumn() {ds.Tables(ARCHIVE_INFO_TABLE).Columns("GUID"), _
