@@ -179,8 +179,8 @@ Public Class PgmFieldsData
   ''' key that is not in the table is returned unchanged, so names already in stored form pass
   ''' through.
   ''' </summary>
-  Public Shared Function GetFieldName(ByVal fieldName As String) As String
-    ' GetFieldName2 holds the reverse of this table, so an entry added here needs its partner
+  Public Shared Function GetFieldName(ByVal fieldKey As String) As String
+    ' GetFieldKey holds the reverse of this table, so an entry added here needs its partner
     ' there. Taps 6 to 8 have no off-delay entry.
     Dim d As New Dictionary(Of String, String)
     d.Add("operatingmode", "OPERATING_MODE")
@@ -240,9 +240,9 @@ Public Class PgmFieldsData
     d.Add("rescuemodespeed", "RESCUE_MODE_SPEED")
 
     Try
-      GetFieldName = d(fieldName)
+      GetFieldName = d(fieldKey)
     Catch ex As Exception
-      GetFieldName = fieldName
+      GetFieldName = fieldKey
     End Try
 
   End Function
@@ -251,7 +251,7 @@ Public Class PgmFieldsData
   ''' The reverse of GetFieldName: converts a stored field name into its short key, and returns
   ''' unknown names unchanged.
   ''' </summary>
-  Public Shared Function GetFieldName2(ByVal fieldName As String) As String
+  Public Shared Function GetFieldKey(ByVal fieldName As String) As String
     Dim d As New Dictionary(Of String, String)
     d.Add("OPERATING_MODE", "operatingmode")
     d.Add("BRAKING_FLAG", "braking")
@@ -310,9 +310,9 @@ Public Class PgmFieldsData
     d.Add("RESCUE_MODE_SPEED", "rescuemodespeed")
 
     Try
-      GetFieldName2 = d(fieldName)
+      GetFieldKey = d(fieldName)
     Catch ex As Exception
-      GetFieldName2 = fieldName
+      GetFieldKey = fieldName
     End Try
 
   End Function
