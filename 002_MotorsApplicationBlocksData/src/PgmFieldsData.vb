@@ -111,8 +111,7 @@ Public Class PgmFieldsData
     Dim id As Integer = -1
     ' The existence check, the new ID, the definition insert and the value insert all use the same
     ' transaction, so the value insert can see a definition created earlier in this call.
-    Dim defIdExists As Boolean = DefinitionIDExists(row, conn, trans)
-    If Not defIdExists Then
+    If Not DefinitionIDExists(row, conn, trans) Then
       id = GetNextID(row, conn, trans)
       Dim dt As New DataTable("FIELD_VALUES")
       dt.Columns.Add("GUID", GetType(System.String))
