@@ -112,9 +112,8 @@ Public Class ProgramData
         ' The connection is opened only when it is not already open, and it is left open on
         ' return.
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim adapter As OdbcDataAdapter = GetDataAdapter(conn)
         ' Fill adds rows to the named table, creating it if the DataSet does not have it yet.
-        adapter.Fill(ds, PROGRAM_TABLE_NAME)
+        GetDataAdapter(conn).Fill(ds, PROGRAM_TABLE_NAME)
 
         'Set the primary key (in the DataSet)
         ds.Tables(PROGRAM_TABLE_NAME).PrimaryKey = New DataColumn() {ds.Tables(PROGRAM_TABLE_NAME).Columns("GUID")}
@@ -394,9 +393,7 @@ Public Class ProgramData
     ''' </summary>
     Public Shared Sub Update(ByVal dt As DataTable, ByVal conn As OdbcConnection)
         If (conn.State <> ConnectionState.Open) Then conn.Open()
-        Dim adapter As OdbcDataAdapter = GetDataAdapter(conn)
-
-        adapter.Update(dt)
+        GetDataAdapter(conn).Update(dt)
     End Sub
 
     ''' <summary>
