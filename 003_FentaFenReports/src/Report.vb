@@ -82,7 +82,7 @@ Public Class Report
             ' Every length in the layout is in twips, 1440 to the inch, so 4320 becomes 3
             ' inches. Drawables later multiply inches by 96 to get pixels, so 3 inches gives
             ' 288.
-            Dim nPixelsPerInch As Double = CDbl(1440)
+            Dim nTwipsPerInch As Double = CDbl(1440)
             Dim height As Double
             Dim width As Double
 
@@ -106,18 +106,18 @@ Public Class Report
             If layout.GetElementsByTagName("CustomWidth").Count > 0 Then
                 ' CustomWidth wins over Width, and CustomHeight over Height. If neither is
                 ' present, the size stays 0.
-                width = Double.Parse(layout.GetElementsByTagName("CustomWidth")(0).InnerText) / nPixelsPerInch
+                width = Double.Parse(layout.GetElementsByTagName("CustomWidth")(0).InnerText) / nTwipsPerInch
 
             ElseIf layout.GetElementsByTagName("Width").Count > 0 Then
-                width = Double.Parse(layout.GetElementsByTagName("Width")(0).InnerText) / nPixelsPerInch
+                width = Double.Parse(layout.GetElementsByTagName("Width")(0).InnerText) / nTwipsPerInch
 
             End If
 
             If layout.GetElementsByTagName("CustomHeight").Count > 0 Then
-                height = Double.Parse(layout.GetElementsByTagName("CustomHeight")(0).InnerText) / nPixelsPerInch
+                height = Double.Parse(layout.GetElementsByTagName("CustomHeight")(0).InnerText) / nTwipsPerInch
 
             ElseIf layout.GetElementsByTagName("Height").Count > 0 Then
-                height = Double.Parse(layout.GetElementsByTagName("Height")(0).InnerText) / nPixelsPerInch
+                height = Double.Parse(layout.GetElementsByTagName("Height")(0).InnerText) / nTwipsPerInch
 
             End If
 
@@ -131,11 +131,11 @@ Public Class Report
             Dim MarginBottom As Single = 0
 
             ' A missing margin element leaves that margin at 0.
-            If layout.GetElementsByTagName("MarginLeft").Count > 0 Then MarginLeft = Double.Parse(layout.GetElementsByTagName("MarginLeft")(0).InnerText) / nPixelsPerInch
-            If layout.GetElementsByTagName("MarginRight").Count > 0 Then MarginRight = Double.Parse(layout.GetElementsByTagName("MarginRight")(0).InnerText) / nPixelsPerInch
+            If layout.GetElementsByTagName("MarginLeft").Count > 0 Then MarginLeft = Double.Parse(layout.GetElementsByTagName("MarginLeft")(0).InnerText) / nTwipsPerInch
+            If layout.GetElementsByTagName("MarginRight").Count > 0 Then MarginRight = Double.Parse(layout.GetElementsByTagName("MarginRight")(0).InnerText) / nTwipsPerInch
 
-            If layout.GetElementsByTagName("MarginTop").Count > 0 Then MarginTop = Double.Parse(layout.GetElementsByTagName("MarginTop")(0).InnerText) / nPixelsPerInch
-            If layout.GetElementsByTagName("MarginBottom").Count > 0 Then MarginBottom = Double.Parse(layout.GetElementsByTagName("MarginBottom")(0).InnerText) / nPixelsPerInch
+            If layout.GetElementsByTagName("MarginTop").Count > 0 Then MarginTop = Double.Parse(layout.GetElementsByTagName("MarginTop")(0).InnerText) / nTwipsPerInch
+            If layout.GetElementsByTagName("MarginBottom").Count > 0 Then MarginBottom = Double.Parse(layout.GetElementsByTagName("MarginBottom")(0).InnerText) / nTwipsPerInch
 
             dpr.PageSettings_MarginLeft = MarginLeft
             dpr.PageSettings_MarginRight = MarginRight
@@ -185,10 +185,10 @@ Public Class Report
                 ' barcode with no content.
                 If field.GetElementsByTagName("Text").Count > 0 Then value = field.GetElementsByTagName("Text")(0).InnerText
                 'Convert the twips to inches.
-                If field.GetElementsByTagName("Left").Count > 0 Then field_left = CSng(Single.Parse(field.GetElementsByTagName("Left")(0).InnerText) / nPixelsPerInch)
-                If field.GetElementsByTagName("Top").Count > 0 Then field_top = CSng(Single.Parse(field.GetElementsByTagName("Top")(0).InnerText) / nPixelsPerInch)
-                If field.GetElementsByTagName("Width").Count > 0 Then field_width = CSng(Single.Parse(field.GetElementsByTagName("Width")(0).InnerText) / nPixelsPerInch)
-                If field.GetElementsByTagName("Height").Count > 0 Then field_height = CSng(Single.Parse(field.GetElementsByTagName("Height")(0).InnerText) / nPixelsPerInch)
+                If field.GetElementsByTagName("Left").Count > 0 Then field_left = CSng(Single.Parse(field.GetElementsByTagName("Left")(0).InnerText) / nTwipsPerInch)
+                If field.GetElementsByTagName("Top").Count > 0 Then field_top = CSng(Single.Parse(field.GetElementsByTagName("Top")(0).InnerText) / nTwipsPerInch)
+                If field.GetElementsByTagName("Width").Count > 0 Then field_width = CSng(Single.Parse(field.GetElementsByTagName("Width")(0).InnerText) / nTwipsPerInch)
+                If field.GetElementsByTagName("Height").Count > 0 Then field_height = CSng(Single.Parse(field.GetElementsByTagName("Height")(0).InnerText) / nTwipsPerInch)
                 If field.GetElementsByTagName("TextDirection").Count > 0 Then textDirection = Single.Parse(field.GetElementsByTagName("TextDirection")(0).InnerText)
 
                 If field.GetElementsByTagName("BarCode").Count > 0 Then
