@@ -51,8 +51,6 @@ Public Class DrawableText
         End Function
     End Class
 
-    Protected TextEndFill As String = "O"
-
 #Region "Properties"
 <XmlAttribute()> _
 <System.ComponentModel.Category("Data")> _
