@@ -239,8 +239,7 @@ Private Sub New(ByVal Info As System.Runtime.Serialization.SerializationInfo, By
         Me.FontToBase64 = .GetValue("FontToBase64", GetType(String))
         ' Names are compared upper-cased, so matching ignores case. FIXED and any unknown name
         ' fall back to Fixed.
-        Dim nm As String = .GetValue("ContentType", GetType(String)).ToString.ToUpper
-        Select Case nm
+        Select Case .GetValue("ContentType", GetType(String)).ToString.ToUpper
             Case "CURRENTDATE"
                 Me.ContentType = TextContentType.CurrentDate
             Case "CURRENTDATETIME"
