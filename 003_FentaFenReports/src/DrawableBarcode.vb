@@ -422,7 +422,7 @@ Public Class DrawableBarcode
                 BCImage = cobCode.GetImage(Imaging.ImageFormat.Bmp)
             End If
 
-            BarCodeImage = New Bitmap(BCImage, Convert.ToInt32(BCImage.Width), Convert.ToInt32(BCImage.Height))
+            BarCodeImage = New Bitmap(BCImage, BCImage.Width, BCImage.Height)
             ' The sizes below divide by the image resolution, so it is the item's own DPI (a new
             ' bitmap under Mono has none, 0).
             BarCodeImage.SetResolution(DPI, DPI)
@@ -750,7 +750,7 @@ Public Class DrawableBarcode
         End If
         If Symbology = ZALVOLORSymbologies.QRCode Then
             cobQRCode.Text = Code
-            CType(cobQRCode, Control).Visible = DisplayCode
+            cobQRCode.Visible = DisplayCode
         Else
             cobBarcode.Text = Code
             cobBarcode.ShowText = DisplayCode
