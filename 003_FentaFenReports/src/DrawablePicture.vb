@@ -578,9 +578,9 @@ Public Class DrawablePicture
     ''' </summary>
     Public Function Serialize() As String
         Dim serialized As String = String.Empty
-        Dim myDrawable As XmlSerializer = New XmlSerializer(GetType(DrawablePicture))
+        Dim serializer As XmlSerializer = New XmlSerializer(GetType(DrawablePicture))
         Dim myWriter As New StringWriter
-        myDrawable.Serialize(myWriter, Me)
+        serializer.Serialize(myWriter, Me)
         serialized = myWriter.ToString
         myWriter.Close()
         Return serialized
