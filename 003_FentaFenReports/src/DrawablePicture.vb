@@ -230,9 +230,7 @@ Public Class DrawablePicture
 
         ms.Position = 0
 
-        Dim drawingCopy As Drawable = CType(xs.Deserialize(ms), Drawable)
-
-        Return drawingCopy
+        Return CType(xs.Deserialize(ms), Drawable)
 
     End Function
     'Public methods for user interaction
