@@ -361,9 +361,7 @@ Partial Public Class ReportBase
         InitDrawing()
     End Sub
     Protected Function Map(ByVal Loc As Integer) As Integer
-        Dim ToReturn As Integer
-        ToReturn = CInt(Loc * _PageScale)
-        Return ToReturn
+        Return CInt(Loc * _PageScale)
     End Function
     Protected Function Map(ByVal Loc As Point) As Point
         Return New Point((Map(Loc.X)), Map(Loc.Y))
