@@ -356,7 +356,7 @@ Partial Public Class ReportBase
     ''' CreateGraphics needs the control's handle, so DPI is read at Load and not in the
     ''' constructor.
     ''' </summary>
-    Private Sub ReportEditor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ReportBase_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         DetermineRelativeDpi()
         InitDrawing()
     End Sub
@@ -576,7 +576,7 @@ Partial Public Class ReportBase
         pnlCanvasBackdrop.Left = -1 * e.NewValue * (ScrollerH.Maximum / (ScrollerH.Maximum - ScrollerH.LargeChange))
         SetRulers()
     End Sub
-    Private Sub ReportEditor_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub ReportBase_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Calculate the scale at which to fit to window
         SetScale()
         SetScroll()
