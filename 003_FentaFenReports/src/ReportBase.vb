@@ -699,8 +699,8 @@ Partial Public Class ReportBase
 
 
         ' Size the page as appropriate and then print
-        Dim intWidth As Double = PrintDocument1.PrinterSettings.DefaultPageSettings.PaperSize.Width
-        Dim intHeight As Double = PrintDocument1.PrinterSettings.DefaultPageSettings.PaperSize.Height
+        Dim paperWidth As Double = PrintDocument1.PrinterSettings.DefaultPageSettings.PaperSize.Width
+        Dim paperHeight As Double = PrintDocument1.PrinterSettings.DefaultPageSettings.PaperSize.Height
 
         ' dr ends up as the same object as Drawing, so the fallback size set below changes Drawing
         ' itself. pageLength and pageWidth hold the values that are put back after printing.
@@ -714,8 +714,8 @@ Partial Public Class ReportBase
         If Not blnFoundSize Then
             'Using default setting to print
             dr.ResetSize = False
-            dr.PageSettings_Height = CSng(intHeight / 100)
-            dr.PageSettings_Width = CSng(intWidth / 100)
+            dr.PageSettings_Height = CSng(paperHeight / 100)
+            dr.PageSettings_Width = CSng(paperWidth / 100)
         End If
 
         SetPrinterSettings(PrintDocument1.PrinterSettings, PrintDocument1.DefaultPageSettings, dr, False)
