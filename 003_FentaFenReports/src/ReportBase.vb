@@ -872,11 +872,11 @@ Partial Public Class ReportBase
                 Drawing.PageSettings_MarginBottom = PageSetupDialog1.PageSettings.Margins.Bottom / 100
                 Drawing.PageSettings_Landscape = PageSetupDialog1.PageSettings.Landscape
 
-                Dim m_PageHeight As Single = CSng(PageSetupDialog1.PageSettings.PaperSize.Height / 100)
-                Dim m_PageWidth As Single = CSng(PageSetupDialog1.PageSettings.PaperSize.Width / 100)
+                Dim pageHeight As Single = CSng(PageSetupDialog1.PageSettings.PaperSize.Height / 100)
+                Dim pageWidth As Single = CSng(PageSetupDialog1.PageSettings.PaperSize.Width / 100)
                 ' The PageSize setter re-reads the size from Drawing, so Drawing's page settings
                 ' have to be assigned first.
-                PageSize = New SizeF(m_PageWidth, m_PageHeight)
+                PageSize = New SizeF(pageWidth, pageHeight)
             End If
         Catch ex As Exception
             MessageBox.Show("Print Setup could not be opened due to the following problem:" & vbCrLf & ex.Message, "Print Setup Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
