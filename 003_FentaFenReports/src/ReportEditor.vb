@@ -10,9 +10,6 @@ Imports System.IO
         VK_CONTROL = 17
     End Enum
 
-    Private _ShiftKey As Boolean = False
-    Private _ControlKey As Boolean = False
-
     Private WithEvents Canvas As System.Windows.Forms.Panel
     Public ScreenId As Integer = 0
     Public ScreenType As Report.ReportModeOption = Report.ReportModeOption.AnyScreen
@@ -77,7 +74,6 @@ Imports System.IO
 
     Private DefaultCursor As System.Windows.Forms.Cursor = System.Windows.Forms.Cursors.Default
     Private CurrentCursor As System.Windows.Forms.Cursor = DefaultCursor
-    Private __CursorDirectory As String = ""
     Private Enum SpecialCursorType
         ObjectCopy
         TextEditor
