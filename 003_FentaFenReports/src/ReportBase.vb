@@ -276,7 +276,6 @@ Partial Public Class ReportBase
             End If
         End Set
     End Property
-    Private GridWidth As Integer = 20
     Private _DisplayGrid As Boolean
     Public Property DisplayGrid() As Boolean
         Get
