@@ -553,24 +553,24 @@ Imports System.IO
     ''' width.
     ''' </summary>
     Public Sub SelectedAlign(ByVal Direction As DrawablePicture.AlignmentDirection)
-        Dim Px As Integer = DefaultDpiX
+        Dim dpi As Integer = DefaultDpiX
         Dim TruePagePixelsWidth As Integer = IIf(Me.IsLandscape, PageSizeActualPixels.Height, PageSizeActualPixels.Width)
         Dim TruePagePixelsHeight As Integer = IIf(Me.IsLandscape, PageSizeActualPixels.Width, PageSizeActualPixels.Height)
 
-        Dim LMm As Integer = CInt(LeftMarginPixels(Px))
-        Dim RMm As Integer = CInt(RightMarginPixels(Px))
-        Dim TMm As Integer = CInt(TopMarginPixels(Px))
-        Dim BMm As Integer = CInt(BottomMarginPixels(Px))
+        Dim leftMargin As Integer = CInt(LeftMarginPixels(dpi))
+        Dim rightMargin As Integer = CInt(RightMarginPixels(dpi))
+        Dim topMargin As Integer = CInt(TopMarginPixels(dpi))
+        Dim bottomMargin As Integer = CInt(BottomMarginPixels(dpi))
 
         Select Case Direction
             Case DrawablePicture.AlignmentDirection.ToLeft
-                Drawing.AlignToEdge(_SelectedDrawable, Direction, LMm)
+                Drawing.AlignToEdge(_SelectedDrawable, Direction, leftMargin)
             Case DrawablePicture.AlignmentDirection.ToRight
-                Drawing.AlignToEdge(_SelectedDrawable, Direction, TruePagePixelsWidth - RMm)
+                Drawing.AlignToEdge(_SelectedDrawable, Direction, TruePagePixelsWidth - rightMargin)
             Case DrawablePicture.AlignmentDirection.ToTop
-                Drawing.AlignToEdge(_SelectedDrawable, Direction, TMm)
+                Drawing.AlignToEdge(_SelectedDrawable, Direction, topMargin)
             Case DrawablePicture.AlignmentDirection.ToBottom
-                Drawing.AlignToEdge(_SelectedDrawable, Direction, TruePagePixelsHeight - BMm)
+                Drawing.AlignToEdge(_SelectedDrawable, Direction, TruePagePixelsHeight - bottomMargin)
             Case DrawablePicture.AlignmentDirection.ToHCenter
                 Drawing.AlignToEdge(_SelectedDrawable, Direction, CInt(TruePagePixelsHeight / 2))
             Case DrawablePicture.AlignmentDirection.ToVCenter
