@@ -443,8 +443,7 @@ Partial Public Class CommManager
 
    Public Function SendX13Command(ByVal command As Protocol_X13.t_commands, ByVal commandData() As Byte) As Byte()
       Dim msg_buffer() As Byte = BuildX13Message(command, commandData)
-      Dim RespMsg() As Byte = SendX13Packet(msg_buffer)
-      Return RespMsg
+      Return SendX13Packet(msg_buffer)
    End Function
 
    Public Function SendX13Command(ByVal command As Protocol_X13.t_commands, ByVal commandData() As Byte, ByVal sz As Int16, ByVal szResponse As Int16, ByVal rcvDelay As Int16, Optional ByVal expectedResponses As ZALVOLOR.MacroObjects.Command() = Nothing) As Boolean
@@ -494,7 +493,7 @@ Partial Public Class CommManager
          'now exit test mode
          Try
             Msg(0) = CByte(Asc("X")) ' command character
-            Msg(1) = CByte(&H4)
+            Msg(1) = &H4
             Call Protocol_X13.Checksum(Msg, 1, Msg(2), Msg(3))
             ClearReceiveBuffer()
 
@@ -609,7 +608,7 @@ Partial Public Class CommManager
       Dim resp_len As Int16
       Dim ExitDataFlashCommand As Protocol_X13.t_commands
 
-      ExitDataFlashCommand = CType(Protocol_X13.t_commands.Exit_Data_Flash_Memory_Mode, Protocol_X13.t_commands)
+      ExitDataFlashCommand = Protocol_X13.t_commands.Exit_Data_Flash_Memory_Mode
 
       If Not DataFlashModeActive Then Exit Sub
 
@@ -668,7 +667,7 @@ Partial Public Class CommManager
       Dim replyLength As Int16
       Dim EnterDataFlashCommand As Protocol_X13.t_commands
 
-      EnterDataFlashCommand = CType(Protocol_X13.t_commands.Enter_vEE_Erase_Write_Mode, Protocol_X13.t_commands)
+      EnterDataFlashCommand = Protocol_X13.t_commands.Enter_vEE_Erase_Write_Mode
 
       If Not Connected Then ConnectToPI(True, False)
 
@@ -734,7 +733,7 @@ Partial Public Class CommManager
       errorfilter = ""
       ClearErrorMessage()
 
-      ReadData_command = CType(Protocol_X13.t_commands.Read_Data_Flash_Memory, Protocol_X13.t_commands)
+      ReadData_command = Protocol_X13.t_commands.Read_Data_Flash_Memory
 
       If Not Connected Then ConnectToPI(True, False)
 
@@ -801,7 +800,7 @@ Partial Public Class CommManager
       Dim StartingOffSetHigh As Byte
       Dim tout As Int16
 
-      ReadData_command = CType(Protocol_X13.t_commands.Read_Data_Flash_Memory, Protocol_X13.t_commands)
+      ReadData_command = Protocol_X13.t_commands.Read_Data_Flash_Memory
       StartingOffSetLow = OffSetLow
       StartingOffSetHigh = OffSetHigh
       numBytes = NumBytesToRead
