@@ -43,16 +43,13 @@ Partial Public Class CommManager
         Dim replyBuffer(2100) As Byte
         Dim OpcWriteFlash As Protocol_X13.t_commands = Protocol_X13.t_commands.Write_Flash_Memory
 
-        ' Base on the Number of Bytes to Write the Transmit and Receive Timeouts to be used in Sending X13 Commands
-        Dim Temp As Int16 = NumBytesToWrite
-
         Dim ResponseTimeout As Int16
 
         ' This is the timeout handed to SendX13Command, scaled by size: 3 per byte plus 117. The
         ' default 262 bytes gives 262 * 3 + 117 = 903. The product is computed as Integer and then
         ' narrowed to Int16, so NumBytesToWrite above 10883 goes past 32767 and throws
         ' OverflowException.
-        Dim TransmitTimeout As Int16 = Temp * 3 + 117
+        Dim TransmitTimeout As Int16 = NumBytesToWrite * 3 + 117
 
         ClearErrorMessage()
 
@@ -333,7 +330,7 @@ Partial Public Class CommManager
                             Optional ByRef ErrorMessage As String = "", _
                             Optional ByVal OffSetLow As Byte = 0, _
                             Optional ByVal OffSetHigh As Byte = 0, _
-                            Optional ByVal NumBytesToWrite As Int16 = 0) As Boolean
+                            Optional ByVal NumBytesToRead As Int16 = 0) As Boolean
         Dim DataFlashReadBuffer(3) As Byte
         Dim RcvBuffer(2100) As Byte
         Dim idxByte As Int16
@@ -356,18 +353,18 @@ Partial Public Class CommManager
         ' Set Offsets and number of bytes to read
         If (OffSetLow = 0) And (OffSetHigh = 0) Then
             ' Both offset bytes 0 means "use EE's own start offset", so address 0 cannot be
-            ' requested through these parameters. NumBytesToWrite is the number of bytes read
-            ' here, and 0 likewise means EE's own count.
+            ' requested through these parameters. A NumBytesToRead of 0 likewise means EE's own
+            ' count.
             tempStartingOffsetLow = EE.UserMemoryStartingOffsetLow
             tempStartingOffsetHigh = EE.UserMemoryStartingOffsetHigh
         Else
             tempStartingOffsetLow = OffSetLow
             tempStartingOffsetHigh = OffSetHigh
         End If
-        If (NumBytesToWrite = 0) Then
+        If (NumBytesToRead = 0) Then
             tempBytesToReadWrite = EE.UserMemoryBytesToReadWrite
         Else
-            tempBytesToReadWrite = NumBytesToWrite
+            tempBytesToReadWrite = NumBytesToRead
         End If
 
         Dim ResponseBufferIndex As Int16
@@ -452,7 +449,7 @@ Partial Public Class CommManager
                             ' not from 0. The primary ReadUserMemory stores from index 0 instead.
                             EEPROMIndex = idxByte + ResponseBufferIndex
                             EE.ByteValueAt(EEPROMIndex) = _
-                                Convert.ToByte(RcvBuf(6 + idxByte))
+                                RcvBuf(6 + idxByte)
                         Next idxByte
 
                         EE.Firmware = Version
@@ -483,10 +480,10 @@ Partial Public Class CommManager
     Function ReadUserMemory(ByRef EE As SyvaRa.UserMemory) As Boolean
         Dim DataFlashReadBuffer(3) As Byte
         Dim RcvBuffer(2100) As Byte
-        Dim TempBytesToReadWrite As Int16
+        Dim ReadTimeout As Int16
         Dim NumBytesRead As Int16
         Dim NumRetries As Int16 = 0
-        Dim SourceString As String = ""
+        Dim ErrorString As String = ""
         Dim Version As String = Nothing
 
         Dim ResponseByteCount As Int16
@@ -523,11 +520,11 @@ Partial Public Class CommManager
                         End If
                         ' A failed map-type request does not stop the read; the retry loop below
                         ' still runs. This text only reaches LogFalse if all reads also fail.
-                        SourceString = "Read User Memory Failure."
+                        ErrorString = "Read User Memory Failure."
                     End If
-                    ' TempBytesToReadWrite holds the timeout passed to SendX13Command, not a byte
-                    ' count: 3 per byte plus 117. For example, 262 bytes gives 903.
-                    TempBytesToReadWrite = CInt(EE.UserMemoryBytesToReadWrite * 3 + 117)
+                    ' ReadTimeout is the timeout passed to SendX13Command: 3 per byte plus 117. For
+                    ' example, 262 bytes gives 903.
+                    ReadTimeout = CInt(EE.UserMemoryBytesToReadWrite * 3 + 117)
                     For NumRetries = 0 To 2
 
                         ' ******************************************* READ USER MEM *******************************************
@@ -537,11 +534,11 @@ Partial Public Class CommManager
                         DataFlashReadBuffer(2) = CByte(EE.UserMemoryBytesToReadWrite And &HFF)
                         DataFlashReadBuffer(3) = CByte((EE.UserMemoryBytesToReadWrite >> 8) And &HFF)
 
-                        If Not SendX13Command(OpcReadDataFlash, DataFlashReadBuffer, 4, ResponseByteCount, TempBytesToReadWrite, Nothing) Then
+                        If Not SendX13Command(OpcReadDataFlash, DataFlashReadBuffer, 4, ResponseByteCount, ReadTimeout, Nothing) Then
                             If NumRetries = 2 Then
                                 LogErrorMessage(ComErr.read_user_memory_failure)
                             End If
-                            SourceString = "Read User Memory Failure."
+                            ErrorString = "Read User Memory Failure."
                             Continue For
                         End If
                         NumBytesRead = BytesRead
@@ -551,7 +548,7 @@ Partial Public Class CommManager
                             If NumRetries = 2 Then
                                 LogErrorMessage(ComErr.read_user_memory_failure)
                             End If
-                            SourceString = "Read User Memory Failure."
+                            ErrorString = "Read User Memory Failure."
                             Continue For
 
                         Else
@@ -565,7 +562,7 @@ Partial Public Class CommManager
                             For Indx3 As UInt16 = 0 To EE.UserMemoryBytesToReadWrite - 1
                                 ' Data starts at reply index 6 and is stored from EE index 0. The
                                 ' secondary read instead stores at the absolute address.
-                                EE.ByteValueAt(Indx3) = CByte(RcvBuf(6 + Indx3))
+                                EE.ByteValueAt(Indx3) = RcvBuf(6 + Indx3)
 
                             Next Indx3
                             ' ** Read in voltage and see if it matches the program expected ***
@@ -579,7 +576,7 @@ Partial Public Class CommManager
                                         EE.ProgramExpectedVoltage(True, "") = "115v"
                                         '*** Reload the data flash in order to get the correct GUID ***
                                         For Indx3 As UInt16 = 0 To EE.UserMemoryBytesToReadWrite - 1
-                                            EE.ByteValueAt(Indx3) = CByte(RcvBuf(6 + Indx3))
+                                            EE.ByteValueAt(Indx3) = RcvBuf(6 + Indx3)
 
                                         Next Indx3
                                         '*** End of reload data flash ***
@@ -591,7 +588,7 @@ Partial Public Class CommManager
                                         EE.ProgramExpectedVoltage(True, "") = "230v"
                                         '*** Reload the data flash in order to get the correct GUID ***
                                         For Indx3 As UInt16 = 0 To EE.UserMemoryBytesToReadWrite - 1
-                                            EE.ByteValueAt(Indx3) = CByte(RcvBuf(6 + Indx3))
+                                            EE.ByteValueAt(Indx3) = RcvBuf(6 + Indx3)
 
                                         Next Indx3
                                         '*** End of reload data flash ***
@@ -603,7 +600,7 @@ Partial Public Class CommManager
                                         EE.ProgramExpectedVoltage(True, "") = "277v"
                                         '*** Reload the data flash in order to get the correct GUID ***
                                         For Indx3 As UInt16 = 0 To EE.UserMemoryBytesToReadWrite - 1
-                                            EE.ByteValueAt(Indx3) = CByte(RcvBuf(6 + Indx3))
+                                            EE.ByteValueAt(Indx3) = RcvBuf(6 + Indx3)
 
                                         Next Indx3
                                         '*** End of reload data flash ***
@@ -621,7 +618,7 @@ Partial Public Class CommManager
                                         EE.ProgramExpectedVoltage(True, "") = "460v"
                                         '*** Reload the data flash in order to get the correct GUID ***
                                         For Indx3 As UInt16 = 0 To EE.UserMemoryBytesToReadWrite - 1
-                                            EE.ByteValueAt(Indx3) = CByte(RcvBuf(6 + Indx3))
+                                            EE.ByteValueAt(Indx3) = RcvBuf(6 + Indx3)
 
                                         Next Indx3
                                         '*** End of reload data flash ***
@@ -659,8 +656,8 @@ Partial Public Class CommManager
         '********************************************************************************************************************************
 
         ' --> After 3 retries -> Fail and go back to debug start screen
-        If (SourceString <> "") Then
-            LogFalse(SourceString)
+        If (ErrorString <> "") Then
+            LogFalse(ErrorString)
         End If
 
         Return False
@@ -1158,19 +1155,19 @@ Partial Public Class CommManager
         Dim NumBytesRead As Int16
         Dim ResponseByteCount As Int16
         Dim TransmitTimeout As Int16 = c_transmit_timeout
-        Dim OpcEnterXmtMode As Protocol_X13.t_commands = Protocol_X13.t_commands.Enter_Opto_Test_Mode
+        Dim OpcEnterOptoTestMode As Protocol_X13.t_commands = Protocol_X13.t_commands.Enter_Opto_Test_Mode
 
         ' *** Send Enter Opto Test Mode Command
-        ResponseByteCount = Protocol_X13.ResponseMessageLength(OpcEnterXmtMode)
+        ResponseByteCount = Protocol_X13.ResponseMessageLength(OpcEnterOptoTestMode)
         ' The return value is ignored; success is judged only by the BytesRead and RcvBuf checks
         ' below.
-        SendX13Command(OpcEnterXmtMode, TransmitBuffer, 0, ResponseByteCount, TransmitTimeout, Nothing)
+        SendX13Command(OpcEnterOptoTestMode, TransmitBuffer, 0, ResponseByteCount, TransmitTimeout, Nothing)
 
         ' Since we received a response, check if it was the one we expected..
         NumBytesRead = BytesRead
         replyBuffer = RcvBuf 'coerce the events, so that GetReply finds something to parse
 
-        If (NumBytesRead <> ResponseByteCount) Or (replyBuffer(0) <> OpcEnterXmtMode) Then
+        If (NumBytesRead <> ResponseByteCount) Or (replyBuffer(0) <> OpcEnterOptoTestMode) Then
             LogErrorMessage(ComErr.opto_test_failure)
             Return LogFalse("Opto Test Failure")
         End If
