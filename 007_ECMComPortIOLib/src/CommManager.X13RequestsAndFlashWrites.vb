@@ -140,7 +140,7 @@ Partial Public Class CommManager
 
         ' This value goes in the timeout argument of SendX13Command. With the default of &H106
         ' (262) bytes it is 262 * 3 + 117 = 903.
-        Dim IDataLen As Short = NumBytesToRead * 3 + 117
+        Dim intTimeoutMs As Short = NumBytesToRead * 3 + 117
         Dim Command As Protocol_X13.t_commands = Protocol_X13.t_commands.Read_Data_Flash_Memory
 #End Region
 
@@ -167,7 +167,7 @@ Partial Public Class CommManager
                 IData(1) = OffSetHigh
                 IData(2) = 2
                 IData(3) = 0
-                If Not SendX13Command(Command, IData, 4, lngBytesToRead, IDataLen, Nothing) Then
+                If Not SendX13Command(Command, IData, 4, lngBytesToRead, intTimeoutMs, Nothing) Then
                     If Retry = 2 Then LogErrorMessage(ComErr.request_controller_revision_and_type_failure)
                     ErrorMessage = "Read User Memory Failure. Failed to get appropriate response when attempting to determine the controller revision."
                 Else
@@ -425,7 +425,7 @@ ExitWithError:
         Dim Command As Protocol_X13.t_commands = Protocol_X13.t_commands.Write_Secondary_Flash_Memory
         ' The timeout grows with the data size. For example, 256 bytes give 256 * 2.08 + 300 =
         ' 832.48, which rounds to 832 ms. More than about 15600 bytes would overflow Short.
-        Dim intIDataLen As Short = NumBytesToWrite * 2.08 + 300
+        Dim intTimeoutMs As Short = NumBytesToWrite * 2.08 + 300
         Dim IData(NumBytesToWrite + 3) As Byte
         Dim i, StartOffset, EndOffset As Short
         Dim ExpectedResponseSize As Short
@@ -445,7 +445,7 @@ ExitWithError:
         Next
 
         ExpectedResponseSize = Protocol_X13.ResponseMessageLength(Command)
-        If Not SendX13Command(Command, IData, NumBytesToWrite + 4, ExpectedResponseSize, intIDataLen, Nothing) Then
+        If Not SendX13Command(Command, IData, NumBytesToWrite + 4, ExpectedResponseSize, intTimeoutMs, Nothing) Then
             Return False
         End If
 
@@ -490,7 +490,7 @@ ExitWithError:
         Dim IData(length + 3) As Byte
         Dim i As Integer
         ' For example, 256 bytes give 256 * 2.08 + 117 = 649.48, so the timeout is 649 ms.
-        Dim btnIDataLen As Short = length * 2.08 + 117
+        Dim intTimeoutMs As Short = length * 2.08 + 117
         Dim packet As Byte()
         Dim Response As Byte()
         Dim complete As Boolean
@@ -518,7 +518,7 @@ ExitWithError:
 
         complete = False
         For retry = 0 To 2
-            Response = SendX13Packet(packet, btnIDataLen)
+            Response = SendX13Packet(packet, intTimeoutMs)
 
             'If response contains response, we don't need to look for a complete message
             If Response.Length >= 8 AndAlso Response(0) = Command Then
@@ -556,7 +556,7 @@ ExitWithError:
         Dim IData(BytesToWrite + 3) As Byte
         Dim i As Short
         ' For example, 100 bytes give 100 * 2.08 + 117 = 325 ms.
-        Dim btnIDataLen As Short = BytesToWrite * 2.08 + 117
+        Dim intTimeoutMs As Short = BytesToWrite * 2.08 + 117
         Dim packet As Byte()
         Dim Response As Byte()
         Dim complete As Boolean
@@ -585,7 +585,7 @@ ExitWithError:
 
         complete = False
         For retry = 0 To 2
-            Response = SendX13Packet(packet, btnIDataLen)
+            Response = SendX13Packet(packet, intTimeoutMs)
 
             ' Unlike the other overload, a reply whose first byte echoes the command counts as
             ' success. No separate completion message is awaited.
