@@ -542,7 +542,7 @@ Partial Public Class CommManager
         Return Convert.ToInt32(Velocity)
     End Function
     '  Tests the cable connections to the MPC
-    Public Function TestCableConnections(Optional ByVal CableTestValue As Byte = &H40, Optional ByVal objMPT As UserMemory.ProductTypes = CType(-1, UserMemory.ProductTypes)) As Boolean
+    Public Function TestCableConnections(Optional ByVal CableTestValue As Byte = &H40, Optional ByVal objMPT As UserMemory.ProductTypes = UserMemory.ProductTypes.NONE) As Boolean
 
         If (objPort.IsOpen = False) Then
             If objMPT = UserMemory.ProductTypes.BT Then

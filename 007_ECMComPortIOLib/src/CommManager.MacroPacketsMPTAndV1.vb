@@ -349,11 +349,11 @@ Partial Public Class CommManager
         buf = BuildX13Message(x13Cmd, Nothing)
         RcvBuf = SendX13Packet(buf, -1)
         If (RcvBuf Is Nothing OrElse RcvBuf.Length = 0) Then
-            mpt = CType(-1, UserMemory.ProductTypes)
+            mpt = UserMemory.ProductTypes.NONE
         ElseIf (RcvBuf(0) = 33) Then
             mpt = UserMemory.ProductTypes.MKV
         ElseIf (RcvBuf.Length < 5) Then                                       'invalid message....
-            mpt = CType(-1, UserMemory.ProductTypes)
+            mpt = UserMemory.ProductTypes.NONE
         Else
             Dim tempVal As Integer = -1
             ' Only lengths 5 and 8 are parsed. A reply of 6, 7 or more than 8 bytes sets mpt to
@@ -383,7 +383,7 @@ Partial Public Class CommManager
                     mpt = DetermineMPTFromRev(rev)
                 End If
             Else
-                mpt = CType(-1, UserMemory.ProductTypes)
+                mpt = UserMemory.ProductTypes.NONE
             End If
         End If
 
@@ -393,7 +393,7 @@ Partial Public Class CommManager
             ExitX13TestMode()
         End If
 
-        If mpt = CType(-1, UserMemory.ProductTypes) Then
+        If mpt = UserMemory.ProductTypes.NONE Then
             LogErrorMessage(ComErr.request_controller_revision_failure)
             Return LogFalse("Determine MPT Failure: Unsupported MPT Value returned")
         End If
@@ -434,7 +434,7 @@ Partial Public Class CommManager
             Case 80, 81
                 Return CType(27, UserMemory.ProductTypes)
             Case Else
-                Return CType(-1, UserMemory.ProductTypes)
+                Return UserMemory.ProductTypes.NONE
         End Select
 
 
