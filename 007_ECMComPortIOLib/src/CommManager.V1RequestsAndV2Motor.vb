@@ -494,8 +494,7 @@ Partial Public Class CommManager
             ' For example, a raw value of 1000 gives 401.2. VOLTAGE_FACTOR is shared with
             ' RequestMultReadingsV1, so both paths scale identically.
             Dim dVoltage As Double = iVoltage * VOLTAGE_FACTOR
-            Dim sVoltage As Single = dVoltage
-            Return sVoltage
+            Return dVoltage
         End If
     End Function
 
