@@ -23,7 +23,7 @@ Partial Public Class CommManager
         Dim Response_Msg_Length As Int16
         ' The 257-byte buffer first carries the outgoing data bytes and is then read as the reply
         ' after GetReply.
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -43,14 +43,14 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, strMsgBack, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, ResponseData, 0, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
         ' A reply counts only if it has the full expected length and byte 4 echoes the command. On
         ' failure, byte 5 is the value passed to ErrLib.Lookup.
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.request_voltage_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             LogFalse("Request Voltage Failure")
             Return Nothing
         End If
@@ -58,14 +58,14 @@ Partial Public Class CommManager
         ' CInt is needed before the shift, because VB masks the shift count of a Byte to 0..7, and
         ' a Byte shifted by 8 would come back unchanged. Bytes 5 and 6 form a little-endian count.
         ' For example, &H02 in byte 6 and &H58 in byte 5 give 600 × 0.4012 = 240.72.
-        Return Convert.ToSingle((CInt(strMsgBack(6)) << 8 Or strMsgBack(5)) * VOLTAGE_FACTOR)
+        Return Convert.ToSingle((CInt(ResponseData(6)) << 8 Or ResponseData(5)) * VOLTAGE_FACTOR)
 
     End Function
 
     Public Function RequestTemperatureV2(Optional ByVal device_Addr As Byte = 0) As Single
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Request_Temperature_Measurement
         Dim Response_Msg_Length As Int16
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -81,17 +81,17 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, strMsgBack, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, ResponseData, 0, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.request_temperature_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             LogFalse("Request Temperature Failure")
             Return Nothing
         End If
 
-        Return Convert.ToInt32(((CInt(strMsgBack(6)) << 8 Or strMsgBack(5)) + 1070) / 353.08)
+        Return Convert.ToInt32(((CInt(ResponseData(6)) << 8 Or ResponseData(5)) + 1070) / 353.08)
 
     End Function
 
@@ -136,7 +136,7 @@ Partial Public Class CommManager
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Request_Control_Type
 
         Dim Response_Msg_Length As Short
-        Dim strMsgBack(7) As Byte 'Command preamble checksum etc.'
+        Dim ResponseData(7) As Byte 'Command preamble checksum etc.'
         Dim CHK1, CHK0 As Byte
         Dim K As Short
 
@@ -154,21 +154,21 @@ Partial Public Class CommManager
             Return LogFalse("Motor not in Pass Through Mode.")
         End If
 
-        strMsgBack(0) = Protocol_V2.Preamble(Protocol_V2.t_device_codes.All_Devices, Protocol_V2.t_message_category.CM)
+        ResponseData(0) = Protocol_V2.Preamble(Protocol_V2.t_device_codes.All_Devices, Protocol_V2.t_message_category.CM)
         ' The frame is eight bytes, indexes 0 to 7, matching this length byte. The checksum goes
         ' at 5 and 6 and a CR at 7.
-        strMsgBack(1) = &H8 '* 8 characters long
-        strMsgBack(2) = Protocol_V2.ProtocolVersion
-        strMsgBack(3) = Convert.ToByte(Mtr.Address)
-        strMsgBack(4) = Cmd
+        ResponseData(1) = &H8 '* 8 characters long
+        ResponseData(2) = Protocol_V2.ProtocolVersion
+        ResponseData(3) = Convert.ToByte(Mtr.Address)
+        ResponseData(4) = Cmd
         Dim J As Integer = 5
-        Protocol_V2.Checksum(strMsgBack, 4, strMsgBack(J), strMsgBack(J + 1))
-        strMsgBack(J + 2) = &HD 'CR'
+        Protocol_V2.Checksum(ResponseData, 4, ResponseData(J), ResponseData(J + 1))
+        ResponseData(J + 2) = &HD 'CR'
 
         ' Clearing first keeps stale bytes from being counted in the reply length that decides
         ' Open and Conflict.
         ClearReceiveBuffer()
-        K = Convert.ToInt16(objPort.Write(strMsgBack, strMsgBack.Length)) '* Send message
+        K = Convert.ToInt16(objPort.Write(ResponseData, ResponseData.Length)) '* Send message
 
         Mtr.Tested = True
         System.Threading.Thread.Sleep(c_message_responsetime) '* Hold off until slave can reply
@@ -209,7 +209,7 @@ Partial Public Class CommManager
     Public Function SetAddressV2(ByVal OldAddress As Short, ByVal NewAddress As Short) As Boolean
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Set_Address
         Dim Response_Msg_Length As Int16
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -227,14 +227,14 @@ Partial Public Class CommManager
             Return False
         End If
 
-        strMsgBack(0) = Convert.ToByte(NewAddress) 'New device address'
+        ResponseData(0) = Convert.ToByte(NewAddress) 'New device address'
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, Convert.ToByte(OldAddress), Cmd, strMsgBack, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, Convert.ToByte(OldAddress), Cmd, ResponseData, 1, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.set_address_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             Return LogFalse("Set Address Failure")
         End If
 
@@ -246,7 +246,7 @@ Partial Public Class CommManager
     Public Function SetAddressConditionalV2(ByVal OldAddress As Short, ByVal NewAddress As Short) As Boolean
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Set_Address_Conditional
         Dim Response_Msg_Length As Int16
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -262,14 +262,14 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        strMsgBack(0) = Convert.ToByte(NewAddress) 'New device address'
+        ResponseData(0) = Convert.ToByte(NewAddress) 'New device address'
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, Convert.ToByte(OldAddress), Cmd, strMsgBack, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, Convert.ToByte(OldAddress), Cmd, ResponseData, 1, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.set_address_conditional_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             Return LogFalse("Set Address Conditional Failure")
         End If
 
@@ -326,7 +326,7 @@ Partial Public Class CommManager
     Public Function SetPulseTimeScaleV2(ByVal TimeScale As Byte, Optional ByVal device_addr As Byte = 0) As Boolean
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Set_Pulse_Time_Scale
         Dim Response_Msg_Length As Int16
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -342,14 +342,14 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        strMsgBack(0) = TimeScale 'New Time Scale
+        ResponseData(0) = TimeScale 'New Time Scale
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_addr, Cmd, strMsgBack, 1, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_addr, Cmd, ResponseData, 1, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.set_pulse_time_scale_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             Return LogFalse("Set Pulse Time Scale Failure")
         End If
 
@@ -366,7 +366,7 @@ Partial Public Class CommManager
 
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Set_Pulse_Amplitude_Scale
         Dim Response_Msg_Length As Int16
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -384,15 +384,15 @@ Partial Public Class CommManager
 
         ' Sent little-endian. Scale must lie in 0..65535, or the upper-byte conversion throws. For
         ' example, 1000 = &H03E8 is sent as &HE8 then &H03.
-        strMsgBack(0) = Convert.ToByte(Scale And &HFF) 'Lower byte
-        strMsgBack(1) = Convert.ToByte(Scale >> 8) 'Upper byte
+        ResponseData(0) = Convert.ToByte(Scale And &HFF) 'Lower byte
+        ResponseData(1) = Convert.ToByte(Scale >> 8) 'Upper byte
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, strMsgBack, 2, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, ResponseData, 2, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.set_pulse_amplitude_scale_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             Return LogFalse("Set Pulse Amplitude Scale Failure")
         End If
 
@@ -403,7 +403,7 @@ Partial Public Class CommManager
     Public Function EnumerateMotorProfilesV2(Optional ByVal device_Addr As Byte = 0) As Single
         Const Cmd As Protocol_V2.t_commands = Protocol_V2.t_commands.Read_Pulse_Profile_Catalog
         Dim Response_Msg_Length As Int16
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -419,17 +419,17 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, strMsgBack, 0, True, Nothing)
+        SendV2Command(Protocol_V2.t_device_codes.All_Devices, device_Addr, Cmd, ResponseData, 0, True, Nothing)
 
         Response_Msg_Length = Convert.ToInt16(Protocol_V2.ResponseMessageLength(Cmd))
-        If GetReply(strMsgBack, Response_Msg_Length, 0) <> Response_Msg_Length Or strMsgBack(4) <> Cmd Then
+        If GetReply(ResponseData, Response_Msg_Length, 0) <> Response_Msg_Length Or ResponseData(4) <> Cmd Then
             LogErrorMessage(ComErr.read_pulse_profile_catalog_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", strMsgBack(5)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("V2", ResponseData(5)), ResponseData)
             LogFalse("Read Pulse Profile Catalog Failure")
             Return Nothing
         End If
 
-        Return strMsgBack(5)
+        Return ResponseData(5)
 
     End Function
 
@@ -477,11 +477,11 @@ Partial Public Class CommManager
         MsgData(8) = Convert.ToByte(AscW(strValidation.Substring(7, 1)))  'CHK1
 
         Const intReturnLength As Integer = 9
-        Dim strMsgBack1(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If SendClimateTalkCommand(Cmd, intReturnLength, MsgData, Nothing) = False Then
             LogErrorMessage(ComErr.zalvolor_motor_validation_failure)
-            RaiseEvent OnErrorStatus(Me, "ZALVOLOR Motor Validation Failure", strMsgBack1)
+            RaiseEvent OnErrorStatus(Me, "ZALVOLOR Motor Validation Failure", ResponseData)
             Return LogFalse("ZALVOLOR Motor Validation Failure")
         Else
             'Figure out Position of PTR in the validation string
@@ -510,7 +510,7 @@ Partial Public Class CommManager
                 Return True
             Else
                 LogErrorMessage(ComErr.zalvolor_motor_validation_failure)
-                RaiseEvent OnErrorStatus(Me, "ZALVOLOR Motor Validation Failure", strMsgBack1)
+                RaiseEvent OnErrorStatus(Me, "ZALVOLOR Motor Validation Failure", ResponseData)
                 Return LogFalse("ZALVOLOR Motor Validation Failure")
             End If
         End If
@@ -520,7 +520,7 @@ Partial Public Class CommManager
     Public Function RequestOptPointClimateTalk() As MultipleReadings
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Opt_Point
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Opt_Point
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
 
         If Not Connected Then
@@ -536,14 +536,14 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.request_multiple_readings)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", strMsgBack(7)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", ResponseData(7)), ResponseData)
             LogFalse("Request Motor Operating Point Failure")
             Return Nothing
         End If
@@ -573,7 +573,7 @@ Partial Public Class CommManager
     Public Function RequestSoftwareVersionClimateTalk() As Integer '-- ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Software_Version
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Software_Version
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -588,13 +588,13 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.request_software_version_failure)
-            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", strMsgBack(7)), strMsgBack)
+            RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", ResponseData(7)), ResponseData)
             LogFalse("Request Software Version Failure")
             Return 0
         End If
@@ -606,7 +606,7 @@ Partial Public Class CommManager
     Public Function RequestControllerRevisionClimateTalk() As Integer '-- ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Control_Rev
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Control_Rev
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -621,11 +621,11 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.request_controller_revision_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", RcvBuf(7)), RcvBuf)
             LogFalse("Request Controller Revision Failure")
@@ -639,7 +639,7 @@ Partial Public Class CommManager
     Public Function RequestControllerTypeClimateTalk() As Integer '-- ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Control_Type
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Control_Rev
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -654,11 +654,11 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.request_controller_type_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", RcvBuf(7)), RcvBuf)
             LogFalse("Request Controller Type Failure")
@@ -671,7 +671,7 @@ Partial Public Class CommManager
     Public Function RequestMotorProgramVersionClimateTalk() As Integer '-- ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Software_Version
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Software_Version
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -686,16 +686,16 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
         Dim i = 0
 
         ' Up to three attempts, each failure followed by a 300 ms sleep, so a final failure spends
         ' about 900 ms waiting in addition to the command time.
         Do While i < 3
-            If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+            If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
                 i = i + 1
                 Thread.Sleep(300)
             Else
@@ -713,7 +713,7 @@ Partial Public Class CommManager
     Public Function RequestSerialNumberClimateTalk() As String '-- ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Serial_Number
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Serial_Number
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -729,13 +729,13 @@ Partial Public Class CommManager
         End If
 
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
         Dim SerialValue As Integer
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.request_serial_number_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", RcvBuf(9)), RcvBuf)
             LogFalse("Request Serial Number Failure")
@@ -759,7 +759,7 @@ Partial Public Class CommManager
     Public Function RequestSpeedClimateTalk() As Integer '--ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Request_Speed
         Const Return_Length As Protocol_ClimateTalk.t_Return_Length = Protocol_ClimateTalk.t_Return_Length.Request_Software_Version
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -775,11 +775,11 @@ Partial Public Class CommManager
         End If
 
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
-        strMsgBack(0) = Return_Length
+        ResponseData(0) = Return_Length
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.request_speed_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", RcvBuf(7)), RcvBuf)
             LogFalse("Request Motor Speed Failure")
@@ -794,7 +794,7 @@ Partial Public Class CommManager
 
     Public Function StopStartMotorClimateTalk(ByVal StartStop As RunStop) As Boolean '-- ClimateTalk
         Const Cmd As Protocol_ClimateTalk.t_commands = Protocol_ClimateTalk.t_commands.Start_Stop_Motor
-        Dim strMsgBack(256) As Byte
+        Dim ResponseData(256) As Byte
 
         If Not Connected Then
             ConnectToPI(True, False)
@@ -809,12 +809,12 @@ Partial Public Class CommManager
             Return Nothing
         End If
 
-        ReDim strMsgBack(256)
+        ReDim ResponseData(256)
 
         ' The RunStop value is sent as the single data byte.
-        strMsgBack(0) = StartStop
+        ResponseData(0) = StartStop
 
-        If SendClimateTalkCommand(Cmd, 1, strMsgBack, Nothing) = False Then
+        If SendClimateTalkCommand(Cmd, 1, ResponseData, Nothing) = False Then
             LogErrorMessage(ComErr.stop_motor_failure)
             RaiseEvent OnErrorStatus(Me, ErrLib.Lookup("ClimateTalk", RcvBuf(7)), RcvBuf)
             LogFalse("Request Motor Torque Failure")
