@@ -165,7 +165,7 @@ Public Class ECMErrorLibraryManager
             End If
 
             Dim dv As System.Data.DataView = New System.Data.DataView(_ds.Tables("Error"))
-            dv.RowFilter = "ProtocolVersion = '" & ProtocolVersion & "' and ErrorCode = " & CInt(ErrorCode)
+            dv.RowFilter = "ProtocolVersion = '" & ProtocolVersion & "' and ErrorCode = " & ErrorCode
 
             ' If several rows share the same version and code, only the first row's message is
             ' returned.
