@@ -349,12 +349,11 @@ Partial Public Class LinearRegression2
         ' into the 3x3 normal matrix, so A(0,0) ends as the point count and A(0,1) as the sum of
         ' ln speed.
         Dim Y As Double(,) = New Double(2, 0) {}
-        Dim A_Inv As Matrix, X_Inv As Matrix
+        Dim mA As Matrix, mInv As Matrix
         Dim i As Integer, j As Integer, k As Integer
         'Calculate the square matrix and the vector
         Y(0, 0) = 1
         For k = 0 To d.Length - 1
-            Dim p As CurvePoint = CType(Me.CurvePoints()(k), CurvePoint)
             Y(1, 0) = d(k).LogMicroSpeed
             Y(2, 0) = d(k).LogMicroAirflow
             ' Only the upper triangle (j >= i) is accumulated here.
@@ -378,38 +377,37 @@ Partial Public Class LinearRegression2
             Loop
             i += 1
         Loop While (i <= 2)
-        A_Inv = New Matrix(A)
+        mA = New Matrix(A)
         Me._WarningMessage = ""
 
 
         ' A small determinant means the points barely vary in ln speed or ln airflow; this is a
         ' warning only, but a determinant of exactly 0 makes the inversion below throw
         ' MatrixSingularException.
-        If A_Inv.Determinant() < Me._MinSolutionDeterminant Then
+        If mA.Determinant() < Me._MinSolutionDeterminant Then
             Me._WarningMessage = "The data points provided are not distributed enough to calculate constants."
 
         End If
-        ' Inverse clones the array, so A_Inv keeps the normal matrix unchanged for Regress.
-        Dim Ai = New Matrix(A_Inv.Array)
-        X_Inv = Ai.Inverse(Ai)
-        Dim bi As Integer
-        Dim max As RegressionResultData = Nothing
-        Dim temp As RegressionResultData = Nothing
+        ' Inverse clones the array, so mA keeps the normal matrix unchanged for Regress.
+        mInv = mA.Inverse(mA)
+        Dim bestIndex As Integer
+        Dim best As RegressionResultData = Nothing
+        Dim candidate As RegressionResultData = Nothing
         Me._regressionResults = New RegressionResultData(A2_STEP_RESOLUTION) {}
         For k = 0 To A2_STEP_RESOLUTION
             ' Candidate A2 = k / 255; k = 0 gives 0, k = 51 gives 0.2, k = 255 gives 1.
-            Dim iValue As Single = CType(k / A2_STEP_RESOLUTION, Single)
+            Dim a2 As Single = CType(k / A2_STEP_RESOLUTION, Single)
             Try
-                temp = Me.Regress(iValue, d, X_Inv, A_Inv)
-                Me._regressionResults(k) = temp
-                If temp IsNot Nothing Then
+                candidate = Me.Regress(a2, d, mInv, mA)
+                Me._regressionResults(k) = candidate
+                If candidate IsNot Nothing Then
                     ' Strict less-than keeps the earliest (smallest A2) candidate on ties. A NaN
                     ' R2Error compares False, so once a best exists a NaN candidate never replaces
                     ' it.
-                    If max Is Nothing OrElse temp.R2Error < max.R2Error Then
-                        If Not temp.Constants Is Nothing Then
-                            max = temp
-                            bi = k
+                    If best Is Nothing OrElse candidate.R2Error < best.R2Error Then
+                        If Not candidate.Constants Is Nothing Then
+                            best = candidate
+                            bestIndex = k
                         End If
                     End If
                 End If
@@ -425,7 +423,7 @@ Partial Public Class LinearRegression2
         'finally, we have found the best solution, but we haven't saved the supporting information
         'so now that we have found the best solution, get the supporting information.
         'and update the constants
-        If max Is Nothing Then 'We cannot iterate through a single value - return empty result
+        If best Is Nothing Then 'We cannot iterate through a single value - return empty result
             ' Reached when every step returned Nothing or a result without constants.
             Me._ErrorMessage = "No set of constants can be calculated for the supplied data points."
             Me._regressionResult = New RegressionResultData(Nothing, True)
@@ -433,7 +431,7 @@ Partial Public Class LinearRegression2
             Try
                 ' The per-point values copied below are read from d after this call, so
                 ' re-evaluating at the winning A2 must come first.
-                Me._regressionResult = Me.Regress(CType(max.Constants.A2, Single), d, X_Inv, A_Inv)
+                Me._regressionResult = Me.Regress(CType(best.Constants.A2, Single), d, mInv, mA)
 
                 For iPoint = 0 To Me.CurvePoints().Count - 1
                     Dim pt As CurvePoint = CType(Me.CurvePoints()(iPoint), CurvePoint)
@@ -583,25 +581,25 @@ Partial Public Class LinearRegression2
         For i = 0 To data.Length - 1
             'get the calculated torque at this point
             'Use NEW constants
-            Dim tfoot As Double = AirflowHelper.AirflowToTorque(data(i).Speed, data(i).NormalizedAirflow, constants)
+            Dim calcTorque As Double = AirflowHelper.AirflowToTorque(data(i).Speed, data(i).NormalizedAirflow, constants)
             'and convert it to newtonMeters
-            Dim tN As Double = AirflowHelper.TorqueToMicro(tfoot)
+            Dim calcMicroTorque As Double = AirflowHelper.TorqueToMicro(calcTorque)
             'get the percentError
-            temp = 100 * ((tN / data(i).MicroTorque) - 1)
+            temp = 100 * ((calcMicroTorque / data(i).MicroTorque) - 1)
             ' Example: calculated torque 5% above measured gives temp 5; with weight 2 the point
             ' adds 10. Abs drops the sign.
             Dim pointPercentError As Double = System.Math.Abs(temp * data(i).r2Weight)
             pe += pointPercentError
 
             'get error
-            temp = (System.Math.Log(tN / data(i).MicroSpeed - constants.A2) - System.Math.Log(data(i).MicroTorque / data(i).MicroSpeed - constants.A2)) ^ 2
+            temp = (System.Math.Log(calcMicroTorque / data(i).MicroSpeed - constants.A2) - System.Math.Log(data(i).MicroTorque / data(i).MicroSpeed - constants.A2)) ^ 2
             ' The squared log difference is not finite when torque over speed minus A2 is zero or
             ' negative for either torque.
             temp = temp * data(i).r2Weight
             r += temp
 
             ' Stored in the same units as TorqueValue, not in micro units.
-            data(i).Tcalc = tfoot
+            data(i).Tcalc = calcTorque
             data(i).percentError = pointPercentError
             data(i).r2Error = temp
         Next
