@@ -91,8 +91,7 @@ Public Class Matrix
     End Function
 
     Public Sub Transpose()
-        Dim res(,) As Double = Me.Transpose(Me.Array)
-        Me.Array = res
+        Me.Array = Me.Transpose(Me.Array)
     End Sub
 
     Public Function Determinant() As Double
@@ -100,8 +99,7 @@ Public Class Matrix
     End Function
 
     Public Sub Inverse()
-        Dim res(,) As Double = Me.Inverse(Me.Array)
-        Me.Array = res
+        Me.Array = Me.Inverse(Me.Array)
     End Sub
 
     ''' <summary>
@@ -126,8 +124,7 @@ Public Class Matrix
 
         For i As Integer = 0 To Arows
             For j As Integer = 0 To Acols
-                Dim val As Double = A(i, j) * s
-                C(i, j) = val
+                C(i, j) = A(i, j) * s
             Next
         Next
         Return C
@@ -288,21 +285,21 @@ Public Class Matrix
 
         For i As Integer = 0 To UpperBound
             For j As Integer = 0 To UpperBound
-                Dim iCol As Integer = -1
+                Dim minorRow As Integer = -1
                 If i < row Then
-                    iCol = i
+                    minorRow = i
                 ElseIf i > row Then
-                    iCol = i - 1
+                    minorRow = i - 1
                 End If
 
-                Dim iRow As Integer = -1
+                Dim minorCol As Integer = -1
                 If j < col Then
-                    iRow = j
+                    minorCol = j
                 ElseIf j > col Then
-                    iRow = j - 1
+                    minorCol = j - 1
                 End If
 
-                If iCol > -1 AndAlso iRow > -1 Then tempArray(iCol, iRow) = A(i, j)
+                If minorRow > -1 AndAlso minorCol > -1 Then tempArray(minorRow, minorCol) = A(i, j)
             Next
         Next
         Return tempArray
