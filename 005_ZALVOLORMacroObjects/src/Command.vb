@@ -356,9 +356,9 @@ Public Class Command
 
 
             'Begin inserting values into arrary.
-            Dim cksum As Integer = -1
+            Dim lastSummedIndex As Integer = -1
 
-            Dim ct As String = Nothing
+            Dim valueText As String = Nothing
 
             ' Receive commands never prompt. The dialog shows only when PromptArgs is set and
             ' there is at least one argument.
@@ -452,15 +452,15 @@ Public Class Command
                         End If
 
                         If Trim(bd.Value) = "" Then
-                            ct = "0"
+                            valueText = "0"
                         Else
-                            ct = bd.Value
+                            valueText = bd.Value
                         End If
 
                         ' A blank formula is evaluated as "0". Results outside 0 to 255 raise
                         ' OverflowException.
                         byteArray(bd.Position) = _
-                        Convert.ToByte(iCalculator.Evaluate(ct, vars))
+                        Convert.ToByte(iCalculator.Evaluate(valueText, vars))
                         ' vars is rebuilt for each formula byte and must be empty again before the
                         ' next one or the Receive step below.
                         vars.Clear()
@@ -470,42 +470,42 @@ Public Class Command
                         ' Ignore bytes are sent as the fixed value in the definition, and blank
                         ' means 0.
                         If Trim(bd.Value) = "" Then
-                            ct = "0"
+                            valueText = "0"
                         Else
-                            ct = bd.Value
+                            valueText = bd.Value
                         End If
-                        byteArray(bd.Position) = Convert.ToByte(ct)
+                        byteArray(bd.Position) = Convert.ToByte(valueText)
 
 
                     Case ByteDefinition.ByteTypes.ReceiveValue
                         ' When sending, a ReceiveValue byte carries its stored value. In Receive
                         ' mode the same value feeds the Byte variables below.
                         If Trim(bd.Value) = "" Then
-                            ct = "0"
+                            valueText = "0"
                         Else
-                            ct = bd.Value
+                            valueText = bd.Value
                         End If
-                        byteArray(bd.Position) = Convert.ToByte(ct)
+                        byteArray(bd.Position) = Convert.ToByte(valueText)
 
 
                     Case ByteDefinition.ByteTypes.CheckSumV1Low
                         ' Only the first checksum byte sets the range, and every later checksum
                         ' byte reuses it. For example, with Low at position 6 and High at 7, both
                         ' sum bytes 0 to 5.
-                        If cksum < 0 Then cksum = bd.Position - 1
-                        byteArray(bd.Position) = ChecksumV1Low(byteArray, cksum)
+                        If lastSummedIndex < 0 Then lastSummedIndex = bd.Position - 1
+                        byteArray(bd.Position) = ChecksumV1Low(byteArray, lastSummedIndex)
 
                     Case ByteDefinition.ByteTypes.CheckSumV1High
-                        If cksum < 0 Then cksum = bd.Position - 1
-                        byteArray(bd.Position) = ChecksumV1High(byteArray, cksum)
+                        If lastSummedIndex < 0 Then lastSummedIndex = bd.Position - 1
+                        byteArray(bd.Position) = ChecksumV1High(byteArray, lastSummedIndex)
 
                     Case ByteDefinition.ByteTypes.CheckSumFletcherLow
-                        If cksum < 0 Then cksum = bd.Position - 1
-                        byteArray(bd.Position) = ChecksumFletcherLow(byteArray, cksum)
+                        If lastSummedIndex < 0 Then lastSummedIndex = bd.Position - 1
+                        byteArray(bd.Position) = ChecksumFletcherLow(byteArray, lastSummedIndex)
 
                     Case ByteDefinition.ByteTypes.CheckSumFletcherHigh
-                        If cksum < 0 Then cksum = bd.Position - 1
-                        byteArray(bd.Position) = ChecksumFletcherHigh(byteArray, cksum)
+                        If lastSummedIndex < 0 Then lastSummedIndex = bd.Position - 1
+                        byteArray(bd.Position) = ChecksumFletcherHigh(byteArray, lastSummedIndex)
 
                 End Select
             Next
@@ -608,9 +608,7 @@ Public Class Command
     ''' </summary>
     Public Function FriendlyString() As String
 
-        Dim retStr As String = Me.Name + GetArgValues(True, True)
-
-        Return retStr
+        Return Me.Name + GetArgValues(True, True)
 
     End Function
 
@@ -642,8 +640,7 @@ Public Class Command
         Catch ex As OverflowException
             ' Overflow in any byte turns into this marker instead of an exception, so the display
             ' still gets a label.
-            Dim retstring As String = Me.FriendlyString + "  -  ~~ERROR~~"
-            Return retstring
+            Return Me.FriendlyString + "  -  ~~ERROR~~"
 
         Catch ex As Exception
             Throw New ApplicationException(ex.Message)
@@ -656,25 +653,25 @@ Public Class Command
     ''' ChecksumV1Low and ChecksumV1High are the standard methods for 
     ''' calculating 1 and 2 byte checksums
     ''' </summary>
-    Public Function ChecksumV1Low(ByVal message() As Byte, ByVal sz As Integer) As Byte
+    Public Function ChecksumV1Low(ByVal message() As Byte, ByVal lastIndex As Integer) As Byte
         Dim retChecksum As Integer = 0
         Dim i As Int16
 
-        ' Convert.ToInt16 throws OverflowException when sz is above 32767.
-        For i = 0 To Convert.ToInt16(sz)
+        ' Convert.ToInt16 throws OverflowException when lastIndex is above 32767.
+        For i = 0 To Convert.ToInt16(lastIndex)
             retChecksum = retChecksum + message(i)
         Next i
-        ' sz is the last index included, not a count, so message must hold sz + 1 bytes. An sz of
-        ' -1 sums nothing and gives 0. For example, bytes 16,32,240 sum to 288, giving 32 here and
-        ' 1 from ChecksumV1High.
+        ' lastIndex is the last index included, not a count, so message must hold lastIndex + 1
+        ' bytes. A lastIndex of -1 sums nothing and gives 0. For example, bytes 16,32,240 sum to
+        ' 288, giving 32 here and 1 from ChecksumV1High.
         Return Convert.ToByte(retChecksum Mod 256)
     End Function
 
-    Public Function ChecksumV1High(ByVal message() As Byte, ByVal sz As Integer) As Byte
+    Public Function ChecksumV1High(ByVal message() As Byte, ByVal lastIndex As Integer) As Byte
         Dim retChecksum As Integer = 0
         Dim i As Int16
 
-        For i = 0 To Convert.ToInt16(sz)
+        For i = 0 To Convert.ToInt16(lastIndex)
             retChecksum = retChecksum + message(i)
         Next i
         ' Convert.ToByte throws OverflowException once the sum reaches 65536, which needs at least
@@ -688,14 +685,14 @@ Public Class Command
     ''' the checksum as high byte followed by the low byte which is a standard
     ''' expected for Sharp TV's.
     ''' </summary>
-    Public Function ChecksumFletcherLow(ByVal message() As Byte, ByVal sz As Integer) As Byte
+    Public Function ChecksumFletcherLow(ByVal message() As Byte, ByVal lastIndex As Integer) As Byte
 
         Dim sum1 As Integer = 0
         Dim sum2 As Integer = 0
         Dim i As Int16
         Dim chksum As Byte
 
-        For i = 0 To Convert.ToInt16(sz)
+        For i = 0 To Convert.ToInt16(lastIndex)
             ' Reducing Mod 255 on every step keeps both sums below 255, so long messages cannot
             ' overflow the Integer.
             sum1 = (sum1 + message(i)) Mod 255
@@ -710,7 +707,7 @@ Public Class Command
 
     End Function
 
-    Public Function ChecksumFletcherHigh(ByVal message() As Byte, ByVal sz As Integer) As Byte
+    Public Function ChecksumFletcherHigh(ByVal message() As Byte, ByVal lastIndex As Integer) As Byte
 
         Dim sum1 As Integer = 0
         Dim sum2 As Integer = 0
@@ -718,7 +715,7 @@ Public Class Command
         Dim tempchk As Byte
         Dim chksum As Byte
 
-        For i = 0 To Convert.ToInt16(sz)
+        For i = 0 To Convert.ToInt16(lastIndex)
             sum1 = (sum1 + message(i)) Mod 255
             sum2 = (sum1 + sum2) Mod 255
         Next
