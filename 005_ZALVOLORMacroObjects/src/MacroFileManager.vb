@@ -106,12 +106,12 @@ Public Class MacroFileManager
         Dim dirinfo As New DirectoryInfo(Me.UserFilesPath)
         ' GetFiles throws if the folder does not exist.
         Dim oFiles As Array = dirinfo.GetFiles("*" & MacroFileManager.GroupExtension)
-        Dim Groups_Renamed As New GroupCollection
+        Dim groups As New GroupCollection
 
         For Each fio As FileInfo In oFiles
-            Groups_Renamed.Add(DeserializeGroup(Path.Combine(Me.UserFilesPath, fio.Name)))
+            groups.Add(DeserializeGroup(Path.Combine(Me.UserFilesPath, fio.Name)))
         Next
-        Return Groups_Renamed
+        Return groups
     End Function
 
     Public Function GetMacros(ByVal MacroType As MacroFileManager.MacroTypeOptions, Optional ByVal MotorProductType As SyvaRa.UserMemory.ProductTypes = 9) As MacroCollection
