@@ -1,7 +1,6 @@
 Option Explicit On
 
 Imports System.Text
-Imports EcmMath.ZALVOLOR.Math
 
 Namespace ZALVOLOR.Math
     ''' <summary>

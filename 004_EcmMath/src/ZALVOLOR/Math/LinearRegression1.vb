@@ -1,5 +1,4 @@
 Imports System.Math
-Imports EcmMath.ZALVOLOR.Math
 
 Namespace ZALVOLOR.Math
     Partial Public Class LinearRegression1
