@@ -149,7 +149,7 @@ Public Class ExpressionEngine
     Private Sub Tokenize()
         Dim foundToken As Boolean
         Dim currToken As String
-        Dim firstNumericToken As Boolean
+        Dim minusStartsNumber As Boolean
 
         tokens = New ArrayList
         tokenizerPos = -1
@@ -157,7 +157,7 @@ Public Class ExpressionEngine
         If _expression.Length > 0 Then
             currToken = ""
             foundToken = False
-            firstNumericToken = True
+            minusStartsNumber = True
 
             Dim c As Char = NextChar()
             ' check for operators that can double for unary
@@ -168,13 +168,13 @@ Public Class ExpressionEngine
                     c = NextChar()
 
                     ' A "-" directly before a digit joins the number only when
-                    ' firstNumericToken is set. So "3-2" keeps "-" as an operator, while "(-2"
+                    ' minusStartsNumber is set. So "3-2" keeps "-" as an operator, while "(-2"
                     ' reads "-2" as one token.
                     If currToken = "-" AndAlso Char.IsNumber(c) _
-                            AndAlso firstNumericToken <> False Then
+                            AndAlso minusStartsNumber <> False Then
                         ' numeric constant token
                         currToken = GetNumberSequence(currToken, c)
-                        firstNumericToken = False
+                        minusStartsNumber = False
                     ElseIf (currToken = ">" Or currToken = "<") AndAlso c = "="c Then
                         currToken &= c
                         c = NextChar()
@@ -182,13 +182,13 @@ Public Class ExpressionEngine
 
                     ' Every token from this branch except ")" lets a following "-" and digit
                     ' be read as a signed number.
-                    firstNumericToken = (currToken <> ")")
+                    minusStartsNumber = (currToken <> ")")
                     foundToken = True
                 ElseIf Char.IsWhiteSpace(c) Then
                     c = NextChar()
                 ElseIf Char.IsNumber(c) Or (c = "."c) Then
                     currToken = GetNumberSequence("", c)
-                    firstNumericToken = False
+                    minusStartsNumber = False
                     foundToken = True
                 ElseIf c = "&"c Then
                     ' look for hex representation numbers, they start with &h
@@ -198,7 +198,7 @@ Public Class ExpressionEngine
                     ' throws.
                     If Char.ToLower(c) = "h"c Then
                         currToken = GetHexSequence("&", c)
-                        firstNumericToken = False
+                        minusStartsNumber = False
                         foundToken = True
                     Else
                         Throw New Exception("Invalid use of Hex conversion operator '&'")
@@ -223,7 +223,7 @@ Public Class ExpressionEngine
                     ' look for variables first - they can double for functions/constants
 
                     ' Check for Parameters first
-                    Dim filterKey As String = ""
+                    Dim matchedKey As String = ""
                     Dim foundKey As Boolean = False
 
                     Dim pKey As String
@@ -232,7 +232,7 @@ Public Class ExpressionEngine
                     ' not be Nothing here.
                     For Each pKey In _args.Keys
                         If pKey = currToken Then
-                            filterKey = pKey
+                            matchedKey = pKey
                             foundKey = True
                             Exit For
                         End If
@@ -242,13 +242,13 @@ Public Class ExpressionEngine
                         ' The value's text becomes the token, so it must read back as a number
                         ' in the evaluator. A negative value gives one signed token: "2-X"
                         ' with X = 5 becomes "2", "-", "-5" and yields 7.
-                        currToken = _args(filterKey).ToString
-                        firstNumericToken = False
+                        currToken = _args(matchedKey).ToString
+                        minusStartsNumber = False
                         isValid = True
                     ElseIf Array.IndexOf(validConstants, currToken.ToUpper) >= 0 Then
                         ' Token represents a constant
                         currToken = GetConstant(currToken.ToUpper).ToString
-                        firstNumericToken = False
+                        minusStartsNumber = False
                         isValid = True
                     ElseIf Array.IndexOf(validOperators, currToken.ToUpper) >= 0 Then
                         ' should have been found above, but this will catch case
@@ -256,11 +256,11 @@ Public Class ExpressionEngine
                         currToken = currToken.ToUpper
                         ' After AND, OR or XOR, a following "-" and digit is read as a signed
                         ' number.
-                        firstNumericToken = True
+                        minusStartsNumber = True
                         isValid = True
                     ElseIf Array.IndexOf(validFunctions, currToken.ToUpper) >= 0 Then
                         currToken = currToken.ToUpper
-                        firstNumericToken = False
+                        minusStartsNumber = False
                         isValid = True
                     End If
 
@@ -665,9 +665,9 @@ Public Class ExpressionEngine
 
         Select Case constant
             Case "PI"
-                result = 3.141592653589793
+                result = Math.PI
             Case "E"
-                result = 2.718281828459045
+                result = Math.E
         End Select
 
         Return result
@@ -738,8 +738,8 @@ Public Class ExpressionEngine
     ''' BYTE(4660, 1) gives 18.
     ''' </summary>
     Private Function BinBytePosition(ByVal num As Double, ByVal position As Integer) As Double
-        Dim tmp As Double = 255 << (8 * position)
-        Return Convert.ToInt64(CDbl(Convert.ToInt64(num) And Convert.ToInt64(tmp))) >> (8 * position)
+        Dim mask As Double = 255 << (8 * position)
+        Return Convert.ToInt64(CDbl(Convert.ToInt64(num) And Convert.ToInt64(mask))) >> (8 * position)
     End Function
 
     Private Function MathLogE(ByVal a As Double) As Double
