@@ -183,14 +183,14 @@ Public Class frmExpressionBuilder
     End Sub
 
     Private Sub frmExpressionBuilder_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        Dim width As Double
+        Dim onePercent As Double
         With ClientSize
             ' With a client width of 945, one percent is 9.45, so the grid gets 302, functions 331
             ' and operators 302.
-            width = .Width / 100
-            dgArgs.Width = Convert.ToInt32(width * 32)
-            listFunctions.Width = Convert.ToInt32(width * 35)
-            listOperators.Width = Convert.ToInt32(width * 32)
+            onePercent = .Width / 100
+            dgArgs.Width = Convert.ToInt32(onePercent * 32)
+            listFunctions.Width = Convert.ToInt32(onePercent * 35)
+            listOperators.Width = Convert.ToInt32(onePercent * 32)
         End With
 
     End Sub
