@@ -31,12 +31,12 @@ End Class
 Public Class NamedValueCollection
     Inherits CollectionBase
 
-    Public Function Add(ByVal oArgument As NamedValue) As Integer
-        Return MyBase.InnerList.Add(oArgument)
+    Public Function Add(ByVal oNamedValue As NamedValue) As Integer
+        Return MyBase.InnerList.Add(oNamedValue)
     End Function
 
-    Public Sub Remove(ByVal oArgument As NamedValue)
-        MyBase.InnerList.Remove(oArgument)
+    Public Sub Remove(ByVal oNamedValue As NamedValue)
+        MyBase.InnerList.Remove(oNamedValue)
     End Sub
 
     Public Default Property Item(ByVal index As Integer) As NamedValue
