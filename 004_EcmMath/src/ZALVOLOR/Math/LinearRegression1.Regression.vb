@@ -4,7 +4,7 @@ Namespace ZALVOLOR.Math
     Partial Public Class LinearRegression1
 
         ''' <summary>
-        ''' Fits the constants to Point0Collection. A2 is stepped over A2STEPRESOLUTION + 1 values
+        ''' Fits the constants to CurvePoints. A2 is stepped over A2STEPRESOLUTION + 1 values
         ''' from 0 to 1; for each, ln(T/N - A2) = ln(A3) + (A4 - 1)*ln(N) + A1*ln(Q) is solved by
         ''' least squares (N, T and Q on the controller scales) and its residual and mean percent
         ''' error are added to A2Residuals and A2Errors. The step with the least residual becomes
@@ -12,11 +12,11 @@ Namespace ZALVOLOR.Math
         ''' point's Torque is first set from Constants at its objective airflow.
         ''' </summary>
         Public Sub Regress()
-            Dim n As Integer = Me.Point0Collection.Count
+            Dim n As Integer = Me.CurvePoints.Count
             Dim lnN(n - 1) As Double, lnQ(n - 1) As Double, tn(n - 1) As Double
             Dim A(2, 2) As Double
             For i As Integer = 0 To n - 1
-                Dim p As CurvePoint = CType(Me.Point0Collection(i), CurvePoint)
+                Dim p As CurvePoint = CType(Me.CurvePoints(i), CurvePoint)
                 If Me._calcMode = CalcModeOptions.Airflow Then
                     p.Torque = AirflowHelper.AirflowToTorque(p.Speed, p.ObjectiveAirflow / Me._maxAirflow, Me._constants)
                 End If
@@ -61,7 +61,7 @@ Namespace ZALVOLOR.Math
                     Dim pctError As Double = 0
                     For i As Integer = 0 To n - 1
                         Dim fit As Double = s(0, 0) + s(1, 0) * lnN(i) + s(2, 0) * lnQ(i)
-                        Dim w As Double = CType(Me.Point0Collection(i), CurvePoint).ErrorWeight
+                        Dim w As Double = CType(Me.CurvePoints(i), CurvePoint).ErrorWeight
                         residual += w * (fit - y(i)) ^ 2
                         pctError += w * Abs(100 * ((Exp(fit) + a2) / tn(i) - 1))
                     Next
@@ -79,7 +79,7 @@ Namespace ZALVOLOR.Math
             End If
             Me._constants = best
             For i As Integer = 0 To n - 1
-                Dim p As CurvePoint = CType(Me.Point0Collection(i), CurvePoint)
+                Dim p As CurvePoint = CType(Me.CurvePoints(i), CurvePoint)
                 p.CalculatedTorque = AirflowHelper.AirflowToTorque(p.Speed, p.Airflow / Me._maxAirflow, best)
                 p.R2Error = (Log(p.CalculatedTorque / p.Speed * TORQUEMULTIPLIER / SPEEDMULTIPLIER - best.A2) - Log(tn(i) - best.A2)) ^ 2
             Next

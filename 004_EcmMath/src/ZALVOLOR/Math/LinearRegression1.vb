@@ -45,7 +45,7 @@ Namespace ZALVOLOR.Math
 #Region "Public Statics"
 
         Public Event Progress(ByVal sender As LinearRegression1, ByVal completeUnits As Integer, ByVal totalUnits As Integer, ByVal progressUnit As String)
-        Public Point0Collection As New ArrayList()
+        Public CurvePoints As New ArrayList()
 
 #End Region
 
@@ -126,53 +126,53 @@ Namespace ZALVOLOR.Math
         End Sub
 
         ''' <summary>
-        ''' Appends to Point0Collection without clearing it. Each DoTest call adds another 35
+        ''' Appends to CurvePoints without clearing it. Each DoTest call adds another 35
         ''' points, so a second call leaves 70, with every point duplicated.
         ''' </summary>
         Public Sub Load4248_2()
             _calcMode = CalcModeOptions.Torque
             _maxAirflow = 1750
-            Me.Point0Collection.Add(New CurvePoint(928.0, 1.0, 2185.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(977.0, 1.0, 2125.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1054.0, 1.0, 2027.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1114.0, 1.0, 1919.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1159.0, 1.0, 1861.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(928.0, 1.0, 2185.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(977.0, 1.0, 2125.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1054.0, 1.0, 2027.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1114.0, 1.0, 1919.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1159.0, 1.0, 1861.0, 0.0, 1.0))
 
-            Me.Point0Collection.Add(New CurvePoint(870.0, 0.85, 2002.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(923.0, 0.85, 1956.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1010.0, 0.85, 1815.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1070.0, 0.85, 1764.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1119.0, 0.85, 1679.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(870.0, 0.85, 2002.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(923.0, 0.85, 1956.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1010.0, 0.85, 1815.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1070.0, 0.85, 1764.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1119.0, 0.85, 1679.0, 0.0, 1.0))
 
-            Me.Point0Collection.Add(New CurvePoint(830.0, 0.75, 1865.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(875.0, 0.75, 1815.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(961.0, 0.75, 1705.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1030.0, 0.75, 1606.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1070.0, 0.75, 1533.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(830.0, 0.75, 1865.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(875.0, 0.75, 1815.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(961.0, 0.75, 1705.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1030.0, 0.75, 1606.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1070.0, 0.75, 1533.0, 0.0, 1.0))
 
-            Me.Point0Collection.Add(New CurvePoint(745.0, 0.6, 1641.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(792.0, 0.6, 1580.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(884.0, 0.6, 1432.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(962.0, 0.6, 1348.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(1018.0, 0.6, 1271.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(745.0, 0.6, 1641.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(792.0, 0.6, 1580.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(884.0, 0.6, 1432.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(962.0, 0.6, 1348.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(1018.0, 0.6, 1271.0, 0.0, 1.0))
 
-            Me.Point0Collection.Add(New CurvePoint(670.0, 0.5, 1498.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(730.0, 0.5, 1418.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(830.0, 0.5, 1274.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(908.0, 0.5, 1156.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(980.0, 0.5, 1061.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(670.0, 0.5, 1498.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(730.0, 0.5, 1418.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(830.0, 0.5, 1274.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(908.0, 0.5, 1156.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(980.0, 0.5, 1061.0, 0.0, 1.0))
 
-            Me.Point0Collection.Add(New CurvePoint(578.0, 0.35, 1233.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(660.0, 0.35, 1112.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(757.0, 0.35, 959.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(855.0, 0.35, 808.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(922.0, 0.35, 720.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(578.0, 0.35, 1233.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(660.0, 0.35, 1112.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(757.0, 0.35, 959.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(855.0, 0.35, 808.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(922.0, 0.35, 720.0, 0.0, 1.0))
 
-            Me.Point0Collection.Add(New CurvePoint(513.0, 0.25, 1000.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(597.0, 0.25, 883.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(715.0, 0.25, 687.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(832.0, 0.25, 518.0, 0.0, 1.0))
-            Me.Point0Collection.Add(New CurvePoint(894.0, 0.25, 430.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(513.0, 0.25, 1000.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(597.0, 0.25, 883.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(715.0, 0.25, 687.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(832.0, 0.25, 518.0, 0.0, 1.0))
+            Me.CurvePoints.Add(New CurvePoint(894.0, 0.25, 430.0, 0.0, 1.0))
         End Sub
 
 
