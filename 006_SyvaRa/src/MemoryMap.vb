@@ -27,9 +27,7 @@ Public Class MemoryMap
     ''' "C:\maps\vEEenduraProDef.bin1".
     ''' </summary>
     Public Sub New(Optional ByVal MotorProductType As UserMemory.ProductTypes = UserMemory.ProductTypes.ENDURA_PRO, Optional ByVal Path As String = "")
-        Dim encoder As New ASCIIEncoding
-
-        Dim ciphertext() As Byte
+        Dim plaintext() As Byte
         Dim BinaryDirectory As String = ""
         Dim DestFile As String = GetFileName(MotorProductType)
 
@@ -73,11 +71,11 @@ Public Class MemoryMap
 
             Dim myDecryptor As New CryptoStream(fsrRead, DecryptorFromInterface, CryptoStreamMode.Read)
 
-            ciphertext = New Byte(0 To numBytesToRead) {}
+            plaintext = New Byte(0 To numBytesToRead) {}
 
-            Dim BytesRead As Long = myDecryptor.Read(ciphertext, 0, numBytesToRead)
+            Dim BytesRead As Long = myDecryptor.Read(plaintext, 0, numBytesToRead)
             ' Padding is removed on decryption, so only the bytes actually returned are wrapped.
-            DecryptedXML = New MemoryStream(ciphertext, 0, CInt(BytesRead))
+            DecryptedXML = New MemoryStream(plaintext, 0, CInt(BytesRead))
 
             fsrRead.Close()
             End Using
@@ -128,8 +126,7 @@ Public Class MemoryMap
 
     Public ReadOnly Property EETable() As DataTable
         Get
-            Dim dt As DataTable = Tables("vEEDef")
-            Return dt
+            Return Tables("vEEDef")
         End Get
     End Property
 
@@ -305,8 +302,7 @@ Public Class MemoryMap
 
     Public Property Override(ByVal strParameterName As String) As Boolean
         Get
-            Dim bOverride As Boolean = CType(Me.GetRowForParameter(strParameterName).Item("override"), Boolean)
-            Return bOverride
+            Return CType(Me.GetRowForParameter(strParameterName).Item("override"), Boolean)
         End Get
         Set(ByVal Value As Boolean)
             ' A missing parameter raises an exception whose message shows the name after
