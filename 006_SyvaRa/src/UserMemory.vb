@@ -1588,7 +1588,7 @@ Public MustInherit Class UserMemory
     ''' <summary>
     ''' Y value at pointOnXAxis of the line through (x1, y1) and (x2, y2).
     ''' </summary>
-    Public Shared Function GetIntercetion(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal pointOnXAxis As Double) As Double
+    Public Shared Function Interpolate(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal pointOnXAxis As Double) As Double
         If x2 = x1 Then Return y1
         Return y1 + (y2 - y1) * (pointOnXAxis - x1) / (x2 - x1)
     End Function

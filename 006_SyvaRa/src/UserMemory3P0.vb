@@ -910,9 +910,9 @@ Public Class UserMemory3P0
 
             Dim intersect As Double
             If isDCOffGreaterThanMin Then
-                intersect = UserMemory.GetIntercetion(0, demandMax, 100, 0, DCOff)
+                intersect = UserMemory.Interpolate(0, demandMax, 100, 0, DCOff)
             Else
-                intersect = UserMemory.GetIntercetion(0, ProperDemand(PWMDemand(PWMDemandLevel.Min)), indexOfDCMaxValue, demandMax, DCOff)
+                intersect = UserMemory.Interpolate(0, ProperDemand(PWMDemand(PWMDemandLevel.Min)), indexOfDCMaxValue, demandMax, DCOff)
             End If
             AddMotorInfoRow(dt, "Demand Min:", String.Format("{0:N0} {1}", intersect, airflowUnitsText))    'Demand Min
 

@@ -711,9 +711,9 @@ Public Class UserMemory59
                 Dim DemandMin As Double
 
                 If reverse Then
-                    DemandMin = GetIntercetion(0, MaxDemand, 100, 0, DC_Off)
+                    DemandMin = Interpolate(0, MaxDemand, 100, 0, DC_Off)
                 Else
-                    DemandMin = GetIntercetion(0, .ProperDemand(.PWMDemand(UserMemory.PWMDemandLevel.Min)), DC_Max, MaxDemand, DC_Off)
+                    DemandMin = Interpolate(0, .ProperDemand(.PWMDemand(UserMemory.PWMDemandLevel.Min)), DC_Max, MaxDemand, DC_Off)
                 End If
 
 

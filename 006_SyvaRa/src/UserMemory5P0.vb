@@ -1757,7 +1757,7 @@ Public Class UserMemory5P0
                 Return MinDemand
             End If
 
-            Return CType(GetIntercetion(TurnOffPointAsPercent, MinDemand, MaxDutyCycle, MaxDemand, TurnOnPointAsPercent), Short)
+            Return CType(Interpolate(TurnOffPointAsPercent, MinDemand, MaxDutyCycle, MaxDemand, TurnOnPointAsPercent), Short)
         End Get
     End Property
 

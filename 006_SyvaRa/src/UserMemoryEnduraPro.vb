@@ -372,7 +372,7 @@ Public Class UserMemoryEnduraPro
             If OnDemandInterpolation Then
                 Return MinDemand
             Else
-                Return GetIntercetion(TurnOffPointAsPercent, MinDemand, MaxDutyCycle, MaxDemand, TurnOnPointAsPercent)
+                Return Interpolate(TurnOffPointAsPercent, MinDemand, MaxDutyCycle, MaxDemand, TurnOnPointAsPercent)
             End If
         End Get
     End Property

@@ -192,7 +192,7 @@ Public Class UserMemory_MPT_35
         DemandUnits = savedDemandUnits
         ' Passes the two-point line from (0, Min demand) to (DC Max, Max demand), with DC Off as
         ' the x position.
-        Dim demandMinCalculated As Double = GetIntercetion(x1:=0, y1:=demandMin, _
+        Dim demandMinCalculated As Double = Interpolate(x1:=0, y1:=demandMin, _
                 x2:=dcMax, y2:=demandMax, pointOnXAxis:=dcOff)
         AddMotorInfoRow(dataTable, "Demand Min:", String.Format("{0:N2} {1}", demandMinCalculated, "oz-ft"))
         AddMotorInfoRow(dataTable, "Demand Max:", String.Format("{0:N2} {1}", demandMax, "oz-ft"))
