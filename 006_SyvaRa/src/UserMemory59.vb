@@ -1398,8 +1398,8 @@ Public Class UserMemory59
 
 
     Private Sub SetDemandConstant(ByVal constant As ConstantLetter, ByVal value As Double)
-        Dim Value_Decode As Short
-        Dim Value_Decode2 As Integer
+        Dim encoded As Short
+        Dim encodedWord As Integer
         Select Case constant
             Case ConstantLetter.A1
 
@@ -1411,8 +1411,8 @@ Public Class UserMemory59
                 End If
                 ' Example: 1.5 gives 127.5, which Math.Round (half to even) makes 128, read back
                 ' as 1.502.
-                Value_Decode = CShort(Math.Round((value - 1) * 255))
-                Me.ByteValueAt(LookupDemandConstantTag(constant)) = CByte(Value_Decode And &HFF)
+                encoded = CShort(Math.Round((value - 1) * 255))
+                Me.ByteValueAt(LookupDemandConstantTag(constant)) = CByte(encoded And &HFF)
             Case ConstantLetter.A2
 
                 'verify the value is within limits
@@ -1422,8 +1422,8 @@ Public Class UserMemory59
                     value = 0
                 End If
                 ' A2 = byte / 255, giving a range of 0 to 1.
-                Value_Decode = CShort(Math.Round(value * 255))
-                Me.ByteValueAt(LookupDemandConstantTag(constant)) = CByte(Value_Decode And &HFF)
+                encoded = CShort(Math.Round(value * 255))
+                Me.ByteValueAt(LookupDemandConstantTag(constant)) = CByte(encoded And &HFF)
 
             ' A3 is stored as the word round(log2(1/value) / 2 * 4096), so the value is 2^-(2 *
             ' word / 4096). Example: 0.001 gives log2(1000) = 9.9658, which halved and scaled is
@@ -1444,8 +1444,8 @@ Public Class UserMemory59
 
                 ' one nibble contains the higher 4-bits, the remaining 12-bits go into the other byte
 
-                Value_Decode2 = CInt(Math.Round(Math.Log(1.0 / value) / Math.Log(2.0) / 2.0 * 4096.0))
-                Me.WordValueAt(LookupDemandConstantTag(constant)) = Value_Decode2 And &HFFFF
+                encodedWord = CInt(Math.Round(Math.Log(1.0 / value) / Math.Log(2.0) / 2.0 * 4096.0))
+                Me.WordValueAt(LookupDemandConstantTag(constant)) = encodedWord And &HFFFF
 
             Case ConstantLetter.A4
                 ' NOTE: A4 is not a continous variable, it must be represented as a discreet value.
@@ -1458,8 +1458,8 @@ Public Class UserMemory59
                     value = 0
                 End If
                 ' A4 = byte * 2 / 255. Example: 1 gives 127.5, rounded to 128, read back as 1.004.
-                Value_Decode = CShort(Math.Round(value * 255 / 2))
-                Me.ByteValueAt(LookupDemandConstantTag(ConstantLetter.A4)) = CByte(Value_Decode And &HFF)
+                encoded = CShort(Math.Round(value * 255 / 2))
+                Me.ByteValueAt(LookupDemandConstantTag(ConstantLetter.A4)) = CByte(encoded And &HFF)
 
             Case Else
                 ' Unknown letters are ignored here, while the getter throws.
