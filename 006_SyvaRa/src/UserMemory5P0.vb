@@ -920,7 +920,7 @@ Public Class UserMemory5P0
 
     Public Overloads Property SlewRate(mode As Profile.Profile_Slew_Rate_Mode) As Slew_Rate
         Get
-            Return GetSlewRate2(mode)
+            Return GetProfileSlewRate(mode)
         End Get
         Set(value As Slew_Rate)
             SetSlewRate(mode, value)
@@ -1157,8 +1157,8 @@ Public Class UserMemory5P0
 
             Return _currentValue
         End Get
-        Set(ByVal An_Integer As Short)
-            SetAirflowDemandMax(An_Integer)
+        Set(ByVal value As Short)
+            SetAirflowDemandMax(value)
         End Set
     End Property
 
@@ -2105,11 +2105,11 @@ Public Class UserMemory5P0
 
                 ' Value = 2^(-2 * exponent) = 2^(-word / 2048). Example: word 20410 gives exponent
                 ' 4.983 and A3 = 0.001.
-                Dim __2p16X As Double = Math.Exp((exponent) * 2 * Math.Log(2))
-                If __2p16X = 0 Then
+                Dim reciprocal As Double = Math.Exp((exponent) * 2 * Math.Log(2))
+                If reciprocal = 0 Then
                     Return 1
                 Else
-                    Return 1.0 / __2p16X
+                    Return 1.0 / reciprocal
                 End If
             Case ConstantLetter.A4
                 Return (ByteValueAt(LookupDemandConstantTag(constant))) * 2 / 255
@@ -2338,19 +2338,19 @@ Public Class UserMemory5P0
     ''' slew rate. For the run modes, a set bit means Skip.
     ''' </summary>
     Private Function GetProfileHeatPumpRunMode(run As Profile.Profile_Run) As Profile.Profile_Heat_Pump_Run_Mode
-        Dim _ptrnByte As Byte = Me.ByteValueAt("_nvFlg2_23")
+        Dim runModeBits As Byte = Me.ByteValueAt("_nvFlg2_23")
 
         Select Case run
             Case Profile.Profile_Run.PreRun
-                _ptrnByte = _ptrnByte And &H8
+                runModeBits = runModeBits And &H8
             Case Profile.Profile_Run.ShortRun
-                _ptrnByte = _ptrnByte And &H4
+                runModeBits = runModeBits And &H4
             Case Profile.Profile_Run.OffDelay
-                _ptrnByte = _ptrnByte And &H2
+                runModeBits = runModeBits And &H2
         End Select
 
         ' A run outside the three cases keeps the whole byte, so any set bit reports Skip.
-        If _ptrnByte <> 0 Then
+        If runModeBits <> 0 Then
             Return Profile.Profile_Heat_Pump_Run_Mode.Skip
         Else
             Return Profile.Profile_Heat_Pump_Run_Mode.Same_As_Cool
@@ -2444,7 +2444,7 @@ Public Class UserMemory5P0
         Return tag
     End Function
 
-    Private Function GetSlewRate2(mode As Profile.Profile_Slew_Rate_Mode) As Slew_Rate
+    Private Function GetProfileSlewRate(mode As Profile.Profile_Slew_Rate_Mode) As Slew_Rate
         Dim tag As String = LookupSlewRateTag(mode)
 
         Select Case mode
