@@ -640,13 +640,13 @@ Partial Public Class UserMemory_MPT_29
             SpeedRange = Speed_Range.High
         ElseIf SpeedRange = Speed_Range.High AndAlso speedAsRPM <= 1484 Then
             'Indicates whether we can change SpeedRange from High to Low
-            Dim condGo As Boolean = True
+            Dim canUseLowRange As Boolean = True
             'Only speedAsRPM <= 1484, min and max pwm both have to less than 1484.
             If SpeedInRPM(Me.PWMDemand(PWMDemandLevel.Min)) > 1484 _
                 OrElse SpeedInRPM(Me.PWMDemand(PWMDemandLevel.Max)) > 1484 Then
-                condGo = False
+                canUseLowRange = False
             End If
-            If True = condGo Then
+            If True = canUseLowRange Then
                 ' Force pwm value to 'Low' range;
                 ' Do this by scaling the pwm value for 44 multipliers instead of 22
                 PWMDemand(PWMDemandLevel.Min) = CalcSpeedToByteValue(SpeedInRPM(PWMDemand(PWMDemandLevel.Min)), GetSpeedFactorBySpeedRange(Speed_Range.Low))
