@@ -1588,7 +1588,7 @@ Public Class UserMemory5P0
 
     Private Function ConvertMapValueToConstant(value As UInt16) As Double
         Dim _exponent As Byte = CByte(value And CUShort(7))
-        Dim _temp As Short = CType(BitConverter.ToInt16(BitConverter.GetBytes(value), 0), Int16) / (2 ^ 3)
+        Dim _temp As Short = BitConverter.ToInt16(BitConverter.GetBytes(value), 0) / (2 ^ 3)
 
         Return _temp / (2 ^ _exponent)
     End Function
@@ -2981,9 +2981,9 @@ Public Class UserMemory5P0
             ' Other factors store value * 128, capped at 255, giving 0 to 1.99 in steps of 1/128;
             ' 1.5 stores 192. Without truncate, the Byte conversion rounds to even. A negative
             ' result that does not round to 0 throws OverflowException.
-            _temp = CType(Math.Truncate(Math.Min(CType(value * 128, Single), 255)), Byte)
+            _temp = CType(Math.Truncate(Math.Min(value * 128, 255)), Byte)
         Else
-            _temp = CType(Math.Min(CType(value * 128, Single), 255), Byte)
+            _temp = CType(Math.Min(value * 128, 255), Byte)
         End If
 
         Me.ByteValueAt(LookupMultKTag(factor)) = _temp
