@@ -654,14 +654,14 @@ Public Class UserMemorySyMAXi56
             Dim multiple() As Integer = {0, 5, 7, 9, 12, 15, 20, 27, 36, 47, 63, 83, 110, 145, 193, 255}
             ' The result is _nvDelMax * multiple * 0.1 / 4, rounded to even. Example: _nvDelMax 40
             ' and nibble 3 (multiple 9) give 40 * 9 * 0.1 / 4 = 9.
-            Return CType(CType(Max_Tap_Value * CType(multiple(time_on_Tap), Short) * stepMS / 4, Short), Short)
+            Return CType(Max_Tap_Value * CType(multiple(time_on_Tap), Short) * stepMS / 4, Short)
         End Get
 
         Set(ByVal value As Short)
             Dim MaxTapValue As Byte = Me.ByteValueAt("_nvDelMax")
             Dim oldDelayFlags As Byte = Me.ByteValueAt("_nvDelFlg" & tapNo.ToString.Remove(0, 1))
             Dim newTimeOnTap As Byte = 0
-            Dim stepMQS As Double = 0.1
+            Dim stepMS As Double = 0.1
             Dim factor(15) As Integer
 
             ' This table must stay identical to the getter's multiple() array and to the one in
@@ -687,7 +687,7 @@ Public Class UserMemorySyMAXi56
             ' must equal a table entry exactly. Example: _nvDelMax 40 and value 9 give 9 * 4 / 4 =
             ' 9, which is index 3. Any other result makes IndexOf return -1, which does not fit in
             ' a Byte. An _nvDelMax of 0 makes the divisor zero.
-            newTimeOnTap = CType(Array.IndexOf(factor, Int32.Parse(CType(CType(value * CInt(4) / (MaxTapValue * stepMQS), Short), String))), Byte)
+            newTimeOnTap = CType(Array.IndexOf(factor, Int32.Parse(CType(CType(value * 4 / (MaxTapValue * stepMS), Short), String))), Byte)
             '_nvDelFlg1/2/3/4/5/6/7/8 b4-b7 = time on tap  This facilitates the off delay toggling.
             Me.ByteValueAt("_nvDelFlg" & tapNo.ToString.Remove(0, 1)) = CType((newTimeOnTap << 4) + (oldDelayFlags And &HF) And &HFF, Byte)
         End Set
