@@ -1049,7 +1049,7 @@ Public Class UserMemorySpa
                 ' of "0.00".
                 If CSng(Me.Demand(tapNo)) Then
                     ' The demand is shown as a percentage of 255. Example: 128 prints "50.20".
-                    Return Format(CDbl(CDbl(Me.Demand(tapNo)) / 255 * 100), "0.00")
+                    Return Format(CDbl(Me.Demand(tapNo)) / 255 * 100, "0.00")
                 Else
                     Return ""
                 End If
