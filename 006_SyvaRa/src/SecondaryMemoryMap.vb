@@ -39,12 +39,9 @@ Public Class SecondaryMemoryMap
 
     ' METHODS ================================================================
     Public Sub New(Optional ByVal MotorProductType As UserMemory.ProductTypes = UserMemory.ProductTypes.ECM_3_0, Optional ByVal Path As String = "")
-        ' Setup the ANSI Encoder for our Strings here
-        Dim _encoder As New System.Text.ASCIIEncoding
-
         Dim DataArray() As Byte
         Dim encryptedFile As String
-        Dim folderExists As Boolean
+        Dim fileFound As Boolean
         Dim strBinName As String
 
         ' Based on the settings of the memory, determine the proper NVM file.
@@ -70,19 +67,19 @@ Public Class SecondaryMemoryMap
 
             ' Search order is the path built above first, then the base directory, its bin folder
             ' and the fixed folders; the first folder holding the .bin1 file wins.
-            folderExists = False
+            fileFound = False
             'make default file location the first directory in the list to search
             lstBaseDirectories.Insert(0, encryptedFile)
 
             For Each BaseDirectory As String In lstBaseDirectories
                 encryptedFile = System.IO.Path.Combine(BaseDirectory, strBinName)
                 If System.IO.File.Exists(encryptedFile & ".bin1") Then
-                    folderExists = True
+                    fileFound = True
                     Exit For
                 End If
             Next
 
-            If (Not (folderExists)) Then
+            If (Not (fileFound)) Then
                 ' The message shows only the last path tried.
                 Throw New UserMemoryException("Secondary Memory Map Bin 1 file not found." & vbLf & encryptedFile & ".bin1")
             End If
@@ -315,8 +312,7 @@ Public Class SecondaryMemoryMap
     Public Function GetRowForID(ByVal id As String) As DataRow
         ' The id must parse as a Long, otherwise this throws FormatException; an id with no row
         ' returns Nothing.
-        Dim eeprmRow As DataRow = EETable.Rows.Find(Long.Parse(id))
-        Return eeprmRow
+        Return EETable.Rows.Find(Long.Parse(id))
     End Function
 
     ''' <summary>
