@@ -86,7 +86,7 @@ Public Class UserMemory_MPT_35
             ' bit is written again.
             m_PgmVolts = "277v"
 
-            'need to set motor voltage bit too - bug 136 - if smcp sends an hp command, the MPT_35
+            'need to set motor voltage bit too - if smcp sends an hp command, the MPT_35
             'hp command resets the entire config command. This leaves it off, and smcp loses the control
             'voltage, even though it's written to the ee.
             SetMotorVoltage()
