@@ -23,27 +23,27 @@ Public Class SecondaryUserMemoryEndura
         ' as they were before this Select.
         Select Case ReadMode
             Case ReadType.DiagnosticInfo
-                UserMemoryBytesToReadWrite = 256
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 0
+                UserMemoryBytesToReadWrite = BytesToReadWriteDiagnostic
+                UserMemoryStartingOffsetLow = AddressOffSetLowDiagnostic
+                UserMemoryStartingOffsetHigh = AddressOffSetHighDiagnostic
             Case ReadType.Full
                 ' CShort throws OverflowException if szEE is above 32767, since the byte count is
                 ' a 16-bit signed value.
                 UserMemoryBytesToReadWrite = CShort(szEE)
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 0
+                UserMemoryStartingOffsetLow = AddressOffSetLowFull
+                UserMemoryStartingOffsetHigh = AddressOffSetHighFull
             Case ReadType.UserArea
-                UserMemoryBytesToReadWrite = 1792
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 1
+                UserMemoryBytesToReadWrite = BytesToReadWriteUserArea
+                UserMemoryStartingOffsetLow = AddressOffSetLowUserArea
+                UserMemoryStartingOffsetHigh = AddressOffSetHighUserArea
             Case ReadType.SmallChip
-                UserMemoryBytesToReadWrite = 512
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 0
+                UserMemoryBytesToReadWrite = BytesToReadWriteFullShort
+                UserMemoryStartingOffsetLow = AddressOffSetLowFull
+                UserMemoryStartingOffsetHigh = AddressOffSetHighFull
             Case ReadType.UserAreaSmallChip
-                UserMemoryBytesToReadWrite = 256
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 1
+                UserMemoryBytesToReadWrite = BytesToReadWriteUserAreaShort
+                UserMemoryStartingOffsetLow = AddressOffSetLowUserArea
+                UserMemoryStartingOffsetHigh = AddressOffSetHighUserArea
         End Select
 
         Map = New SecondaryMemoryMap(UserMemory.ProductTypes.ENDURA, Path)
@@ -127,25 +127,25 @@ Public Class SecondaryUserMemorySyMax
 
         Select Case ReadMode
             Case ReadType.DiagnosticInfo
-                UserMemoryBytesToReadWrite = 256
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 0
+                UserMemoryBytesToReadWrite = BytesToReadWriteDiagnostic
+                UserMemoryStartingOffsetLow = AddressOffSetLowDiagnostic
+                UserMemoryStartingOffsetHigh = AddressOffSetHighDiagnostic
             Case ReadType.Full
                 UserMemoryBytesToReadWrite = CShort(szEE)
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 0
+                UserMemoryStartingOffsetLow = AddressOffSetLowFull
+                UserMemoryStartingOffsetHigh = AddressOffSetHighFull
             Case ReadType.UserArea
-                UserMemoryBytesToReadWrite = 1792
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 1
+                UserMemoryBytesToReadWrite = BytesToReadWriteUserArea
+                UserMemoryStartingOffsetLow = AddressOffSetLowUserArea
+                UserMemoryStartingOffsetHigh = AddressOffSetHighUserArea
             Case ReadType.SmallChip
-                UserMemoryBytesToReadWrite = 512
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 0
+                UserMemoryBytesToReadWrite = BytesToReadWriteFullShort
+                UserMemoryStartingOffsetLow = AddressOffSetLowFull
+                UserMemoryStartingOffsetHigh = AddressOffSetHighFull
             Case ReadType.UserAreaSmallChip
-                UserMemoryBytesToReadWrite = 256
-                UserMemoryStartingOffsetLow = 0
-                UserMemoryStartingOffsetHigh = 1
+                UserMemoryBytesToReadWrite = BytesToReadWriteUserAreaShort
+                UserMemoryStartingOffsetLow = AddressOffSetLowUserArea
+                UserMemoryStartingOffsetHigh = AddressOffSetHighUserArea
         End Select
 
         Map = New SecondaryMemoryMap(UserMemory.ProductTypes.SYMAX_I56, Path)
