@@ -841,8 +841,7 @@ Public MustInherit Class SecondaryUserMemory
 
     Public ReadOnly Property BusVoltageMaxRecorded() As String
         Get
-            Dim strParam As String = "eeMax_busV"
-            Return ValidateVoltage(strParam)
+            Return ValidateVoltage("eeMax_busV")
         End Get
     End Property
 
@@ -854,8 +853,7 @@ Public MustInherit Class SecondaryUserMemory
 
     Public ReadOnly Property BusVoltageLastDataPoint(ByVal Slot As DataPointSlots) As String
         Get
-            Dim strParam As String = ParameterName("eeLast_busV_", Slot)
-            Return ValidateVoltage(strParam)
+            Return ValidateVoltage(ParameterName("eeLast_busV_", Slot))
         End Get
     End Property
 
@@ -873,15 +871,13 @@ Public MustInherit Class SecondaryUserMemory
 
     Public ReadOnly Property TimestampLastDataPoint(ByVal Slot As DataPointSlots) As String
         Get
-            Dim strParam As String = ParameterName("eeLast_time", Slot)
-            Return Time(strParam)
+            Return Time(ParameterName("eeLast_time", Slot))
         End Get
     End Property
 
     Public ReadOnly Property ShaftWattsLastDataPoint(ByVal Slot As DataPointSlots) As String
         Get
-            Dim strParam As String = ParameterName("eeLast_pout_", Slot)
-            Return ValidateWatts(strParam)
+            Return ValidateWatts(ParameterName("eeLast_pout_", Slot))
         End Get
     End Property
 
@@ -893,8 +889,7 @@ Public MustInherit Class SecondaryUserMemory
 
     Public ReadOnly Property DemandLastDataPoint(ByVal Slot As DataPointSlots) As String
         Get
-            Dim strParam As String = ParameterName("eeLast_torque_", Slot)
-            Return ValidateDemand(strParam)
+            Return ValidateDemand(ParameterName("eeLast_torque_", Slot))
         End Get
     End Property
 
@@ -1367,8 +1362,7 @@ Public MustInherit Class SecondaryUserMemory
 
     Public ReadOnly Property ControlMfrDate(ByVal Character As IncktDateCodeChars) As Byte
         Get
-            Dim strParam As String = "eeMfrDate"
-            Return Me(strParam & Convert.ToString(CInt(Character)))
+            Return Me("eeMfrDate" & Convert.ToString(CInt(Character)))
         End Get
     End Property
 
