@@ -348,7 +348,7 @@ Public Class UserMemory5P0
         If truncate Then
             Return CInt(Int(SpeedInRPM / DemandScaleFactor * DemandSpeedFactor * 2.0 ^ DemandShiftFactor))
         End If
-        Return CInt(CInt(SpeedInRPM) / DemandScaleFactor * DemandSpeedFactor * 2.0 ^ DemandShiftFactor)
+        Return CInt(SpeedInRPM / DemandScaleFactor * DemandSpeedFactor * 2.0 ^ DemandShiftFactor)
     End Function
 
     ''' <summary>
@@ -2487,7 +2487,7 @@ Public Class UserMemory5P0
                 Me.ByteValueAt(tag) = Me.ByteValueAt(tag) Or Convert.ToByte((value And &H3) << 2)
             Case Profile.Profile_Slew_Rate_Mode.Emergency
                 Me.ByteValueAt(tag) = Me.ByteValueAt(tag) And Not CByte(&H3)
-                Me.ByteValueAt(tag) = Me.ByteValueAt(tag) Or (CByte(value) And &H3)
+                Me.ByteValueAt(tag) = Me.ByteValueAt(tag) Or (value And &H3)
             Case Else
                 Throw New InvalidDataException("Unexpected Slew Rate Mode value in EE")
         End Select
