@@ -1144,9 +1144,9 @@ Public Class UserMemorySyMAXi56
 
         Select Case RegMode
             Case RegulationMode.TORQUE
-                Return ConvertDemand(CType(CalcDemandByteValueToTorque(CType(Dmnd, Short)), Single), UnitsType.English, DemandUnits)
+                Return ConvertDemand(CType(CalcDemandByteValueToTorque(Dmnd), Single), UnitsType.English, DemandUnits)
             Case RegulationMode.SPEED
-                Return SpeedInRPM(CType(Dmnd, Short))
+                Return SpeedInRPM(Dmnd)
             Case RegulationMode.CFM
                 ' Example: 128 * 2400 / 255 = 1204.7 when AirflowDemandMax falls back to 2400.
                 Return CDbl(Dmnd) * CDbl(AirflowDemandMax) / 255
