@@ -217,18 +217,18 @@ Public Class UserMemorySpa
 
         ' Only bits 0-3 of _nvFeatureSet2 are examined. The lowest set bit wins, and if none of
         ' them is set the result is 5. Example: 0x0C gives 3.
-        Dim V1 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H1) > 0)
-        Dim V2 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H2) > 0)
-        Dim V3 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H4) > 0)
-        Dim V4 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H8) > 0)
+        Dim taps1 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H1) > 0)
+        Dim taps2 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H2) > 0)
+        Dim taps3 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H4) > 0)
+        Dim taps4 As Boolean = ((ByteValueAt("_nvFeatureSet2") And &H8) > 0)
 
-        If V1 = True Then
+        If taps1 = True Then
             NumTapsAllowed = 1
-        ElseIf V2 = True Then
+        ElseIf taps2 = True Then
             NumTapsAllowed = 2
-        ElseIf V3 = True Then
+        ElseIf taps3 = True Then
             NumTapsAllowed = 3
-        ElseIf V4 = True Then
+        ElseIf taps4 = True Then
             NumTapsAllowed = 4
         Else
             NumTapsAllowed = 5
