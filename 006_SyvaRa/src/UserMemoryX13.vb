@@ -1115,8 +1115,7 @@ Public Class UserMemoryX13
     Public ReadOnly Property RptDirOfRotation() As String
         Get
             'Determine the Direction of Rotation after getting from User Memory
-            Dim ctr As Rotation_Direction = Rotation(Tap.T1)
-            Select Case ctr
+            Select Case Rotation(Tap.T1)
                 Case Rotation_Direction.CW
                     Return "CW"
                 Case Rotation_Direction.CCW
