@@ -1939,16 +1939,16 @@ Public Class UserMemory3P0
                     value = 1
                 End If
                 ' Example: A1 = 1.5 gives 0.5 · 255 = 127.5, which CShort rounds to even, 128.
-                Dim fA1 As Short = CShort((value - 1) * 255)
-                ByteValueAt(LookupDemandConstantTag(constant)) = CByte(((fA1) And 255))
+                Dim encoded As Short = CShort((value - 1) * 255)
+                ByteValueAt(LookupDemandConstantTag(constant)) = CByte(((encoded) And 255))
             Case ConstantLetter.A2
                 If value > 1 Then
                     value = 1
                 ElseIf value < 0 Then
                     value = 0
                 End If
-                Dim fA2 As Short = CShort(value * 255)
-                ByteValueAt(LookupDemandConstantTag(constant)) = CByte(((fA2) And 255))
+                Dim encoded As Short = CShort(value * 255)
+                ByteValueAt(LookupDemandConstantTag(constant)) = CByte(((encoded) And 255))
             Case ConstantLetter.A3
                 If value > 1.0E-03 Then
                     value = 1.0E-03
@@ -1959,8 +1959,8 @@ Public Class UserMemory3P0
                 ' clamp, 1.0E-03 gives 9.966 · 2048 ≈ 20410. At the lower clamp, 2.34E-10 gives
                 ' 31.993 · 2048 ≈ 65521, which still fits in 16 bits. These two bounds match the
                 ' ones the constructor registers for "_nvA3".
-                Dim fA3 As Integer = CInt(Math.Log(1 / value) / Math.Log(2) / 2 * 4096)
-                WordValueAt(LookupDemandConstantTag(constant)) = fA3 And &HFFFF
+                Dim encodedWord As Integer = CInt(Math.Log(1 / value) / Math.Log(2) / 2 * 4096)
+                WordValueAt(LookupDemandConstantTag(constant)) = encodedWord And &HFFFF
             Case ConstantLetter.A4
                 If value > 2 Then
                     value = 2
@@ -1968,8 +1968,8 @@ Public Class UserMemory3P0
                     value = 0
                 End If
                 ' Example: A4 = 1.0 gives 127.5, which rounds to even, 128.
-                Dim fA4 As Short = CShort(value * 255 / 2)
-                ByteValueAt(LookupDemandConstantTag(UserMemory.ConstantLetter.A4)) = CByte(((fA4) And 255))
+                Dim encoded As Short = CShort(value * 255 / 2)
+                ByteValueAt(LookupDemandConstantTag(UserMemory.ConstantLetter.A4)) = CByte(((encoded) And 255))
         End Select
     End Sub
 
