@@ -1111,48 +1111,48 @@ Partial Public Class UserMemory_MPT_29
     Private Function CalcNewSpeedRangeBySpeedValueAndOpMode(ByVal f_OldSpeedValue As Double) As Speed_Range
         Dim newSpeedValue As Double
 
-        Dim OldSpeedRange As Speed_Range = Speed_Range.Low
+        Dim newSpeedRange As Speed_Range = Speed_Range.Low
         If Me.OpMode = OperatingMode.PWM Then
             'Low -> High
             newSpeedValue = SpeedInRPM(PWMDemand(PWMDemandLevel.Min))
             If newSpeedValue <> f_OldSpeedValue Then
                 If newSpeedValue > 1484 Then
-                    OldSpeedRange = Speed_Range.High
+                    newSpeedRange = Speed_Range.High
                 End If
             End If
 
             newSpeedValue = SpeedInRPM(Me.PWMDemand(PWMDemandLevel.Max))
             If newSpeedValue <> f_OldSpeedValue Then
                 If newSpeedValue > 1484 Then
-                    OldSpeedRange = Speed_Range.High
+                    newSpeedRange = Speed_Range.High
                 End If
             End If
         End If
 
-        Return OldSpeedRange
+        Return newSpeedRange
     End Function
 
     Public Sub UpdateSpeedRangeBySpeedValue(ByVal NewSpeedValue As Double, ByVal OldSpeedValue As Double)
         '1484 is used since in 3P2 it is simpler to get the initial SpeedFactor correct (since 5P0 demands allow
         'higher resolution to 1505, the way the 3P2 is programmed, it makes 1484 more natural to set as the limit)
-        Dim f_NewSpeedRange As Speed_Range = Speed_Range.Low
+        Dim newSpeedRange As Speed_Range = Speed_Range.Low
         ' The previous range is captured here so UpdateDemands can decode the stored limits with
         ' the old factor after SpeedRange changes.
         Dim OldSpeedRange As Speed_Range = SpeedRange
 
         If NewSpeedValue > 1484 Then
             If RegMode = RegulationMode.SPEED Then
-                f_NewSpeedRange = Speed_Range.High
+                newSpeedRange = Speed_Range.High
             End If
         End If
 
         ' Or evaluates both sides. A switch to High always happens. A switch to Low happens only
         ' when the stored PWM limits agree with Low.
-        If SpeedRange <> f_NewSpeedRange AndAlso
-            (f_NewSpeedRange = Speed_Range.High Or f_NewSpeedRange = CalcNewSpeedRangeBySpeedValueAndOpMode(OldSpeedValue)) Then
+        If SpeedRange <> newSpeedRange AndAlso
+            (newSpeedRange = Speed_Range.High Or newSpeedRange = CalcNewSpeedRangeBySpeedValueAndOpMode(OldSpeedValue)) Then
             ' SpeedRange must be set before UpdateDemands, because CalculatePWMSpeedAsByte encodes
             ' in the current range while UpdateDemands decodes with the old range passed in.
-            SpeedRange = f_NewSpeedRange
+            SpeedRange = newSpeedRange
             UpdateDemands(OldSpeedRange, OldSpeedValue)
         End If
     End Sub
