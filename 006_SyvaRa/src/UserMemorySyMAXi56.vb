@@ -649,7 +649,7 @@ Public Class UserMemorySyMAXi56
             Dim nvDelFlg As Byte = Me.ByteValueAt("_nvDelFlg" & tapNo.ToString.Remove(0, 1))
             ' Bits 7-4 of _nvDelFlg pick one of the 16 multiples, and bits 3-0 are left to demand
             ' and the other flags.
-            Dim time_on_Tap As Byte = CType(nvDelFlg >> 4, Byte) And &HF
+            Dim time_on_Tap As Byte = (nvDelFlg >> 4) And &HF
             Dim stepMS As Double = 0.1
             Dim multiple() As Integer = {0, 5, 7, 9, 12, 15, 20, 27, 36, 47, 63, 83, 110, 145, 193, 255}
             ' The result is _nvDelMax * multiple * 0.1 / 4, rounded to even. Example: _nvDelMax 40
@@ -720,7 +720,7 @@ Public Class UserMemorySyMAXi56
             ' The same nibble goes into both halves: S5 is stored as &H55.
             bValue = CType(value, Byte)
             bValue = CType(bValue And &HF, Byte)
-            bValue += CType(bValue << 4, Byte) And &HF0
+            bValue += (bValue << 4) And &HF0
             Me.ByteValueAt(Memory_Location) = bValue
         End Set
     End Property
