@@ -525,7 +525,7 @@ Public Class UserMemorySpa
             If CByte(value) < 0 Or CByte(value) > 15 Then Throw New ECM_Toolbox_Exception_Lib.UserMemoryException("Slew Up(On) value out of range.")
             ' Slew-on lives in the upper nibble and the lower nibble is kept. Example: value 3
             ' over a byte of 0x05 gives 0x35.
-            Dim byteTmp As Byte = CByte(CByte(value) << 4)
+            Dim byteTmp As Byte = CByte(value) << 4
             Select Case tapNo
                 Case UserMemory.Tap.T1
                     ByteValueAt("_nvSr1") = CByte(byteTmp Or (ByteValueAt("_nvSr1") And &HF))
