@@ -294,7 +294,7 @@ Public Class UserMemoryCR59Lorrovex
             End If
 
             ' // convert value to bits for Slew Up(On) (Upper Nibble) and ensure value is not > 0xF
-            b = CByte(CByte(Value) << 4)
+            b = CByte(Value) << 4
 
             ' The value was shifted into the upper nibble (3 becomes &H30), and the lower nibble
             ' (SlewOff) is kept.
