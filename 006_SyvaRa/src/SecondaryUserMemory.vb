@@ -550,7 +550,7 @@ Public MustInherit Class SecondaryUserMemory
             If ((m_addr < 0) Or (m_addr > Me.m_vEE.GetUpperBound(0))) Then
                 Throw New UserMemoryException(String.Format("Address {0} out of Secondary Memory Address Range", m_addr.ToString))
             End If
-            Return CByte(Me.m_vEE(m_addr))
+            Return Me.m_vEE(m_addr)
         End Get
         Set(ByVal Value As Byte)
             If ((m_addr < 0) Or (m_addr > Me.m_vEE.GetUpperBound(0))) Then
