@@ -908,13 +908,13 @@ Public Class UserMemory3P0
                 demandMax = ProperDemand(PWMDemand(PWMDemandLevel.Max))
             End If
 
-            Dim intersect As Double
+            Dim demandMinCalculated As Double
             If isDCOffGreaterThanMin Then
-                intersect = UserMemory.Interpolate(0, demandMax, 100, 0, DCOff)
+                demandMinCalculated = UserMemory.Interpolate(0, demandMax, 100, 0, DCOff)
             Else
-                intersect = UserMemory.Interpolate(0, ProperDemand(PWMDemand(PWMDemandLevel.Min)), indexOfDCMaxValue, demandMax, DCOff)
+                demandMinCalculated = UserMemory.Interpolate(0, ProperDemand(PWMDemand(PWMDemandLevel.Min)), indexOfDCMaxValue, demandMax, DCOff)
             End If
-            AddMotorInfoRow(dt, "Demand Min:", String.Format("{0:N0} {1}", intersect, airflowUnitsText))    'Demand Min
+            AddMotorInfoRow(dt, "Demand Min:", String.Format("{0:N0} {1}", demandMinCalculated, airflowUnitsText))    'Demand Min
 
             AddMotorInfoRow(dt, "Demand Max:", String.Format("{0:N0} {1}", demandMax, airflowUnitsText))    'Demand Max
 
