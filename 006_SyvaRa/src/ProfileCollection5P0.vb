@@ -1,7 +1,7 @@
 Imports SyvaRa.Profile
 
 ''' <summary>
-''' The rest of ProfileCollection5P0 (Profile.2.vb): reading back the heatPumpRunMode element that
+''' The rest of ProfileCollection5P0 (Profile.5P0CollectionsCommand.vb): reading back the heatPumpRunMode element that
 ''' GetXML writes, and the copy that UserMemory and the models take with Clone.
 ''' </summary>
 Partial Public Class ProfileCollection5P0
