@@ -370,7 +370,7 @@ Public Class SessionFileManager
                 Dim ColumnColor As Double = 0
 
                 Dim nPoint As New Point
-                Dim strResult As System.Drawing.Color
+                Dim pointColor As System.Drawing.Color
                 ' Digits and dots are gathered into numbers, and any other character acts as a
                 ' separator. Setting i to j lands on that separator, which the Next then skips. A
                 ' minus sign is a separator, so values are never negative.
@@ -379,9 +379,7 @@ Public Class SessionFileManager
                     If IsNumeric(lines.Substring(i, 1)) Or lines.Substring(i, 1) = "." Then
                         colCount += 1
 
-                        Dim LBub As Integer = i
-                        Dim UBub As Integer = lines.Length - 1
-                        For j As Integer = LBub To UBub
+                        For j As Integer = i To lines.Length - 1
                             If IsNumeric(lines.Substring(j, 1)) Or lines.Substring(j, 1) = "." Then
                                 tempstr = tempstr & lines.Substring(j, 1)
                                 i = j
@@ -420,16 +418,16 @@ Public Class SessionFileManager
                     b = Int(BGRColor / 65536)
                     g = Int((BGRColor - b * 65536) / 256)
                     r = Int((BGRColor - b * 65536 - g * 256))
-                    strResult = Drawing.Color.FromArgb(255, r, g, b)
+                    pointColor = Drawing.Color.FromArgb(255, r, g, b)
                 Else
-                    strResult = Drawing.Color.Black
+                    pointColor = Drawing.Color.Black
                 End If
                 ''stores the point with its color into the session step
                 If nSessionStep.OperatingMode = SessionStep.OperatingModeOptions.Torque Then
                     ' The two calls take the columns in different orders.
-                    nPoint.NewTorque(RPM, CFM, Torque, strResult, 0, 0, 0)
+                    nPoint.NewTorque(RPM, CFM, Torque, pointColor, 0, 0, 0)
                 Else
-                    nPoint.NewAirflow(CFM, Torque, RPM, strResult, 0, 0, 0)
+                    nPoint.NewAirflow(CFM, Torque, RPM, pointColor, 0, 0, 0)
                 End If
                 nSessionStep.OriginalPoints.Add(nPoint)
             Loop
