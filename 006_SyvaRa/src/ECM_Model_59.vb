@@ -393,33 +393,33 @@ Public Class ECM_Model_59
                         If defStr = "" Then
                             EE.Label.EncodedReportDefinition = ""
                         Else
-                            Dim strDef As New Xml.XmlDocument
+                            Dim designDoc As New Xml.XmlDocument
                             ' With no resolver, the parser does not fetch external resources
                             ' referenced by the design.
-                            strDef.XmlResolver = Nothing
+                            designDoc.XmlResolver = Nothing
                             ' LoadXml throws XmlException if the decoded design is not well-formed
                             ' XML, and that aborts the rest of the program load.
-                            strDef.LoadXml(defStr)
+                            designDoc.LoadXml(defStr)
                             ' Only direct children of a top-level drawablepicture element are
                             ' inspected. Barcodes nested any deeper receive no padding.
-                            For Each defNode As Xml.XmlNode In strDef.ChildNodes
+                            For Each defNode As Xml.XmlNode In designDoc.ChildNodes
                                 If defNode.Name.ToLower = "drawablepicture" Then
                                     For Each pictureNode As Xml.XmlNode In defNode
                                         ' The barcode type is detected by a substring in the
                                         ' element's text, not by a dedicated field.
                                         If pictureNode.Name.ToLower = "drawablebarcode" AndAlso Not pictureNode.InnerText.ToLower.Contains("datamatrix") AndAlso Not pictureNode.InnerText.ToLower.Contains("qrcode") Then
-                                            Dim newNode As Xml.XmlNode = strDef.CreateElement("PaddingLeft")
+                                            Dim newNode As Xml.XmlNode = designDoc.CreateElement("PaddingLeft")
                                             newNode.InnerText = 10
                                             pictureNode.AppendChild(newNode)
 
-                                            newNode = strDef.CreateElement("PaddingRight")
+                                            newNode = designDoc.CreateElement("PaddingRight")
                                             newNode.InnerText = 10
                                             pictureNode.AppendChild(newNode)
                                         End If
                                     Next
                                 End If
                             Next
-                            EE.Label.ReportDefinition = strDef.OuterXml
+                            EE.Label.ReportDefinition = designDoc.OuterXml
                         End If
                     Else
                         ' From schema 12 onward, the encoded design is stored as read, with no
