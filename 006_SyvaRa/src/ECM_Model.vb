@@ -544,11 +544,11 @@ Public MustInherit Class ECM_Model
         Dim ba(0) As Byte
 
         ba(0) = Me.EE.ByteValueAt(mask)
-        Dim barry As New System.Collections.BitArray(ba)
+        Dim maskBits As New System.Collections.BitArray(ba)
         Dim cnt As Integer = 1
-        For i = barry.Count - 1 To 0 Step -1
+        For i = maskBits.Count - 1 To 0 Step -1
             If cnt <= 3 Then
-                strBits &= Convert.ToInt16(barry(i)).ToString
+                strBits &= Convert.ToInt16(maskBits(i)).ToString
                 cnt += 1
             End If
             If i > 0 Then strBits &= ":"
