@@ -569,7 +569,7 @@ Public Class ECM_2P3_DISTRIBUTOR
             Dim nFlag20 As Integer = -1
             Dim nMultType As Integer
 
-            Dim mint As Single
+            Dim bitsPerUnit As Single
 
             Dim nCustLtrs_1 As Integer
             Dim nCustLtrs_2 As Integer
@@ -606,20 +606,20 @@ Public Class ECM_2P3_DISTRIBUTOR
             Else
                 If m_wConstTq = 1 Then
                     nFlag4 = &H0
-                    ' mint maps one unit onto bits so that the maximum reaches 255. At 0.5 HP,
+                    ' bitsPerUnit maps one unit onto bits so that the maximum reaches 255. At 0.5 HP,
                     ' 255/42 is about 6.07 per unit of torque. With max airflow 1400, it is about
                     ' 0.182 per unit.
-                    mint = CType(255 / m_wMaxTq, Single)
+                    bitsPerUnit = CType(255 / m_wMaxTq, Single)
                 End If
 
                 If m_wConstAF = 1 Then
                     nFlag4 = &H1
-                    mint = 255 / m_wMaxAF
+                    bitsPerUnit = 255 / m_wMaxAF
                 End If
 
                 If m_wConstSpd = 1 Then
                     nFlag4 = 0
-                    mint = 0.1719 ' 0.1719 RPM/BIT
+                    bitsPerUnit = 0.1719 ' 0.1719 RPM/BIT
                 End If
             End If
 
@@ -627,7 +627,7 @@ Public Class ECM_2P3_DISTRIBUTOR
             nKdH = Int(m_dblKspeed)
 
             ' Compute Kspeed Ki value (Kspeed mantissa)
-            nKdL = CType((m_dblKspeed - CType(nKdH, Integer)) * 1000, Integer)
+            nKdL = CType((m_dblKspeed - nKdH) * 1000, Integer)
 
             If nKdH > 255 Or nKdH < 0 Then
                 sErrMsg = " Bad Kspeed Kd. "
@@ -1077,9 +1077,9 @@ Public Class ECM_2P3_DISTRIBUTOR
             x.HiLo = 1
             x.Mask = &HFF
 
-            ' Calwm1 = 2560/(AuxCal*mint). At 0.5 HP in constant torque, mint is 255/42, about
+            ' Calwm1 = 2560/(AuxCal*bitsPerUnit). At 0.5 HP in constant torque, bitsPerUnit is 255/42, about
             ' 6.071, and AuxCal 10 gives 2560/60.71, so 42.
-            nFact = 2560 / (m_wAuxCal * mint)
+            nFact = 2560 / (m_wAuxCal * bitsPerUnit)
             x.Value = Int(nFact)
             asFram.Add(x)
 
@@ -1149,7 +1149,7 @@ Public Class ECM_2P3_DISTRIBUTOR
                 x.Offset = i
                 x.HiLo = 0
                 x.Mask = &HFF
-                nFact = (m_dblMcfm(nx + 16) * mint) + 0.5
+                nFact = (m_dblMcfm(nx + 16) * bitsPerUnit) + 0.5
                 x.Value = Int(nFact)
                 ' Limit to one byte
                 If x.Value > 255 Then x.Value = 255
@@ -1160,7 +1160,7 @@ Public Class ECM_2P3_DISTRIBUTOR
                 x.Offset = i
                 x.HiLo = 1
                 x.Mask = &HFF
-                nFact = (m_dblMcfm(nx + 8) * mint) + 0.5
+                nFact = (m_dblMcfm(nx + 8) * bitsPerUnit) + 0.5
                 x.Value = Int(nFact)
                 ' Limit to one byte
                 If x.Value > 255 Then x.Value = 255
@@ -1171,11 +1171,11 @@ Public Class ECM_2P3_DISTRIBUTOR
                 x.Offset = i + 1
                 x.HiLo = 0
                 x.Mask = &HFF
-                ' When nFlag20 is set, slots 1 to 8 are scaled by 128 instead of mint, so they
+                ' When nFlag20 is set, slots 1 to 8 are scaled by 128 instead of bitsPerUnit, so they
                 ' hold multipliers in 1/128 steps: 1.5 gives 192. Slots 5 to 8 may have been
                 ' replaced by multiplier 6 during load.
                 If nFlag20 = 0 Then
-                    nFact = (m_dblMcfm(nx) * mint) + 0.5
+                    nFact = (m_dblMcfm(nx) * bitsPerUnit) + 0.5
                     x.Value = Int(nFact)
                 Else
                     nFact = (m_dblMcfm(nx) * 128) + 0.5
@@ -1191,7 +1191,7 @@ Public Class ECM_2P3_DISTRIBUTOR
                 x.Offset = i + 1
                 x.HiLo = 1
                 x.Mask = &HFF
-                nFact = (m_dblMcfm(nx + 12) * mint) + 0.5
+                nFact = (m_dblMcfm(nx + 12) * bitsPerUnit) + 0.5
                 x.Value = Int(nFact)
                 ' Limit to one byte
                 If x.Value > 255 Then x.Value = 255
@@ -1202,7 +1202,7 @@ Public Class ECM_2P3_DISTRIBUTOR
                 x.HiLo = 0
                 x.Mask = &HFF
                 If (nHeatNib < 6) Or (nFlag20 = 0) Then
-                    nFact = (m_dblMcfm(nx + 4) * mint) + 0.5
+                    nFact = (m_dblMcfm(nx + 4) * bitsPerUnit) + 0.5
                     x.Value = Int(nFact)
                 Else
                     x.Value = Int((m_dblMcfm(nx + 4) * 128) + 0.5)
