@@ -477,16 +477,16 @@ Public Class ECM_Archive_Info
                                 Case "values"
                                     ' Values are placed by the order of the child elements. An
                                     ' empty child stores an empty string.
-                                    For i32 As Int16 = 0 To CType(faEl.ChildNodes.Count - 1, Int16)
-                                        Dim fv As XmlElement = faEl.ChildNodes(i32)
+                                    For valueIdx As Int16 = 0 To CType(faEl.ChildNodes.Count - 1, Int16)
+                                        Dim fv As XmlElement = faEl.ChildNodes(valueIdx)
                                         If fv.HasChildNodes Then
                                             If b64Enc Then
-                                                Me.FieldValue(i16, i32) = UserMemory.Decode(fv.FirstChild.Value)
+                                                Me.FieldValue(i16, valueIdx) = UserMemory.Decode(fv.FirstChild.Value)
                                             Else
-                                                Me.FieldValue(i16, i32) = fv.FirstChild.Value
+                                                Me.FieldValue(i16, valueIdx) = fv.FirstChild.Value
                                             End If
                                         Else
-                                            Me.FieldValue(i16, i32) = String.Empty
+                                            Me.FieldValue(i16, valueIdx) = String.Empty
                                         End If
                                     Next
                             End Select
