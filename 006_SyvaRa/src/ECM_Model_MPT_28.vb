@@ -130,16 +130,16 @@ Public Class ECM_Model_MPT_28 : Inherits ECM_Model_X13
         m_Overrides.Clear()
         Dim s As System.Collections.IDictionaryEnumerator = m_EE.ModelOverrides.GetEnumerator
         Do While s.MoveNext()
-            Dim aa As New Override
+            Dim ovr As New Override
             ' Keys carrying the parameter prefix are stored without it, e.g. a 12-character key
             ' with a 4-character prefix keeps its last 8 characters.
             If s.Key.ToString.StartsWith(MemoryMap.ParameterPrefix) Then
-                aa.AttribName = Right(s.Key.ToString, Len(s.Key) - Len(MemoryMap.ParameterPrefix))
+                ovr.AttribName = Right(s.Key.ToString, Len(s.Key) - Len(MemoryMap.ParameterPrefix))
             Else
-                aa.AttribName = s.Key.ToString
+                ovr.AttribName = s.Key.ToString
             End If
-            aa.AttribValue = s.Value.ToString
-            m_Overrides.Add(aa)
+            ovr.AttribValue = s.Value.ToString
+            m_Overrides.Add(ovr)
         Loop
     End Sub
 
