@@ -52,12 +52,12 @@ Public MustInherit Class ECM_Model
     Protected Sub New()
         dicMotorCrossProgrammingAllowed = New Dictionary(Of UserMemory.ProductTypes, UserMemory.ProductTypes())
         With dicMotorCrossProgrammingAllowed
-            Dim lstThour13AllowedMotors As New List(Of UserMemory.ProductTypes)
-            lstThour13AllowedMotors.AddRange(New UserMemory.ProductTypes() {UserMemory.ProductTypes.ENDURA, UserMemory.ProductTypes.ENDURA_PRO, UserMemory.ProductTypes.MPT_28})
-            .Add(UserMemory.ProductTypes.X13, lstThour13AllowedMotors.ToArray)
-            Dim lstThour13HvAllowedMotors As New List(Of UserMemory.ProductTypes)
-            lstThour13HvAllowedMotors.AddRange(New UserMemory.ProductTypes() {UserMemory.ProductTypes.ENDURA_PRO})
-            .Add(UserMemory.ProductTypes.X13HV, lstThour13HvAllowedMotors.ToArray)
+            Dim lstX13AllowedMotors As New List(Of UserMemory.ProductTypes)
+            lstX13AllowedMotors.AddRange(New UserMemory.ProductTypes() {UserMemory.ProductTypes.ENDURA, UserMemory.ProductTypes.ENDURA_PRO, UserMemory.ProductTypes.MPT_28})
+            .Add(UserMemory.ProductTypes.X13, lstX13AllowedMotors.ToArray)
+            Dim lstX13HvAllowedMotors As New List(Of UserMemory.ProductTypes)
+            lstX13HvAllowedMotors.AddRange(New UserMemory.ProductTypes() {UserMemory.ProductTypes.ENDURA_PRO})
+            .Add(UserMemory.ProductTypes.X13HV, lstX13HvAllowedMotors.ToArray)
 
             Dim lstENDURAPROAllowedMotors As New List(Of UserMemory.ProductTypes)
             lstENDURAPROAllowedMotors.AddRange(New UserMemory.ProductTypes() {UserMemory.ProductTypes.X13, UserMemory.ProductTypes.X13HV, UserMemory.ProductTypes.MPT_28})
