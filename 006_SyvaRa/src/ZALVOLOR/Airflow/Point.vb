@@ -285,11 +285,11 @@ Namespace ZALVOLOR.Airflow
             bf.Serialize(ms, Me)
 
             ms.Seek(0, SeekOrigin.Begin)
-            Dim cloned_customer As Point = DirectCast( _
+            Dim clonedPoint As Point = DirectCast( _
                 bf.Deserialize(ms), Point)
             ms.Close()
 
-            Return cloned_customer
+            Return clonedPoint
         End Function
 
         ''' <summary>
@@ -440,11 +440,11 @@ Namespace ZALVOLOR.Airflow
             bf.Serialize(ms, Me)
 
             ms.Seek(0, SeekOrigin.Begin)
-            Dim cloned_customer As PointCollection = DirectCast( _
+            Dim clonedPoints As PointCollection = DirectCast( _
                 bf.Deserialize(ms), PointCollection)
             ms.Close()
 
-            Return cloned_customer
+            Return clonedPoints
         End Function
 
         <Xml.Serialization.XmlElement("AirflowConstants")> Public Property AirFlowConstants() As AirflowConstants
