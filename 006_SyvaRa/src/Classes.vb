@@ -200,8 +200,7 @@ Public Class SecondaryUserMemory3P0
 #Region "Properties"
     Public Overrides ReadOnly Property TemperatureMaxRecorded() As String
         Get
-            Dim parm As String = "eeMax_temp"
-            Return ValidateTemperature(parm)
+            Return ValidateTemperature("eeMax_temp")
         End Get
     End Property
 
@@ -213,8 +212,7 @@ Public Class SecondaryUserMemory3P0
 
     Public Overrides ReadOnly Property TemperatureMinRecorded() As String
         Get
-            Dim parm As String = "eeMin_temp"
-            Return ValidateTemperature(parm)
+            Return ValidateTemperature("eeMin_temp")
         End Get
     End Property
 
@@ -227,8 +225,7 @@ Public Class SecondaryUserMemory3P0
 
     Public Overrides ReadOnly Property TemperatureLastDataPoint(Slot As DataPointSlots) As String
         Get
-            Dim parm As String = ParameterName("eeLast_temp_", Slot)
-            Return ValidateTemperature(parm)
+            Return ValidateTemperature(ParameterName("eeLast_temp_", Slot))
 
         End Get
     End Property
@@ -260,8 +257,7 @@ Public Class SecondaryUserMemory3P0
 
         Get
 
-            Dim parm As String = "eeMax_temp"
-            Return ValidatePower(parm)
+            Return ValidatePower("eeMax_temp")
         End Get
 
     End Property
@@ -278,8 +274,7 @@ Public Class SecondaryUserMemory3P0
 
     Public ReadOnly Property InputWattsLastDataPoint(ByVal Slot As DataPointSlots) As String
         Get
-            Dim parm As String = ParameterName("eeLast_temp_", Slot)
-            Return ValidatePower(parm)
+            Return ValidatePower(ParameterName("eeLast_temp_", Slot))
         End Get
 
     End Property
@@ -295,8 +290,7 @@ Public Class SecondaryUserMemory3P0
         Get
             ' Slot converts to its numeric text, so a slot whose value is 2 reads
             ' eeLast_time2_L.
-            Dim parm As String = "eeLast_time" & CType(Slot, String) & "_L"
-            Return Me(parm)
+            Return Me("eeLast_time" & CType(Slot, String) & "_L")
         End Get
 
     End Property
@@ -647,8 +641,7 @@ Public Class SecondaryUserMemory5P0
 #Region "Properties"
     Public Overrides ReadOnly Property TemperatureMaxRecorded() As String
         Get
-            Dim parm As String = "eeMax_temp"
-            Return ValidateTemperature(parm)
+            Return ValidateTemperature("eeMax_temp")
         End Get
     End Property
 
@@ -660,8 +653,7 @@ Public Class SecondaryUserMemory5P0
 
     Public Overrides ReadOnly Property TemperatureMinRecorded() As String
         Get
-            Dim parm As String = "eeMin_temp"
-            Return ValidateTemperature(parm)
+            Return ValidateTemperature("eeMin_temp")
         End Get
     End Property
 
@@ -673,8 +665,7 @@ Public Class SecondaryUserMemory5P0
 
     Public Overrides ReadOnly Property TemperatureLastDataPoint(Slot As DataPointSlots) As String
         Get
-            Dim parm As String = ParameterName("eeLast_temp_", Slot)
-            Return ValidateTemperature(parm)
+            Return ValidateTemperature(ParameterName("eeLast_temp_", Slot))
         End Get
     End Property
 
