@@ -623,8 +623,7 @@ Public Class ECM_Model_SyMAX_i56
     End Sub
 
     Public Overrides Function GetXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As String
-        Dim s As String = GetMotorProgramXML(ID, SchemaVer, MotorProgramName, IndentSpaces).ToString
-        Return s
+        Return GetMotorProgramXML(ID, SchemaVer, MotorProgramName, IndentSpaces).ToString
     End Function
 
     Public Overrides Function GetMotorProgramXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As XElement
