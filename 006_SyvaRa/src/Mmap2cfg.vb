@@ -165,7 +165,7 @@ Public Module Mmap2cfg
     Public Kspeed As Single 'Speed input when entering manual speed corrections.
     Public timex As Single
     Public lev As Single 'Wiggle room
-    Public ycount As Single
+    Public codeIndex As Single
     Public RdKey As Integer 'Which "read password" are we supposed to authorize after pre-selecting a model
     '                          that has no REPORTED password? Should not have to use this anymore!!!
     Public TableCheck As Integer 'Check if all of the tables are complete in the calibration file
@@ -237,24 +237,24 @@ Public Module Mmap2cfg
 
     Public Function WriteModelFile(ByVal Filename As String, ByVal ECMmap50 As Byte()) As Boolean
         Dim r As Integer
-        Dim ytest As Double() = {0.0#, 0.5, 0.75, 1.0#, 1.25, 1.5, 2.0#, 2.5, 3.0#, 3.5, 4.0#, 5.0#, 7.5, 10.0#, 12.5, 15.0#}
-        Dim xtest As Integer() = {100, 6, 13, 19, 25, 31, 38, 44, 50, 56, 63, 69, 75, 82, 88, 94}
+        Dim timeValues As Double() = {0.0#, 0.5, 0.75, 1.0#, 1.25, 1.5, 2.0#, 2.5, 3.0#, 3.5, 4.0#, 5.0#, 7.5, 10.0#, 12.5, 15.0#}
+        Dim levelValues As Integer() = {100, 6, 13, 19, 25, 31, 38, 44, 50, 56, 63, 69, 75, 82, 88, 94}
         If Map2Config(ECMmap50) = False Then
             MsgBox("Map2Config failed", MsgBoxStyle.Critical)
             Return False
         End If
         
         For r = 1 To 6 ' Test these times
-            ycount = 0
+            codeIndex = 0
             Do
-                If PreRunT(r) = ytest(ycount) Then PRT(r) = ycount
-                If ShRunT(r) = ytest(ycount) Then SRT(r) = ycount
-                If OffDeT(r) = ytest(ycount) Then ODT(r) = ycount
-                If PreRunL(r) = xtest(ycount) Then PRL(r) = ycount
-                If ShRunL(r) = xtest(ycount) Then SRL(r) = ycount
-                If OffDeL(r) = xtest(ycount) Then ODL(r) = ycount
-                ycount = ycount + 1
-            Loop While ycount <= 15
+                If PreRunT(r) = timeValues(codeIndex) Then PRT(r) = codeIndex
+                If ShRunT(r) = timeValues(codeIndex) Then SRT(r) = codeIndex
+                If OffDeT(r) = timeValues(codeIndex) Then ODT(r) = codeIndex
+                If PreRunL(r) = levelValues(codeIndex) Then PRL(r) = codeIndex
+                If ShRunL(r) = levelValues(codeIndex) Then SRL(r) = codeIndex
+                If OffDeL(r) = levelValues(codeIndex) Then ODL(r) = codeIndex
+                codeIndex = codeIndex + 1
+            Loop While codeIndex <= 15
         Next
 
         'Reading the Aux Output Time to be set in EEPROM
