@@ -74,9 +74,9 @@ Public Class ProfileSpa
         Get
             Dim l_length_of_profile As Long = 0
             Dim l_command_length As Long = 0
-            Dim l_u As ProfileCommand
-            For Each l_u In Me.Commands
-                l_length_of_profile += l_u.Size
+            Dim l_command As ProfileCommand
+            For Each l_command In Me.Commands
+                l_length_of_profile += l_command.Size
             Next
             ' This is floating point division, and CLng rounds to nearest rather than truncating:
             ' 22 bytes gives 1.47, so 1, while 23 bytes gives 1.53, so 2.
@@ -92,16 +92,16 @@ Public Class ProfileSpa
     ''' </summary>
     Public Sub New(ByVal Name As String, ByVal Number As Byte, ByVal CSLow As Byte, ByVal CSHigh As Byte, ByVal Cmds As ProfileCommandCollection)
         Dim l_cmd_length As Int64 = 0
-        For Each l_u As ProfileCommand In Cmds
-            l_cmd_length += l_u.Size
+        For Each l_command As ProfileCommand In Cmds
+            l_cmd_length += l_command.Size
         Next
         Me.Name = Name
         Me.Number = Number
         Me.CheckSumLow = CSLow
         Me.CheckSumHigh = CSHigh
 
-        For Each l_u As ProfileCommand In Cmds
-            Me.Commands.Add(l_u)
+        For Each l_command As ProfileCommand In Cmds
+            Me.Commands.Add(l_command)
         Next
 
         PreLoad = False
