@@ -279,10 +279,10 @@ Public Class ECM_Archive_Info
                 ' correct code starts here to be used with schema version 7 and greater.
                 XMLLine(strOut, "label", UserMemory.Encode(Me.FieldName(fidx)), IndentSpaces + 6)
             End If
-            Dim FxV As String = GetFieldValueStr(fidx, SchemaVer)
-            If FxV IsNot Nothing Then
+            Dim valueStr As String = GetFieldValueStr(fidx, SchemaVer)
+            If valueStr IsNot Nothing Then
                 strOut &= strIndent2 & "    <value>"
-                strOut &= FxV
+                strOut &= valueStr
                 strOut &= "</value>" & vbCrLf
             End If
             If (SchemaVer < 7) Then
