@@ -422,12 +422,12 @@ Public Class ECM_Model_SAMM
     End Function
     ''' <summary>
     ''' This fills the model from a motorProgram element. Fields missing from older schema
-    ''' versions get defaults first, and ConvertCharsToUTF16 mirrors GetXML's encoding rule.
+    ''' versions get defaults first, and b64Enc mirrors GetXML's encoding rule.
     ''' </summary>
     Public Overrides Sub LoadProgramNode(ByVal element As XmlElement, ByVal schemaVersion As Integer)
         Dim EV As XmlNode
         Dim EV2 As XmlNode
-        Dim ConvertCharsToUTF16 As Boolean = False
+        Dim b64Enc As Boolean = False
 
         ' Defaults for older schemas are set before the loop. Any element present in the file
         ' then overwrites its default, so this block must stay ahead of the loop.
@@ -452,9 +452,9 @@ Public Class ECM_Model_SAMM
         ' This flag must mirror GetXML. Schema 7 and later encodes the program values, and
         ' they are decoded here only when the flag is True.
         If schemaVersion < 7 Then
-            ConvertCharsToUTF16 = False
+            b64Enc = False
         Else
-            ConvertCharsToUTF16 = True
+            b64Enc = True
         End If
         If schemaVersion < 8 Then
             SpeedRange = "Low"
@@ -498,9 +498,9 @@ Public Class ECM_Model_SAMM
                 Case "horsepower"
                     HorsePower = EV.InnerText
                 Case "operatingmode"
-                    OpMode = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    OpMode = DecodeText(EV.InnerText, b64Enc)
                 Case "regulationmode"
-                    ContMode = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    ContMode = DecodeText(EV.InnerText, b64Enc)
                 Case "guid"
                     ' A malformed GUID throws FormatException. Fields read from earlier
                     ' elements stay set.
@@ -508,51 +508,51 @@ Public Class ECM_Model_SAMM
                 Case "pgmvolts"
                     EE.ProgramExpectedVoltage(True, "") = EV.InnerText
                 Case "speedrange"
-                    SpeedRange = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    SpeedRange = DecodeText(EV.InnerText, b64Enc)
                 Case "output"
-                    Output = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    Output = DecodeText(EV.InnerText, b64Enc)
                 Case "poles"
-                    Poles = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    Poles = DecodeText(EV.InnerText, b64Enc)
                 Case "pulses"
-                    Pulses = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    Pulses = DecodeText(EV.InnerText, b64Enc)
 
                 ' The older t0torque element name is accepted as an alias.
                 Case "t0demand", "t0torque"
-                    t0Demand = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    t0Demand = DecodeText(EV.InnerText, b64Enc)
                 Case "t0rotdir"
-                    t0RotDir = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    t0RotDir = DecodeText(EV.InnerText, b64Enc)
                 Case "t1demand", "t1torque" 'saved t1torque instead of t1demand as earlier as 8/26/15 models
-                    t1Demand = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    t1Demand = DecodeText(EV.InnerText, b64Enc)
                 Case "t1rotdir"
-                    t1RotDir = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    t1RotDir = DecodeText(EV.InnerText, b64Enc)
                 Case "t2demand", "t2torque"  'saved t2torque instead of t2demand as earlier as 8/26/15 models
-                    t2Demand = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    t2Demand = DecodeText(EV.InnerText, b64Enc)
                 Case "t2rotdir"
-                    t2RotDir = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    t2RotDir = DecodeText(EV.InnerText, b64Enc)
                 Case "vspdmindemand"
-                    VSpdMinDemand = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    VSpdMinDemand = DecodeText(EV.InnerText, b64Enc)
                 Case "vspdmaxdemand"
-                    VSpdMaxDemand = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    VSpdMaxDemand = DecodeText(EV.InnerText, b64Enc)
                 Case "vspdrotdir"
-                    VSpdRotDir = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    VSpdRotDir = DecodeText(EV.InnerText, b64Enc)
 
                 Case "pcc1"
-                    A1 = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    A1 = DecodeText(EV.InnerText, b64Enc)
                 Case "pcc2"
-                    A2 = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    A2 = DecodeText(EV.InnerText, b64Enc)
                 Case "pcc3"
-                    A3 = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    A3 = DecodeText(EV.InnerText, b64Enc)
                 Case "pcc4"
-                    A4 = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    A4 = DecodeText(EV.InnerText, b64Enc)
                 Case "fbc1"
-                    Ki = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    Ki = DecodeText(EV.InnerText, b64Enc)
                 Case "fbc2"
-                    Kd = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    Kd = DecodeText(EV.InnerText, b64Enc)
                 Case "fbc3"
-                    Kp = DecodeText(EV.InnerText, ConvertCharsToUTF16)
+                    Kp = DecodeText(EV.InnerText, b64Enc)
                 Case "labeldesign"
                     ' Label designs older than schema 12 are always decoded with UTF-16
-                    ' conversion, regardless of ConvertCharsToUTF16. They are then stored
+                    ' conversion, regardless of b64Enc. They are then stored
                     ' through ReportDefinition, not EncodedReportDefinition, after the barcode
                     ' padding is added.
                     If schemaVersion < 12 Then
@@ -608,9 +608,9 @@ Public Class ECM_Model_SAMM
                                 For Each EV3 As XmlNode In EV2.ChildNodes
                                     Select Case EV3.Name.ToLower
                                         Case "attribname"
-                                            ovr.AttribName = DecodeText(EV3.InnerText, ConvertCharsToUTF16)
+                                            ovr.AttribName = DecodeText(EV3.InnerText, b64Enc)
                                         Case "attribvalue"
-                                            ovr.AttribValue = DecodeText(EV3.InnerText, ConvertCharsToUTF16)
+                                            ovr.AttribValue = DecodeText(EV3.InnerText, b64Enc)
                                     End Select
                                 Next
                                 ' Overrides are appended. Loading into a model that already
