@@ -913,152 +913,152 @@ Public Class ECM_Model_CR142_ICE
         ' Children are dispatched by lower-cased name, so element order does not matter and
         ' "t0OnSlew" matches "t0onslew". Comment and text nodes are named "#comment" and
         ' "#text" and match no case. If a name appears twice, the later element wins.
-        For Each ChiledNode As XmlNode In element.ChildNodes
-            Select Case ChiledNode.Name.ToLower
+        For Each childNode As XmlNode In element.ChildNodes
+            Select Case childNode.Name.ToLower
                 Case "publicationstatus"
-                    Me.PublicationStatus = GetPublicationStatus(ChiledNode.InnerText)
+                    Me.PublicationStatus = GetPublicationStatus(childNode.InnerText)
                 Case "editedby"
-                    Me.Editor = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.Editor = DirectCast(childNode, XmlElement).InnerText
                 Case "lastedited"
-                    Me.LastEdited = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.LastEdited = DirectCast(childNode, XmlElement).InnerText
                 Case "notes"
-                    Me.Notes = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.Notes = DirectCast(childNode, XmlElement).InnerText
                 Case "oemprtnbr"
-                    Me.OEMPartNumber = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.OEMPartNumber = DirectCast(childNode, XmlElement).InnerText
                 Case "rpnbr"
-                    Me.RPartNumber = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.RPartNumber = DirectCast(childNode, XmlElement).InnerText
                 Case "checksum"
-                    Me.Checksum = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.Checksum = DirectCast(childNode, XmlElement).InnerText
                 Case "horsepower"
-                    Me.HorsePower = DirectCast(ChiledNode, XmlElement).InnerText
+                    Me.HorsePower = DirectCast(childNode, XmlElement).InnerText
                 Case "operatingmode"
-                    Me.OpMode = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    Me.OpMode = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "guid"
                     ' New Guid throws FormatException for text that is not a GUID. That ends
                     ' the load with the fields read so far already set.
-                    EE.GUID_ee = New Guid(DirectCast(ChiledNode, XmlElement).InnerText)
+                    EE.GUID_ee = New Guid(DirectCast(childNode, XmlElement).InnerText)
 
                 Case "pgmvolts"
-                    EE.ProgramExpectedVoltage(True, "") = DirectCast(ChiledNode, XmlElement).InnerText
+                    EE.ProgramExpectedVoltage(True, "") = DirectCast(childNode, XmlElement).InnerText
 
                 Case "braking"
-                    BrakingOption = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    BrakingOption = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "speedrange"
-                    SpeedRange = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    SpeedRange = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "input"
-                    Input = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    Input = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "inputvoltage"
-                    InputVoltage = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    InputVoltage = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "output"
-                    Output = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    Output = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t0onslew"
-                    t0OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t0OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t0offslew"
-                    t0OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t0OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t0demand"
-                    t0Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t0Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 ' Elements named tNtorque load into the same demand as tNdemand. When both are
                 ' present, the one later in the file wins.
                 Case "t0torque"
-                    t0Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t0Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t0rotdir"
-                    t0RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t0RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t1onslew"
-                    t1OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t1OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t1offslew"
-                    t1OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t1OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t1demand"
-                    t1Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t1Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t1torque"
-                    t1Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t1Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t1rotdir"
-                    t1RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t1RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t2onslew"
-                    t2OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t2OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t2offslew"
-                    t2OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t2OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t2demad", "t2demand"
-                    t2Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t2Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t2torque"
-                    t2Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t2Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t2rotdir"
-                    t2RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t2RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t3onslew"
-                    t3OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t3OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t3offslew"
-                    t3OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t3OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t3demand"
-                    t3Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t3Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t3torque"
-                    t3Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t3Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t3rotdir"
-                    t3RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t3RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t4onslew"
-                    t4OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t4OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t4offslew"
-                    t4OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t4OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t4demand"
-                    t4Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t4Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t4torque"
-                    t4Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t4Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t4rotdir"
-                    t4RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t4RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t5onslew"
-                    t5OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t5OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t5offslew"
-                    t5OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t5OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t5demand"
-                    t5Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t5Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t5torque"
-                    t5Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t5Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t5rotdir"
-                    t5RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t5RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t6onslew"
-                    t6OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t6OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t6offslew"
-                    t6OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t6OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t6demand"
-                    t6Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t6Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t6torque"
-                    t6Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t6Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t6rotdir"
-                    t6RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t6RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t7onslew"
-                    t7OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t7OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t7offslew"
-                    t7OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t7OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t7demand"
-                    t7Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t7Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t7torque"
-                    t7Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t7Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t7rotdir"
-                    t7RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t7RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t8onslew"
-                    t8OnSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t8OnSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t8offslew"
-                    t8OffSlew = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t8OffSlew = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t8demand"
-                    t8Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t8Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "t8torque"
-                    t8Demand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t8Demand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
 
                 Case "t8rotdir"
-                    t8RotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    t8RotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
 
                 Case "vspdmindemand"
-                    VSpdMinDemand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    VSpdMinDemand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "vspdmaxdemand"
-                    VSpdMaxDemand = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    VSpdMaxDemand = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "vspdrotdir"
-                    VSpdRotDir = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    VSpdRotDir = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
 
                 Case "pwmsignalrange"
-                    PWMSignalRange = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    PWMSignalRange = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
 
                 Case "rescuemode"
-                    RescueMode = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    RescueMode = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
                 Case "rescuemodespeed"
-                    RescueModeSpeed = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, preV7FilesWereEncoded)
+                    RescueModeSpeed = DecodeText(DirectCast(childNode, XmlElement).InnerText, preV7FilesWereEncoded)
 
                     '------------------------------------------------------------------------
                     '#CustomSection:iCAT_XMLFields
@@ -1068,7 +1068,7 @@ Public Class ECM_Model_CR142_ICE
                     ' Before schema 12 the label text is always decoded, parsed as XML and
                     ' given padding on one-dimensional barcodes before it is stored.
                     If schemaVersion < 12 Then
-                        Dim reportDef As String = DecodeText(DirectCast(ChiledNode, XmlElement).InnerText, True)
+                        Dim reportDef As String = DecodeText(DirectCast(childNode, XmlElement).InnerText, True)
                         If reportDef = "" Then
                             EE.Label.EncodedReportDefinition = ""
                         Else
@@ -1110,10 +1110,10 @@ Public Class ECM_Model_CR142_ICE
                     Else
                         ' From schema 12 the encoded text is kept as is, the same form GetXML
                         ' writes.
-                        EE.Label.EncodedReportDefinition = DirectCast(ChiledNode, XmlElement).InnerText
+                        EE.Label.EncodedReportDefinition = DirectCast(childNode, XmlElement).InnerText
                     End If
                 Case "labeldistdesign"
-                    EE.LabelDistributor.EncodedReportDefinition = DirectCast(ChiledNode, XmlElement).InnerText
+                    EE.LabelDistributor.EncodedReportDefinition = DirectCast(childNode, XmlElement).InnerText
                     '------------------------------------------------------------------------
                     '#End CustomSection
                     '------------------------------------------------------------------------
@@ -1121,7 +1121,7 @@ Public Class ECM_Model_CR142_ICE
                     ' Overrides are appended to mOverrides, which this method never clears.
                     ' Entries already in the list stay, and a second overrides element adds
                     ' more.
-                    For Each parameterOverride As XmlNode In ChiledNode.ChildNodes
+                    For Each parameterOverride As XmlNode In childNode.ChildNodes
                         Select Case parameterOverride.Name.ToLower
                             Case "override"
                                 Dim newOverride As New SyvaRa.Override
