@@ -771,11 +771,11 @@ Public Class ECM_Model_DEC_Star_DSI
     End Sub
 
     Private Sub WriteContModeToEE()
-        Dim tempvar As UserMemory.RegulationMode = CType(GetContMode(ContMode), UserMemory.RegulationMode)
+        Dim regMode As UserMemory.RegulationMode = CType(GetContMode(ContMode), UserMemory.RegulationMode)
 
         ' CFM sets Constant_CFM_Mode when Constant_CFM_Mode_Allowed is True and clears it
         ' otherwise. Any other mode clears it.
-        Select Case tempvar
+        Select Case regMode
             Case UserMemory.RegulationMode.CFM
                 If m_EE.Constant_CFM_Mode_Allowed = True Then
                     m_EE.Constant_CFM_Mode = True
