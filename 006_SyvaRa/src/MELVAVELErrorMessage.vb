@@ -889,17 +889,17 @@ Public Class MELVAVELErrorMessage
     ''' </summary>
     Public ReadOnly Property Causes() As String
         Get
-            Dim C1 As String = ""
+            Dim causeList As String = ""
 
             Dim sTemp As String = ""
             For I As Short = 1 To MaxNumberOfCauses
                 sTemp = GetACause(I)
                 If sTemp <> "" Then
-                    C1 &= CStr(I) & " - " & sTemp
-                    C1 &= vbNewLine
+                    causeList &= CStr(I) & " - " & sTemp
+                    causeList &= vbNewLine
                 End If
             Next I
-            Return C1
+            Return causeList
         End Get
     End Property
 
@@ -1038,17 +1038,17 @@ Public Class MELVAVELErrorMessage
     ''' </summary>
     Public ReadOnly Property Steps() As String
         Get
-            Dim C1 As String = ""
+            Dim stepList As String = ""
 
             Dim sTemp As String = ""
             For I As Short = 1 To MaxNumberOfSteps
                 sTemp = GetAStep(I)
                 If sTemp <> "" Then
-                    C1 &= CStr(I) & " - " & sTemp
-                    C1 &= vbNewLine
+                    stepList &= CStr(I) & " - " & sTemp
+                    stepList &= vbNewLine
                 End If
             Next I
-            Return C1
+            Return stepList
         End Get
     End Property
 
