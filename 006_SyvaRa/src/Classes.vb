@@ -374,7 +374,7 @@ Public Class SecondaryUserMemory3P0
         ' 15 × PageNumber + PageNumber advances 16 names per page. Page 2 byte 5 is offset 37
         ' ("eeUser_37"), and page 0 byte 3 is "03". The arithmetic is Int16, so a PageNumber
         ' of 2048 or more overflows.
-        Dim intOffset As Int16 = 15S * PageNumber + PageNumber + PageByte
+        Dim intOffset As Int16 = BYTES_PER_PAGE * PageNumber + PageNumber + PageByte
 
         If intOffset < 10 Then
             strOffset = "0" & Convert.ToString(intOffset)
@@ -814,7 +814,7 @@ Public Class SecondaryUserMemory5P0
         Dim strOffset As String
         ' Same 16-per-page offset as the 3.0 class: page 1 byte 0 is "16", page 2 byte 5 is
         ' "37".
-        Dim intOffset As Int16 = 15S * PageNumber + PageNumber + PageByte
+        Dim intOffset As Int16 = BYTES_PER_PAGE * PageNumber + PageNumber + PageByte
 
         If intOffset < 10 Then
             strOffset = "0" & Convert.ToString(intOffset)
