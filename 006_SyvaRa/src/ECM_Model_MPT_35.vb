@@ -203,7 +203,7 @@ Public Class ECM_Model_MPT_35
                     Dim value As String = ovrd.AttribValue
                     ' Device parameter names are the override name with an "_nv" prefix.
                     ' ReadOverridesFromEE removes it again.
-                    Dim EEname As String = "_nv" & name
+                    Dim EEname As String = MemoryMap.ParameterPrefix & name
                     EE.Override(EEname) = True
 
                     ' The parameter size code decides the mask. An unrecognised code is written as

@@ -320,7 +320,7 @@ Public Class ECM_Model_SyMAX_i56
                 ' LoadOverridesFromXML stores names and values trimmed but not decoded, so
                 ' decoding happens here.
                 val = DecodeText(o.AttribValue, True)
-                parms = "_nv" & DecodeText(parms, True)
+                parms = MemoryMap.ParameterPrefix & DecodeText(parms, True)
 
                 ' The name is tried with the "_nv" prefix first; if setting the flag or reading
                 ' the size throws, the name as stored is used for both instead.
