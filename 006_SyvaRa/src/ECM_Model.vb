@@ -458,7 +458,6 @@ Public MustInherit Class ECM_Model
     ''' second list, whose Case has no body.
     ''' </summary>
     Private Function CableTestResult() As String
-        Dim strClibrationValue As String = String.Empty
         Dim sTable As String = "230"
 
         Select Case Me.MotorProductType
