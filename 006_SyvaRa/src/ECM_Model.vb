@@ -1576,8 +1576,7 @@ Public MustInherit Class ECM_Model
     ''' to section B, each non-empty item prefixed with ",".
     ''' </summary>
     Private Function BlaKBoxDataLine_V1(ByVal DelimiterMain As Char, ByVal DelimiterValue As Char, Optional ByVal arrAdditionalBlakBoxData As String()() = Nothing) As String
-        Dim bAddHeaderData As String = "" : Dim pAddHeaderData As String = ""
-        Dim arrAddHdrData() As String = {bAddHeaderData, pAddHeaderData}
+        Dim arrAddHdrData() As String = {"", ""}
 
         Dim data As String = String.Empty
 
