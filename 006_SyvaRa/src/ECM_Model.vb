@@ -1754,7 +1754,6 @@ Public MustInherit Class ECM_Model
 
         ' Nothing entries in the collection are skipped.
         For Each ovrd As Override In m_Overrides
-            Dim strmask As String = "Error"
             If Not ovrd Is Nothing Then
                 ' strSize first holds the raw name and is later reused for the size code.
                 Dim strSize As String = ovrd.AttribName
