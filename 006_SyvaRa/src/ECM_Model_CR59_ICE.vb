@@ -336,7 +336,6 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
     Public Overrides Function GetXML(ByVal ID As Short, ByVal SchemaVer As Integer, Optional ByVal MotorProgramName As String = "", Optional ByVal IndentSpaces As Short = 0) As String
         Dim strValue As String = String.Empty
         Dim ctr As Int16
-        Dim strID As String = String.Empty
         Dim strUserName As String = String.Empty
         Dim strIndent As String = String.Empty
         Dim thisOverride As Override
