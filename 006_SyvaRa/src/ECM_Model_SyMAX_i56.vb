@@ -631,8 +631,6 @@ Public Class ECM_Model_SyMAX_i56
         ' Indent above 2 is reduced by 2, so 4 becomes 2 and 3 becomes 1; 2 or less is kept as is.
         If IndentSpaces > 2 Then IndentSpaces -= 2S
 
-        Dim xb As New XMLBuilder("", IndentSpaces)
-
         ' If UserName throws or comes back empty, the editor is recorded as "Unknown".
         Dim strEditor As String = String.Empty
         Try
