@@ -234,7 +234,6 @@ Public Class ProfileSpa
                                             Case "parameters"
                                                 Dim sl As XmlElement = CType(ip.ChildNodes(p), XmlElement)
                                                 Dim sc As Int16 = CShort(sl.ChildNodes.Count)
-                                                Dim newParameters As New ByteCollection
                                                 For sp = 0 To sc - 1
                                                     ' Parameters are added in file order.
                                                     newCommand.Parameters.Add(CByte(UserMemory.Decode(sl.ChildNodes(sp).FirstChild.Value)))
