@@ -769,7 +769,7 @@ Public Class ECM_Model_CR59_ICE : Inherits ECM_Model
         ' Empty text leaves the horsepower already in memory unchanged. The same rule holds
         ' for each demand and rotation field below.
         If strValue <> "" Then
-            m_EE.Horsepower() = GetHorsePower(CStr(strValue))
+            m_EE.Horsepower() = GetHorsePower(strValue)
         End If
 
 
