@@ -638,7 +638,7 @@ Public Class ECM_Model_SAMM
 
         ContMode = System.Enum.GetName(GetType(UserMemory.RegulationMode), CType(EE.RegMode, UserMemory.RegulationMode))
         HorsePower = System.Enum.GetName(GetType(UserMemory.HP), CType(EE.Horsepower, UserMemory.HP))
-        SpeedRange = System.Enum.GetName(GetType(UserMemory.Speed_Range), CType(CType(EE, UserMemorySAMM).SpeedRange, UserMemory.Speed_Range))
+        SpeedRange = System.Enum.GetName(GetType(UserMemory.Speed_Range), CType(EE, UserMemorySAMM).SpeedRange)
         Output = System.Enum.GetName(GetType(UserMemory.Output_Mode), CType(EE.OutputState, UserMemory.Output_Mode))
         Poles = CType(EE, UserMemorySAMM).NumPoles.ToString(SyvaRa.ECM_Model.numberFormatEnUS)
         Pulses = CType(EE, UserMemorySAMM).NumPulses.ToString(SyvaRa.ECM_Model.numberFormatEnUS)
