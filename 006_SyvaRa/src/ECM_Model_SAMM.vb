@@ -849,11 +849,11 @@ Public Class ECM_Model_SAMM
                         ' Anything wider throws OverflowException rather than wrapping.
                         EE.ByteValueAt(strAttrib) = CType(CType(Int16.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS), Integer) And &HFF, Byte)
                     Case "W"
-                        EE.WordValueAt(strAttrib) = CType(CType(Integer.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS), Integer) And &HFFFF, Integer)
+                        EE.WordValueAt(strAttrib) = Integer.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS) And &HFFFF
                     Case "L"
-                        EE.LongWordValueAt(strAttrib) = CType(CType(Int64.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS), Int64), Int64)
+                        EE.LongWordValueAt(strAttrib) = Int64.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS)
                     Case Else
-                        EE.ByteValueAt(strAttrib) = CType(CType(Integer.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS), Integer) And &HFF, Byte)
+                        EE.ByteValueAt(strAttrib) = CType(Integer.Parse(strValue, SyvaRa.ECM_Model.numberFormatEnUS) And &HFF, Byte)
                 End Select
             End If
         Next
