@@ -86,7 +86,7 @@ Public Class ECM_Application
                                                   New XElement("filter", m_info.PlantFilter.ToLower()),
                                                   New XElement("appNotes", m_info.Notes),
                                                   New XElement("SchemaVer", SchemaVersion),
-                                                  New XElement("customer", UserMemory.Encode(System.Convert.ToString(ECM_ModelFileCompiler.Customer))),
+                                                  New XElement("customer", UserMemory.Encode(ECM_ModelFileCompiler.Customer)),
                                                   New XElement("RMP", UserMemory.Encode(m_info.CustomerID)),
                                                   New XElement("MotorProductType", Info.MotorProductType),
                                                   New XElement("motorPrograms")))
