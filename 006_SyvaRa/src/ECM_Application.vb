@@ -158,7 +158,7 @@ Public Class ECM_Application
         If Integer.TryParse(Info.MotorProductType, MotorProductTypeInt) Then MotorProductType = CType(MotorProductTypeInt, UserMemory.ProductTypes)
 
         If MotorProductType = UserMemory.ProductTypes.X13 Then ' fix for new product code for X13, for backward compatibility
-            XMLLine(strXML, "MotorProductType", Convert.ToString(26), IndentSpaces)
+            XMLLine(strXML, "MotorProductType", Convert.ToString(CInt(UserMemory.ProductTypes.X13)), IndentSpaces)
         Else
             XMLLine(strXML, "MotorProductType", Convert.ToString(CInt(MotorProductType)), IndentSpaces)
         End If
