@@ -424,8 +424,8 @@ Namespace ZALVOLOR.Airflow
             ' True means Manual. In Manual mode Input.CalcConstants must be set, or reading it
             ' throws NullReferenceException. In Regression mode the search starts from
             ' Input.Constants, which also supplies the Old values in both modes.
-            Dim CalcBoolean As Boolean = _calculationMode = CalculationModeOptions.Manual
-            If Not CalcBoolean Then
+            Dim isManualMode As Boolean = _calculationMode = CalculationModeOptions.Manual
+            If Not isManualMode Then
                 '''''''''''''''''''''''''''''''''''''''''
                 'Regression Mode
                 '''''''''''''''''''''''''''''''''''''''''
@@ -449,7 +449,7 @@ Namespace ZALVOLOR.Airflow
                 '''''''''''''''''''''''''''''''''''''''''
                 'Do Kfix
                 '''''''''''''''''''''''''''''''''''''''''
-                Kfix.RegressKs(CalcBoolean)
+                Kfix.RegressKs(isManualMode)
                 Complete = True
             Catch ex As Exception
                 Complete = False
@@ -546,15 +546,15 @@ Namespace ZALVOLOR.Airflow
 
             ' In Manual mode lr2 starts from Input.CalcConstants, which must then be non-null. In
             ' Regression mode CalcConstants is left unset and lr2 works from Constants alone.
-            Dim CalcBoolean As Boolean = _calculationMode = CalculationModeOptions.Manual
-            If CalcBoolean Then
+            Dim isManualMode As Boolean = _calculationMode = CalculationModeOptions.Manual
+            If isManualMode Then
                 lr2.CalcConstants = Input.CalcConstants.ToCurveConstants
             End If
 
             '''''''''''''''''''''''''''''''''''''''''
             'Do LR2
             '''''''''''''''''''''''''''''''''''''''''
-            lr2.Calculate(CalcBoolean)
+            lr2.Calculate(isManualMode)
 
             '''''''''''''''''''''''''''''''''''''''''
             'Output
