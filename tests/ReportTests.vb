@@ -8,7 +8,7 @@ Imports Xunit
 
 Public Class ReportTests
 
-    ' The Font blob 001 writes into its error label (frmMain.5.vb), as the designer saves fonts.
+    ' The Font blob 001 writes into its error label (frmMain.LabelsAndLinkMode.vb), as the designer saves fonts.
     Private Const FontBlob As String = "AAEAAAD/////AQAAAAAAAAAMAgAAAFFTeXN0ZW0uRHJhd2luZywgVmVyc2lvbj00LjAuMC4wLCBDdWx0dXJlPW5ldXRyYWwsIFB1YmxpY0tleVRva2VuPWIwM2Y1ZjdmMTFkNTBhM2EFAQAAABNTeXN0ZW0uRHJhd2luZy5Gb250BAAAAAROYW1lBFNpemUFU3R5bGUEVW5pdAEABAQLGFN5c3RlbS5EcmF3aW5nLkZvbnRTdHlsZQIAAAAbU3lzdGVtLkRyYXdpbmcuR3JhcGhpY3NVbml0AgAAAAIAAAAGAwAAAAdWZXJkYW5hAAB8QQX8////GFN5c3RlbS5EcmF3aW5nLkZvbnRTdHlsZQEAAAAHdmFsdWVfXwAIAgAAAAEAAAAF+////xtTeXN0ZW0uRHJhd2luZy5HcmFwaGljc1VuaXQBAAAAB3ZhbHVlX18ACAIAAAADAAAACw=="
 
     ' A 4 x 2 inch label in the DrawablePicture form: a data-bound text, a Code 128 barcode of the
