@@ -75,7 +75,7 @@ Public Class CommTests
     <InlineData(False)>
     Public Sub CableTestSeesWhetherTheCableIsConnected(ByVal connected As Boolean)
         m_device.Start("X13", PORT, cableConnected:=connected)
-        Assert.Equal(connected, m_cm.TestCableConnections(64, CType(-1, UserMemory.ProductTypes)))
+        Assert.Equal(connected, m_cm.TestCableConnections(64, UserMemory.ProductTypes.NONE))
         Assert.Equal(connected, m_cm.ErrorMessage = "")
     End Sub
 

@@ -139,7 +139,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub tmrMotorDisconnect_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrMotorDisconnect.Tick
-        If Not App.ComPort.TestCableConnections(64, CType(-1, UserMemory.ProductTypes)) Then
+        If Not App.ComPort.TestCableConnections(64, UserMemory.ProductTypes.NONE) Then
             ' --- a bad cable or motor was disconnected, stop the program --- '
             tmrMotorDisconnect.Stop()
             tmrBlink.Stop()

@@ -353,7 +353,7 @@ Partial Public Class frmMain
 			If IsNumeric(txtCableTestCount.Text) Then
 				txtCableTestCount.Text = CStr(CDbl(txtCableTestCount.Text) + 1)
 			End If
-			If Not App.ComPort.TestCableConnections(64, CType(-1, SyvaRa.UserMemory.ProductTypes)) Then
+			If Not App.ComPort.TestCableConnections(64, SyvaRa.UserMemory.ProductTypes.NONE) Then
 				MsgBox(resManager.GetString("strFailureOnCableTestNumber") & txtCableTestCount.Text & ".", MsgBoxStyle.Exclamation, resManager.GetString("strCableTestFailure"))
 				lblStatus.Text = resManager.GetString("strFailureOnCableTest") & txtCableTestCount.Text & "."
 				Exit While

@@ -378,7 +378,7 @@ Partial Public Class frmMain
         Do
             UpdateProgress(Programmed, Quantity)
             UpdateStatus(StatusEnum.Programming)
-            Do Until Programmed = 0 OrElse blnStopRequested OrElse App.ComPort.TestCableConnections(64, CType(-1, UserMemory.ProductTypes))
+            Do Until Programmed = 0 OrElse blnStopRequested OrElse App.ComPort.TestCableConnections(64, UserMemory.ProductTypes.NONE)
                 App.ComPort.Disconnect()
                 Delay(dblMotorDisconnectInterval)
             Loop
