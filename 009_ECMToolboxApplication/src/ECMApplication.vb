@@ -299,11 +299,11 @@ Public Class ECMApplication
     End Property
 
     ''' <summary>
-    ''' The default of -1 falls through to Case Else and returns the generic version, as does any
+    ''' The default NONE (-1) falls through to Case Else and returns the generic version, as does any
     ''' product type without its own field. For example, SchemaVersion(MPT_022) returns the
     ''' MODEL_COMPILER_VERSION_14 setting, because SetSchemaVersions maps that type to it.
     ''' </summary>
-    Public ReadOnly Property SchemaVersion(Optional ByVal MPT As SyvaRa.UserMemory.ProductTypes = -1) As String
+    Public ReadOnly Property SchemaVersion(Optional ByVal MPT As SyvaRa.UserMemory.ProductTypes = SyvaRa.UserMemory.ProductTypes.NONE) As String
         Get
             Select Case MPT
                 Case UserMemory.ProductTypes.MPT_009
