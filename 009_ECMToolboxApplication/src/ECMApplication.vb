@@ -531,91 +531,91 @@ Public Class ECMApplication
         Select Case mtp
             Case 0
                 Select Case HP
-                    Case 6
+                    Case UserMemory.HP.One
                         Return 80
-                    Case 5
+                    Case UserMemory.HP.ThreeQuarter
                         Return 66
-                    Case 4
+                    Case UserMemory.HP.OneHalf
                         Return 42
-                    Case 3
+                    Case UserMemory.HP.OneThird
                         Return 28
-                    Case 19
+                    Case UserMemory.HP.OneThirdSpecial
                         Return 15
-                    Case 21
+                    Case UserMemory.HP.ThreeQuarterSpecial
                         Return 64
-                    Case 22
+                    Case UserMemory.HP.OneSpecial
                         Return 41
-                    Case 70
+                    Case UserMemory.HP.OneExtraSpecial
                         Return 75
                     Case Else
                         Return 0
                 End Select
             Case 22, 26
                 Select Case HP
-                    Case 6
+                    Case UserMemory.HP.One
                         Return 80
-                    Case 5
+                    Case UserMemory.HP.ThreeQuarter
                         Return 60
-                    Case 4
+                    Case UserMemory.HP.OneHalf
                         Return 40
-                    Case 3
+                    Case UserMemory.HP.OneThird
                         Return 27
-                    Case 22
+                    Case UserMemory.HP.OneSpecial
                         Return 51
-                    Case 21
+                    Case UserMemory.HP.ThreeQuarterSpecial
                         Return 38
-                    Case 20
+                    Case UserMemory.HP.OneHalfSpecial
                         Return 25.5F
-                    Case 19
+                    Case UserMemory.HP.OneThirdSpecial
                         Return 17
                     Case Else
                         Return 0
                 End Select
             Case Else
                 Select Case HP
-                    Case 15
+                    Case UserMemory.HP.ThreePointSeven
                         Return 100
-                    Case 6
+                    Case UserMemory.HP.One
                         Return 80
-                    Case 5
+                    Case UserMemory.HP.ThreeQuarter
                         Return 60
-                    Case 4
+                    Case UserMemory.HP.OneHalf
                         Return 40
-                    Case 3
+                    Case UserMemory.HP.OneThird
                         Return 27
-                    Case 38
+                    Case UserMemory.HP.OneFifteenth
                         Return 7
-                    Case 41
+                    Case UserMemory.HP.OneEighth
                         Return 10.75F
-                    Case 105
+                    Case UserMemory.HP.OneEighthSpecial
                         Return 7
-                    Case 1
+                    Case UserMemory.HP.OneFifth
                         Return 16
-                    Case 17
+                    Case UserMemory.HP.OneFifthSpecial
                         Return 16
-                    Case 20
+                    Case UserMemory.HP.OneHalfSpecial
                         Return 40
-                    Case 7
+                    Case UserMemory.HP.OnePointEight
                         Return 0
-                    Case 2
+                    Case UserMemory.HP.OneQuarter
                         Return 22
-                    Case 40
+                    Case UserMemory.HP.OneSixth
                         Return 13
-                    Case 18
+                    Case UserMemory.HP.OneQuarterSpecial
                         Return 14.6F
-                    Case 22
+                    Case UserMemory.HP.OneSpecial
                         Return 80
-                    Case 39
+                    Case UserMemory.HP.OneTenth
                         Return 8
-                    Case 67
+                    Case UserMemory.HP.OneThirdExtraSpecial
                         Return 27
-                    Case 19
+                    Case UserMemory.HP.OneThirdSpecial
                         Return 27
-                    Case 37
+                    Case UserMemory.HP.OneTwentieth
                         Return 4
-                    Case 69
+                    Case UserMemory.HP.ThreeQuarterExtraSpecial
                         Return 60
-                    Case 21
+                    Case UserMemory.HP.ThreeQuarterSpecial
                         Return 60
                     Case Else
                         Return 0
