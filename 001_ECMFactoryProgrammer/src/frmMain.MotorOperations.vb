@@ -182,7 +182,7 @@ Partial Public Class frmMain
 				Application = cmp.LoadApplication(appInfo)
 
 				' Find the model that had the same GUID
-				For Each Model As ECM_Model In CType(Application.Models, ArrayList)
+				For Each Model As ECM_Model In Application.Models
 					' GUIDs are compared as strings and the first matching model wins. If no
 					' application matches the GUID, the name stays strUnknown.
 					If Model.EE.GUID_ee.ToString = UserMemoryMotor.GUID_ee.ToString Then
