@@ -92,23 +92,23 @@ Public Class cLogger
     End Sub
 
     ''' <summary>
-    ''' vin is the motor serial number, lot the model name and clientId the group.
+    ''' serialNumber, model and group fill the Serial, Model and Group columns.
     ''' </summary>
     Public Function LogEvent(ByVal LogEventCategory As EventCategory, ByVal LogErrorCategory As ErrorCategory,
-                             Optional ByVal vin As String = "", Optional ByVal lot As String = "",
-                             Optional ByVal clientId As String = "", Optional ByVal notes As String = "") As Boolean
+                             Optional ByVal serialNumber As String = "", Optional ByVal model As String = "",
+                             Optional ByVal group As String = "", Optional ByVal notes As String = "") As Boolean
         Try
-            Return WriteEntry(LogEventCategory, LogErrorCategory, vin, lot, clientId, notes)
+            Return WriteEntry(LogEventCategory, LogErrorCategory, serialNumber, model, group, notes)
         Catch ex As Exception
             Return False
         End Try
     End Function
 
-    Private Function WriteEntry(ByVal evt As EventCategory, ByVal err As ErrorCategory, ByVal vin As String, ByVal lot As String, ByVal clientId As String, ByVal notes As String) As Boolean
+    Private Function WriteEntry(ByVal evt As EventCategory, ByVal err As ErrorCategory, ByVal serialNumber As String, ByVal model As String, ByVal group As String, ByVal notes As String) As Boolean
         Dim line As New StringBuilder
         line.Append(Now.ToString("yyyy-MM-dd HH:mm:ss")).Append(vbTab)
         line.Append(evt.ToString()).Append(vbTab).Append(err.ToString()).Append(vbTab)
-        line.Append(Clean(vin)).Append(vbTab).Append(Clean(lot)).Append(vbTab).Append(Clean(clientId)).Append(vbTab)
+        line.Append(Clean(serialNumber)).Append(vbTab).Append(Clean(model)).Append(vbTab).Append(Clean(group)).Append(vbTab)
         line.Append(Clean(notes))
         SyncLock GetType(cLogger)
             Dim isNew As Boolean = Not File.Exists(m_fileName) OrElse New FileInfo(m_fileName).Length = 0

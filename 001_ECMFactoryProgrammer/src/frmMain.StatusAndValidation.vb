@@ -81,7 +81,7 @@ Partial Public Class frmMain
         Catch ex As Exception
             ' Errors are only logged. programList keeps whatever was added before the failure, and
             ' the completed handler still shows it.
-            Globals.Logger.LogEvent(LogEventCategory:=cLogger.EventCategory.GeneralEntry, LogErrorCategory:=cLogger.ErrorCategory.SystemError, vin:=String.Empty, lot:=String.Empty, clientId:="", notes:=ex.Message)
+            Globals.Logger.LogEvent(LogEventCategory:=cLogger.EventCategory.GeneralEntry, LogErrorCategory:=cLogger.ErrorCategory.SystemError, serialNumber:=String.Empty, model:=String.Empty, group:="", notes:=ex.Message)
         Finally
             'For some reason the timer WILL get disabled and we have tried to enable it
             'but have not been able to track down why.  It might be easier to start it
@@ -644,7 +644,7 @@ Partial Public Class frmMain
             Globals.App.WriteCurrentConfigData()
 
             Globals.Logger.LogEvent(LogEventCategory:=cLogger.EventCategory.SystemEntry, LogErrorCategory:=cLogger.ErrorCategory.NoError, _
-                                    vin:="", lot:="", clientId:="", notes:=resManager.GetString("strCableCount") & pbCableWearIndicator.Value & ", " & _
+                                    serialNumber:="", model:="", group:="", notes:=resManager.GetString("strCableCount") & pbCableWearIndicator.Value & ", " & _
                                                                            resManager.GetString("strThresholdAt") & pbCableWearIndicator.Maximum & ".")
         End If
 
