@@ -649,9 +649,8 @@ Partial Public Class frmMain
     Private Sub UpdateTitle()
         ' If the version lookup fails, the caption stays as it was.
         Try
-            Dim appVersionDisplay As String = Global.SyvaRa.Globals.GetApplicationVersionDisplay()
             Me.Text =
-                String.Format("ECM Factory Programmer - v{0}", appVersionDisplay)
+                String.Format("ECM Factory Programmer - v{0}", Global.SyvaRa.Globals.GetApplicationVersionDisplay())
         Catch ex As Exception
         End Try
     End Sub
