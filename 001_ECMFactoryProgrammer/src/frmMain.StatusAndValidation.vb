@@ -87,13 +87,13 @@ Partial Public Class frmMain
             'but have not been able to track down why.  It might be easier to start it
             'when program start is done and just let it rip basically... but then reprogoramming
             'will be tricky..
-            RestartListPopulateTimer(3600*1000) 'index to the next hour
+            RestartListPopulateTimer(updateInterval) 'index to the next hour
         End Try
 
     End Sub
 
     ''' <summary>
-    ''' Interval is in milliseconds, and the populate worker passes 3600*1000, which is one hour.
+    ''' Interval is in milliseconds, and the populate worker passes updateInterval, 3600*1000, which is one hour.
     ''' From another thread the call is queued with BeginInvoke and returns immediately.
     ''' </summary>
     Private Sub RestartListPopulateTimer(ByVal interval As Integer)
