@@ -186,7 +186,7 @@ Partial Public Class frmMain
 					' GUIDs are compared as strings and the first matching model wins. If no
 					' application matches the GUID, the name stays strUnknown.
 					If Model.EE.GUID_ee.ToString = UserMemoryMotor.GUID_ee.ToString Then
-						strAppName = Application.Info.AppName & "~" & Model.MdlName
+						strAppName = Application.Info.AppName & DelimChar & Model.MdlName
 						Exit For
 					End If
 				Next

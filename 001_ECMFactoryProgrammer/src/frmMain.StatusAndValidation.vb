@@ -49,7 +49,7 @@ Partial Public Class frmMain
                     If ThisModel.PubStatus = SyvaRa.ECM_Model.PubState.Published Then
                         ' The "~"-joined name is what appears in cboProgram and what the duplicate
                         ' check compares.
-                        programList.Add(ThisApp.AppName & "~" & ThisModel.MdlName)
+                        programList.Add(ThisApp.AppName & DelimChar & ThisModel.MdlName)
                     End If
                 Next
             Next
