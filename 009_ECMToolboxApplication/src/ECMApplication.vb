@@ -844,31 +844,29 @@ Public Class ECMApplication
             For Each strSourceFile As String In strSourceFiles
                 strDestinationFile = Path.Combine(strDestinationDirectory, Path.GetFileName(strSourceFile))
                 ' When a file of the same name already exists, the LastEdited element under a
-                ' Macro root decides. oldDate holds the source's value and newDate the
-                ' destination's.
+                ' Macro root decides.
                 If File.Exists(strDestinationFile) Then
-                    Dim docOld As New XDocument
-                    Dim docNew As New XDocument
-                    Dim oldDate As DateTime = DateTime.MinValue
-                    Dim newDate As DateTime = DateTime.MinValue
+                    Dim destinationDoc As New XDocument
+                    Dim sourceDate As DateTime = DateTime.MinValue
+                    Dim destinationDate As DateTime = DateTime.MinValue
                     ' Loading either file has no Try of its own. A file that is not XML lands in
                     ' the outer Catch. That stops the remaining files and returns False, with the
                     ' earlier files already copied.
-                    Dim doc As XDocument = XDocument.Load(strSourceFile)
-                    docNew = XDocument.Load(strDestinationFile)
+                    Dim sourceDoc As XDocument = XDocument.Load(strSourceFile)
+                    destinationDoc = XDocument.Load(strDestinationFile)
                     Try
-                        DateTime.TryParse(doc.Element("Macro").Element("LastEdited").Value, oldDate)
+                        DateTime.TryParse(sourceDoc.Element("Macro").Element("LastEdited").Value, sourceDate)
                     Catch
-                        oldDate = DateTime.MinValue
+                        sourceDate = DateTime.MinValue
                     End Try
                     Try
-                        newDate = DateTime.Parse(docNew.Element("Macro").Element("LastEdited").Value)
+                        destinationDate = DateTime.Parse(destinationDoc.Element("Macro").Element("LastEdited").Value)
                     Catch
-                        newDate = DateTime.MinValue
+                        destinationDate = DateTime.MinValue
                     End Try
                     ' If either date is missing or unreadable, the file write times decide
                     ' instead. The user is asked only when the source is newer.
-                    If newDate = DateTime.MinValue OrElse oldDate = DateTime.MinValue Then
+                    If destinationDate = DateTime.MinValue OrElse sourceDate = DateTime.MinValue Then
                         If File.GetLastWriteTime(strSourceFile) > File.GetLastWriteTime(strDestinationFile) Then
                             If MsgBox("Destination file already exists and is older than source file." & vbCr & vbCr & _
                                       Path.GetFileName(strSourceFile) & vbCr & _
@@ -884,11 +882,11 @@ Public Class ECMApplication
                     Else
                         ' Equal or older source dates leave the destination as it is without
                         ' asking. Answering No leaves both files where they are.
-                        If oldDate > newDate Then
+                        If sourceDate > destinationDate Then
                             If MsgBox("Destination file already exists and is older than source file." & vbCr & vbCr & _
                                       Path.GetFileName(strSourceFile) & vbCr & _
-                                      "Source file date: " & oldDate.ToString & vbCr & _
-                                      "Destination file date: " & newDate.ToString & vbCr & vbCr & _
+                                      "Source file date: " & sourceDate.ToString & vbCr & _
+                                      "Destination file date: " & destinationDate.ToString & vbCr & vbCr & _
                                       "If you say NO both files will be left in their original directories for comparison." & vbCr & _
                                       "Do you wish to overwrite the destination file?", _
                                       MsgBoxStyle.YesNo, "File Already Exists") = MsgBoxResult.Yes Then
