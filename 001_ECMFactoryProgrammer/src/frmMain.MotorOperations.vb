@@ -41,64 +41,64 @@ Partial Public Class frmMain
 		Dim blnOK_Production As Boolean = True
 		Dim blnOK_Extended As Boolean = True
 
-		Dim C1 As ECM_ComPort_IO_Lib.CommManager = App.ComPort
+		Dim CommPort As ECM_ComPort_IO_Lib.CommManager = App.ComPort
 		Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
-		C1.ClearErrorMessage()
-		Call C1.ConnectToPI()
-		If Not C1.Connected Then
+		CommPort.ClearErrorMessage()
+		Call CommPort.ConnectToPI()
+		If Not CommPort.Connected Then
 			Me.Cursor = System.Windows.Forms.Cursors.Default
-			Call MessageBox.Show(resManager.GetString("strUnableToConnectToTIB") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+			Call MessageBox.Show(resManager.GetString("strUnableToConnectToTIB") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 			Return ""
 		Else
-			Call C1.EnterPIPassthroughMode(False)
-			If C1.ErrorMessage.Length > 0 Then
-				C1.Disconnect()
+			Call CommPort.EnterPIPassthroughMode(False)
+			If CommPort.ErrorMessage.Length > 0 Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(resManager.GetString("strUnableToEstablishCommunicationsWithTheMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(resManager.GetString("strUnableToEstablishCommunicationsWithTheMotor") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryMapType(intVerifyCall, bytMemMapVersion, False) Then
-				C1.Disconnect()
+			If Not CommPort.RequestMemoryMapType(intVerifyCall, bytMemMapVersion, False) Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.motor_settings, blnOK_Motor_Specific, bytChecksumMSB_Motor_Specific, bytChecksumLSB_Motor_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
-				C1.Disconnect()
+			If Not CommPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.motor_settings, blnOK_Motor_Specific, bytChecksumMSB_Motor_Specific, bytChecksumLSB_Motor_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(resManager.GetString("strErrorVerifyingMotorChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(resManager.GetString("strErrorVerifyingMotorChecksumsStoredInMotor") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.application_settings, blnOK_Application_Specific, bytChecksumMSB_Application_Specific, bytChecksumLSB_Application_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
-				C1.Disconnect()
+			If Not CommPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.application_settings, blnOK_Application_Specific, bytChecksumMSB_Application_Specific, bytChecksumLSB_Application_Specific, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(resManager.GetString("strErrorVerifyingApplicationChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(resManager.GetString("strErrorVerifyingApplicationChecksumsStoredInMotor") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
-			If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.production_settings, blnOK_Production, bytChecksumMSB_Production, bytChecksumLSB_Production, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
-				C1.Disconnect()
+			If Not CommPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.production_settings, blnOK_Production, bytChecksumMSB_Production, bytChecksumLSB_Production, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(resManager.GetString("strErrorVerifyingProductionChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(resManager.GetString("strErrorVerifyingProductionChecksumsStoredInMotor") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
 			' Only memory map types 4 and 5 have an extended section. For any other type,
 			' blnOK_Extended stays True and does not affect the result.
 			If ((intVerifyCall = 4) Or (intVerifyCall = 5)) Then
-				If Not C1.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.extended_settings, blnOK_Extended, bytChecksumMSB_Extended, bytChecksumLSB_Extended, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
+				If Not CommPort.RequestMemoryChecksumVerification(ECM_ComPort_IO_Lib.CommManager.MemorySectionNumber.extended_settings, blnOK_Extended, bytChecksumMSB_Extended, bytChecksumLSB_Extended, bytChecksumMSB_calc, bytChecksumLSB_calc, False) Then
 					' A failed extended-section request is still accepted when the stored MSB it
 					' reports equals 45, and the section then counts as valid. Any other failure
 					' here aborts the audit.
 					If bytChecksumMSB_Extended = Convert.ToByte(45) Then
 						blnOK_Extended = True
 					Else
-						C1.Disconnect()
+						CommPort.Disconnect()
 						Me.Cursor = System.Windows.Forms.Cursors.Default
-						Call MessageBox.Show(resManager.GetString("strErrorVerifyingExtendedChecksumsStoredInMotor") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+						Call MessageBox.Show(resManager.GetString("strErrorVerifyingExtendedChecksumsStoredInMotor") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 						Return ""
 					End If
 				End If
@@ -109,15 +109,15 @@ Partial Public Class frmMain
 			' already been shown.
 			If Not (blnOK_Motor_Specific And blnOK_Application_Specific And blnOK_Production And blnOK_Extended) Then
 				Call Logger.LogEvent(cLogger.EventCategory.ErrorEntry, cLogger.ErrorCategory.MotorError, , Me.MtrPgm.MdlName, , resManager.GetString("strTheConnectedMotorContainsInvalidData"))
-				C1.Disconnect()
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Return resManager.GetString("strApplicationDataStoredInMotorMayBeCorrupted")
 			End If
 
-			If Not C1.DetermineMPT(CurrentMotorType, IDAC, IPC, False) Then
-				C1.Disconnect()
+			If Not CommPort.DetermineMPT(CurrentMotorType, IDAC, IPC, False) Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(resManager.GetString("strUnableToDetermineMotorType") & ControlChars.Lf & C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(resManager.GetString("strUnableToDetermineMotorType") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
@@ -129,12 +129,12 @@ Partial Public Class frmMain
 			UserMemoryMotor = NewUserMemory(CurrentMotorType)
 			UserMemoryMotor.MemoryMapType = intVerifyCall
 
-			C1.ClearErrorMessage()
+			CommPort.ClearErrorMessage()
 
-			If Not C1.ReadUserMemory(UserMemoryMotor) Then
-				C1.Disconnect()
+			If Not CommPort.ReadUserMemory(UserMemoryMotor) Then
+				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
-				Call MessageBox.Show(C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+				Call MessageBox.Show(CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Return ""
 			End If
 
@@ -146,17 +146,17 @@ Partial Public Class frmMain
 				CurrentMotorType = UserMemory.ProductTypes.X13HV
 				UserMemoryMotor = New UserMemoryX13_HV("")
 				UserMemoryMotor.GUIDAutoUpdateAllowed = False
-				If Not C1.ReadUserMemory(UserMemoryMotor) Then
-					C1.Disconnect()
+				If Not CommPort.ReadUserMemory(UserMemoryMotor) Then
+					CommPort.Disconnect()
 					Me.Cursor = System.Windows.Forms.Cursors.Default
-					Call MessageBox.Show(C1.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+					Call MessageBox.Show(CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 					Return ""
 				End If
 			End If
 
 			' The port is closed before the authorization check, so none of the later returns
 			' needs to disconnect.
-			Call C1.Disconnect()
+			Call CommPort.Disconnect()
 
 			If Not CustomerCanReadProgram(UserMemoryMotor) Then
 				Me.Cursor = System.Windows.Forms.Cursors.Default
@@ -192,7 +192,7 @@ Partial Public Class frmMain
 				Next
 			End If
 
-			C1 = Nothing
+			CommPort = Nothing
 
             Dim motorInfoText As New System.Text.StringBuilder()
 
