@@ -30,8 +30,8 @@ Partial Public Class frmMain
 		' This local shadows the form field of the same name, so an audit never changes the motor
 		' data that EnsureControlMode checks.
 		Dim UserMemoryMotor As SyvaRa.UserMemory
-		Dim IDAC As Single = 0.0
-		Dim IPC As Short = 0
+		Dim controllerRevision As Single = 0.0
+		Dim controllerType As Short = 0
 		Dim strAppName As String = resManager.GetString("strUnknown")
 
 		Dim intVerifyCall As Integer
@@ -114,7 +114,7 @@ Partial Public Class frmMain
 				Return resManager.GetString("strApplicationDataStoredInMotorMayBeCorrupted")
 			End If
 
-			If Not CommPort.DetermineMPT(CurrentMotorType, IDAC, IPC, False) Then
+			If Not CommPort.DetermineMPT(CurrentMotorType, controllerRevision, controllerType, False) Then
 				CommPort.Disconnect()
 				Me.Cursor = System.Windows.Forms.Cursors.Default
 				Call MessageBox.Show(resManager.GetString("strUnableToDetermineMotorType") & ControlChars.Lf & CommPort.ErrorMessage, resManager.GetString("strReadFromMotor"), MessageBoxButtons.OK, MessageBoxIcon.Error)
