@@ -104,7 +104,16 @@ Public Class ProgramStartTests
     ''' </summary>
     Private Shared Sub Answer(ByVal titlePattern As String, ByVal key As String)
         Dim search As String = String.Format("search --onlyvisible --name ""{0}""", titlePattern)
-        Dim window As String = Windows(XDoTool(search.Replace("search", "search --sync"), WAIT_MS))(0)
+        ' xdotool ends with no window when one that it is reading closes under it (an X error): search again.
+        Dim found() As String = {}
+        Dim searched As Integer = 0
+        Do While found.Length = 0
+            If searched > WAIT_MS Then Throw New TimeoutException("no box '" & titlePattern & "' showed")
+            found = Windows(XDoTool(search.Replace("search", "search --sync"), WAIT_MS))
+            searched += 1000
+            If found.Length = 0 Then Threading.Thread.Sleep(1000)
+        Loop
+        Dim window As String = found(0)
         Threading.Thread.Sleep(1000)
         XDoTool(String.Format("windowfocus --sync {0} key {1}", window, key), 10000)
         Dim waited As Integer = 0
