@@ -71,8 +71,7 @@ Public Class EcmMathTests
         Assert.NotEqual("", kf.RegressErr)
     End Sub
 
-    <Fact>
-    Public Sub LinearRegression2FitsTheConstantsOfItsPoints()
+    Private Shared Function TorqueRegressionOfTheModelPoints() As LinearRegression2
         Dim lr As New LinearRegression2()
         lr.MaxAirflow = 1000
         lr.CalculationMode = LinearRegression2.CalculationModeOptions.Torque
@@ -80,6 +79,12 @@ Public Class EcmMathTests
         For i As Integer = 0 To Speeds.Length - 1
             lr.CurvePoints.Add(New CurvePoint(Speeds(i), ModelTorque(Speeds(i), Airflows(i)), Airflows(i), 0, 1))
         Next
+        Return lr
+    End Function
+
+    <Fact>
+    Public Sub LinearRegression2FitsTheConstantsOfItsPoints()
+        Dim lr As LinearRegression2 = TorqueRegressionOfTheModelPoints()
         Dim r As LinearRegression2.RegressionResultData = lr.Calculate()
 
         Assert.False(r.IsInvalid)
@@ -94,13 +99,7 @@ Public Class EcmMathTests
 
     <Fact>
     Public Sub LinearRegression2ClearsTheWarningOfAnEarlierFit()
-        Dim lr As New LinearRegression2()
-        lr.MaxAirflow = 1000
-        lr.CalculationMode = LinearRegression2.CalculationModeOptions.Torque
-        lr.Constants = New CurveConstants(1.5, 0.5, 0.000001, 1.0, 0, False, False)
-        For i As Integer = 0 To Speeds.Length - 1
-            lr.CurvePoints.Add(New CurvePoint(Speeds(i), ModelTorque(Speeds(i), Airflows(i)), Airflows(i), 0, 1))
-        Next
+        Dim lr As LinearRegression2 = TorqueRegressionOfTheModelPoints()
         lr.MinSolutionDeterminant = Single.MaxValue
         lr.Calculate()
         Assert.NotEqual("", lr.WarningMessage)
