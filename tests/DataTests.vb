@@ -176,4 +176,30 @@ Public Class DataTests
             Assert.Equal("v1", back.ECM_Program_Table_Archive_Info.Single().FIELD_VALUE_0)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DataAdapters_DeletedRow_IsDeletedByUpdate()
+        Using conn = Open()
+            Dim name = NewName()
+            Dim defs As New FIELDDEF_DS
+            defs.ECM_FIELD_DEFINITION_TABLE.AddECM_FIELD_DEFINITION_TABLERow("5", name, "gone", Now, "tester")
+            FieldData.Insert(defs, conn)
+            Dim allDefs As New FIELDDEF_DS
+            FieldData.SelectAll(allDefs, conn)
+            allDefs.ECM_FIELD_DEFINITION_TABLE.Single(Function(d) d.DEFINITION_NAME = name).Delete()
+            FieldData.Update(allDefs.ECM_FIELD_DEFINITION_TABLE, conn)
+            Dim backDefs As New FIELDDEF_DS
+            FieldData.SelectAll(backDefs, conn)
+            Assert.DoesNotContain(backDefs.ECM_FIELD_DEFINITION_TABLE, Function(d) d.DEFINITION_NAME = name)
+
+            Dim pgms As New PROGRAM_DS
+            Dim pgm = AddProgram(pgms, 1, 4, "PGM D")
+            ProgramData.Insert(pgm, conn)
+            Dim back As New PROGRAM_DS
+            ProgramData.SelectProgramByGuid(pgm.GUID, back, conn)
+            back.ECM_PROGRAM_TABLE(0).Delete()
+            ProgramData.Update(back.ECM_PROGRAM_TABLE, conn)
+            Assert.False(ProgramData.DoesGUIDExist(pgm.GUID, conn))
+        End Using
+    End Sub
 End Class

@@ -25,6 +25,8 @@ Public Class FieldData
     Private Const UPDATE_SQL As String = "update FAN.ECM_FIELD_DEFINITION_TABLE    " & _
                                          "set MOTOR_PRODUCT_TYPE=?, DEFINITION_NAME=?, DESCRIPTION=?, LAST_TESTEDIT_UPDATE_DATE=?, LAST_TESTEDIT_UPDATED_BY=?    " & _
                                          "where DEFINITION_ID=?"
+    Private Const DELETE_SQL As String = "delete from FAN.ECM_FIELD_DEFINITION_TABLE    " & _
+                                         "where DEFINITION_ID=?"
 
     Private Const UPDATE_DESCRIPTION_SQL As String = "update FAN.ECM_FIELD_DEFINITION_TABLE    " & _
                                                      "set DESCRIPTION = ?    " & _
@@ -103,14 +105,17 @@ Public Class FieldData
         da.InsertCommand.Parameters.Add(New OdbcParameter("@DATE", OdbcType.DateTime, 1, "LAST_TESTEDIT_UPDATE_DATE"))
         da.InsertCommand.Parameters.Add(New OdbcParameter("@UPDATE_BY", OdbcType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
 
+        da.DeleteCommand = New OdbcCommand(DELETE_SQL, conn)
+        da.DeleteCommand.Parameters.Add(New OdbcParameter("@ID", OdbcType.Decimal, 38, "DEFINITION_ID"))
+
         Return da
     End Function
 
     Public Shared Sub Update(ByVal dt As DataTable, ByVal conn As OdbcConnection)
         If Not conn.State = ConnectionState.Open Then conn.Open()
 
-        ' Added rows go through the insert command and modified rows go through the update
-        ' command.
+        ' Added rows go through the insert command, modified rows go through the update
+        ' command and deleted rows go through the delete command.
         GetDataAdapter(conn).Update(dt)
     End Sub
 

@@ -62,6 +62,10 @@ Public Class ProgramData
             "   set PROGRAM_ID=?, PROGRAM_NAME=?, STATUS=?, EDITED_BY=?, LAST_EDITED=?, PROGRAM_NOTE=?, PROGRAM_HORSEPOWER=?, PROGRAM_VOLTAGE=?, LAST_TESTEDIT_UPDATE_DATE=?, LAST_TESTEDIT_UPDATED_BY=? " & _
                 "   where GUID=?"
 
+    Private Const DELETE_SQL As String = _
+            "delete from FAN.ECM_PROGRAM_TABLE " & _
+                "   where GUID=?"
+
     Private Const UPDATE_NEW_GUID_SQL As String = _
             "update FAN.ECM_PROGRAM_TABLE " & _
             "   set GUID=?, PROGRAM_ID=?, PROGRAM_NAME=?, STATUS=?, EDITED_BY=?, LAST_EDITED=?, PROGRAM_NOTE=?, PROGRAM_HORSEPOWER=?, PROGRAM_VOLTAGE=?, LAST_TESTEDIT_UPDATE_DATE=?, LAST_TESTEDIT_UPDATED_BY=? " & _
@@ -103,6 +107,9 @@ Public Class ProgramData
         adapter.InsertCommand.Parameters.Add(New OdbcParameter("@VOLTAGE", OdbcType.Decimal, 3, "PROGRAM_VOLTAGE"))
         adapter.InsertCommand.Parameters.Add(New OdbcParameter("@UPDATE_DATE", OdbcType.DateTime, 1, "LAST_TESTEDIT_UPDATE_DATE"))
         adapter.InsertCommand.Parameters.Add(New OdbcParameter("@UPDATED_BY", OdbcType.VarChar, 30, "LAST_TESTEDIT_UPDATED_BY"))
+
+        adapter.DeleteCommand = New OdbcCommand(DELETE_SQL, conn)
+        adapter.DeleteCommand.Parameters.Add(New OdbcParameter("@GUID", OdbcType.VarChar, 36, "GUID"))
         Return adapter
 
     End Function
