@@ -202,4 +202,25 @@ Public Class DataTests
             Assert.False(ProgramData.DoesGUIDExist(pgm.GUID, conn))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PgmFieldsData_FirstDefinition_GetsIdOne()
+        Using conn = Open()
+            Dim trans = conn.BeginTransaction()
+            Try
+                Dim clear As New OdbcCommand("delete from FAN.ECM_FIELD_DEFINITION_TABLE", conn, trans)
+                clear.ExecuteNonQuery()
+                Dim values As New DataTable("FIELD_VALUES")
+                values.Columns.Add("GUID") : values.Columns.Add("MPT", GetType(Integer)) : values.Columns.Add("FIELD_NAME") : values.Columns.Add("VALUE")
+                values.Columns.Add("LAST_TESTEDIT_UPDATE_DATE", GetType(Date)) : values.Columns.Add("LAST_TESTEDIT_UPDATED_BY")
+                Dim row = values.Rows.Add(NewGuid(), 5, NewName(), "30", Now, "tester")
+                Assert.Equal(1, PgmFieldsData.InsertByFieldNameAndMPT(row, conn, trans))
+
+                Dim first As New OdbcCommand("select DEFINITION_ID from FAN.ECM_FIELD_DEFINITION_TABLE", conn, trans)
+                Assert.Equal(1, CInt(first.ExecuteScalar()))
+            Finally
+                trans.Rollback()
+            End Try
+        End Using
+    End Sub
 End Class

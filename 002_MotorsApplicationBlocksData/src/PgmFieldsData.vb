@@ -168,8 +168,10 @@ Public Class PgmFieldsData
     If Not trans Is Nothing Then
       cmd.Transaction = trans
     End If
-    ' The result is a count of nothing; ExecuteScalar returns the single value of the MAX query.
-    Return CInt(cmd.ExecuteScalar()) + 1
+    ' ExecuteScalar returns the single value of the MAX query, a database null while the table is
+    ' empty, which counts as 0 so that the first ID is 1.
+    Dim maxId As Object = cmd.ExecuteScalar()
+    Return If(IsDBNull(maxId), 0, CInt(maxId)) + 1
   End Function
 
 
