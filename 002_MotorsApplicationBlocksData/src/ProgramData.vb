@@ -249,7 +249,9 @@ Public Class ProgramData
         command.Parameters.AddWithValue("@PROGRAM_NAME", If(name, String.Empty))
         Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when at least one program, under any application, already has this name.
-        Return reader.HasRows
+        Dim hasRows As Boolean = reader.HasRows
+        reader.Close()
+        Return hasRows
     End Function
 
     Public Shared Function DifferentCustomersSameAppName(ByVal name As String, ByVal customer As String, ByVal conn As OdbcConnection) As Boolean
@@ -260,7 +262,9 @@ Public Class ProgramData
         Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when the application name is already used by at least one customer other than the
         ' one given.
-        Return reader.HasRows
+        Dim hasRows As Boolean = reader.HasRows
+        reader.Close()
+        Return hasRows
     End Function
 
     Public Shared Function DifferentFiles(ByVal programName As String, ByVal programID As Integer, ByVal programGUID As String, ByVal customer As String, ByVal appName As String, ByVal conn As OdbcConnection) As Boolean
@@ -275,7 +279,9 @@ Public Class ProgramData
         command.Parameters.AddWithValue("@APPLICATION_NAME", If(appName, String.Empty))
         Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when such a conflicting program exists.
-        Return reader.HasRows
+        Dim hasRows As Boolean = reader.HasRows
+        reader.Close()
+        Return hasRows
     End Function
 
     Public Shared Function RetrieveOldProgram(ByVal programName As String, ByVal programID As Integer, ByVal programGUID As String, ByVal customer As String, ByVal appName As String, ByVal conn As OdbcConnection) As DataSet
@@ -302,7 +308,9 @@ Public Class ProgramData
         Dim reader As OdbcDataReader = command.ExecuteReader
 
         ' True when any program row has this GUID.
-        Return reader.HasRows
+        Dim hasRows As Boolean = reader.HasRows
+        reader.Close()
+        Return hasRows
 
     End Function
 
@@ -318,7 +326,9 @@ Public Class ProgramData
         command.Parameters.AddWithValue("@GUID", If(GUID, String.Empty))
         Dim reader As OdbcDataReader = command.ExecuteReader
         ' True when that combination is already stored under another GUID.
-        Return reader.HasRows
+        Dim hasRows As Boolean = reader.HasRows
+        reader.Close()
+        Return hasRows
     End Function
 
     Public Shared Sub SelectProgramByGuid(ByVal guid As String, ByVal ds As DataSet, ByVal conn As OdbcConnection)
