@@ -125,6 +125,13 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub ClonedPictureSerializesLikeItsSource()
+        Dim dwg As DrawablePicture = Report.Load(Definition, Nothing)
+        Dim copy As Object = dwg.Clone()
+        Assert.Equal(dwg.Serialize(), CType(copy, DrawablePicture).Serialize())
+    End Sub
+
+    <Fact>
     Public Sub ReportSavesToAFileNameWithoutFolder()
         Dim name As String = "report-save-test.xml"
         File.Delete(name)

@@ -221,7 +221,7 @@ Public Class DrawablePicture
         Me.BackColor = backColor
         Me.EditMode = editMode
     End Sub
-    Public Function Clone() As Drawable
+    Public Function Clone() As DrawablePicture
 
         Dim ms As New MemoryStream
         Dim xs As New XmlSerializer(GetType(DrawablePicture))
@@ -230,7 +230,7 @@ Public Class DrawablePicture
 
         ms.Position = 0
 
-        Return CType(xs.Deserialize(ms), Drawable)
+        Return CType(xs.Deserialize(ms), DrawablePicture)
 
     End Function
     'Public methods for user interaction
