@@ -187,12 +187,30 @@ Public Class ReportTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ClonedShapesDrawLikeTheirSources()
+        Dim box As New DrawableRectangle(Color.Black, Color.Green, 1, 40, 40, 120, 80) With {.Rotation = 30}
+        Assert.Equal(Pixels(box), Pixels(box.Clone()))
+    End Sub
+
     ' Presses the left button at one point of the canvas, moves to another and lets go there.
     Private Shared Sub Drag(ByVal canvas As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
         For Each [step] As Object() In {New Object() {"OnMouseDown", x1, y1}, New Object() {"OnMouseMove", x2, y2}, New Object() {"OnMouseUp", x2, y2}}
             GetType(Control).GetMethod(CStr([step](0)), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(canvas, {New MouseEventArgs(MouseButtons.Left, 1, CInt([step](1)), CInt([step](2)), 0)})
         Next
     End Sub
+
+    ' The shape drawn on a 200 x 200 page, as the ARGB value of each pixel.
+    Private Shared Function Pixels(ByVal shape As Drawable) As Integer()
+        Dim argb(200 * 200 - 1) As Integer
+        Using page As New Bitmap(200, 200), g As Graphics = Graphics.FromImage(page)
+            shape.Draw(g)
+            For i As Integer = 0 To argb.Length - 1
+                argb(i) = page.GetPixel(i Mod 200, i \ 200).ToArgb()
+            Next
+        End Using
+        Return argb
+    End Function
 
     Private Shared Function CountDark(ByVal page As Bitmap, ByVal area As Rectangle) As Integer
         Dim dark As Integer = 0

@@ -168,6 +168,7 @@ Private Sub New(ByVal Info As System.Runtime.Serialization.SerializationInfo, By
         Me.LineWidth = .GetValue("LineWidth", GetType(System.Int32))
         Me.FillColorArgb = .GetValue("FillColorArgb", GetType(System.Int32))
         Me.ForeColorArgb = .GetValue("ForeColorArgb", GetType(System.Int32))
+        Me.Rotation = .GetValue("Rotation", GetType(System.Single))
     End With
 End Sub
 
@@ -236,5 +237,6 @@ Public Overrides Sub GetObjectData(ByVal Info As System.Runtime.Serialization.Se
     Info.AddValue("LineWidth", Me.LineWidth, GetType(System.Int32))
     Info.AddValue("FillColorArgb", Me.FillColorArgb, GetType(System.Int32))
     Info.AddValue("ForeColorArgb", Me.ForeColorArgb, GetType(System.Int32))
+    Info.AddValue("Rotation", Me.Rotation, GetType(System.Single))
 End Sub
 End Class
