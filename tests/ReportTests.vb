@@ -190,7 +190,16 @@ Public Class ReportTests
     <Fact>
     Public Sub ClonedShapesDrawLikeTheirSources()
         Dim box As New DrawableRectangle(Color.Black, Color.Green, 1, 40, 40, 120, 80) With {.Rotation = 30}
-        Assert.Equal(Pixels(box), Pixels(box.Clone()))
+        Dim ring As New DrawableEllipse(Color.Black, Color.Green, 1, 40, 40, 120, 80) With {.Rotation = 30}
+        Dim line As New DrawableLine(Color.Blue, 3, 40, 40, 160, 40) With {.Rotation = 30}
+        Dim red As New Bitmap(20, 20)
+        Graphics.FromImage(red).Clear(Color.Red)
+        Dim frame As New DrawableImage(red, Color.Black, 0, 40, 40, 120, 80) With {.Rotation = 30}
+        Dim label As New DrawableText(DrawableText.TextContentType.Fixed, "LABEL", Color.Black, 40, 40) With {.Font = New Font(FontFamily.GenericSansSerif, 14), .FontColor = Color.Black, .Rotation = 30}
+        Dim barcode As New DrawableBarcode(Color.Black, 0, 20, 20, 180, 80) With {.Symbology = DrawableBarcode.ZALVOLORSymbologies.Code128, .Code = "12345", .BarcodeRotation = 90}
+        For Each shape As Drawable In {box, ring, line, frame, label, barcode}
+            Assert.Equal(Pixels(shape), Pixels(shape.Clone()))
+        Next
     End Sub
 
     ' Presses the left button at one point of the canvas, moves to another and lets go there.

@@ -313,6 +313,8 @@ Public Class DrawableBarcode
             End Select
             FillColorArgb = .GetValue("FillColorArgb", GetType(Integer))
             ForeColorArgb = .GetValue("ForeColorArgb", GetType(Integer))
+            Rotation = .GetValue("Rotation", GetType(Single))
+            BarcodeRotation = .GetValue("BarcodeRotation", GetType(Single))
 
             If HasSavedValue(Info, "PaddingLeft") Then PaddingLeft = .GetValue("PaddingLeft", GetType(Integer))
             If HasSavedValue(Info, "PaddingRight") Then PaddingRight = .GetValue("PaddingRight", GetType(Integer))
@@ -800,6 +802,8 @@ Public Class DrawableBarcode
             .AddValue("ContentType", ContentType.ToString, GetType(String))
             .AddValue("FillColorArgb", FillColorArgb, GetType(Integer))
             .AddValue("ForeColorArgb", ForeColorArgb, GetType(Integer))
+            .AddValue("Rotation", Rotation, GetType(Single))
+            .AddValue("BarcodeRotation", BarcodeRotation, GetType(Single))
 
             .AddValue("PaddingLeft", PaddingLeft, GetType(Integer))
             .AddValue("PaddingRight", PaddingRight, GetType(Integer))

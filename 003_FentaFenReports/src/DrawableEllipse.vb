@@ -197,6 +197,7 @@ Public Class DrawableEllipse
 			LineWidth	= CInt(.GetValue("LineWidth", GetType(Integer)))
 			FillColorArgb	= CInt(.GetValue("FillColorArgb", GetType(Integer)))
 			ForeColorArgb	= CInt(.GetValue("ForeColorArgb", GetType(Integer)))
+			Rotation	= CSng(.GetValue("Rotation", GetType(Single)))
 		End With
 	End Sub
 #End Region
@@ -278,6 +279,7 @@ Public Class DrawableEllipse
 			.AddValue("LineWidth", LineWidth, GetType(Integer))
 			.AddValue("FillColorArgb", FillColorArgb, GetType(Integer))
 			.AddValue("ForeColorArgb", ForeColorArgb, GetType(Integer))
+			.AddValue("Rotation", Rotation, GetType(Single))
 		End With
 	End Sub
 #End Region

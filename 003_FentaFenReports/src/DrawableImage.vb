@@ -361,6 +361,7 @@ Public Class DrawableImage
             Me.FillColorArgb = .GetValue("FillColorArgb", GetType(Integer))
             Me.ForeColorArgb = .GetValue("ForeColorArgb", GetType(Integer))
             Me.SizeMode = .GetValue("SizeMode", GetType(SizeModes))
+            Me.Rotation = .GetValue("Rotation", GetType(Single))
         End With
     End Sub
 
@@ -641,6 +642,7 @@ Public Class DrawableImage
             .AddValue("FillColorArgb", Me.FillColorArgb, GetType(Integer))
             .AddValue("ForeColorArgb", Me.ForeColorArgb, GetType(Integer))
             .AddValue("SizeMode", Me.SizeMode, GetType(SizeModes))
+            .AddValue("Rotation", Me.Rotation, GetType(Single))
         End With
     End Sub
 End Class

@@ -244,6 +244,7 @@ Public Class DrawableLine
             Me.LineWidth = .GetValue("LineWidth", GetType(Integer))
             Me.FillColorArgb = .GetValue("FillColorArgb", GetType(Integer))
             Me.ForeColorArgb = .GetValue("ForeColorArgb", GetType(Integer))
+            Me.Rotation = .GetValue("Rotation", GetType(Single))
         End With
     End Sub
 
@@ -256,6 +257,7 @@ Public Class DrawableLine
             .AddValue("LineWidth", Me.LineWidth, GetType(Integer))
             .AddValue("FillColorArgb", Me.FillColorArgb, GetType(Integer))
             .AddValue("ForeColorArgb", Me.ForeColorArgb, GetType(Integer))
+            .AddValue("Rotation", Me.Rotation, GetType(Single))
         End With
     End Sub
 End Class

@@ -265,6 +265,7 @@ Private Sub New(ByVal Info As System.Runtime.Serialization.SerializationInfo, By
         End Select
         Me.FillColorArgb = .GetValue("FillColorArgb", GetType(System.Int32))
         Me.ForeColorArgb = .GetValue("ForeColorArgb", GetType(System.Int32))
+        Me.Rotation = .GetValue("Rotation", GetType(System.Single))
     End With
 End Sub
 
@@ -410,6 +411,7 @@ Public Overrides Sub GetObjectData(ByVal Info As System.Runtime.Serialization.Se
         .AddValue("ContentType", Me.ContentType.ToString, GetType(String))
         .AddValue("FillColorArgb", Me.FillColorArgb, GetType(System.Int32))
         .AddValue("ForeColorArgb", Me.ForeColorArgb, GetType(System.Int32))
+        .AddValue("Rotation", Me.Rotation, GetType(System.Single))
     End With
 End Sub
 End Class
