@@ -196,8 +196,9 @@ Public Class ReportTests
         Graphics.FromImage(red).Clear(Color.Red)
         Dim frame As New DrawableImage(red, Color.Black, 0, 40, 40, 120, 80) With {.Rotation = 30}
         Dim label As New DrawableText(DrawableText.TextContentType.Fixed, "LABEL", Color.Black, 40, 40) With {.Font = New Font(FontFamily.GenericSansSerif, 14), .FontColor = Color.Black, .Rotation = 30}
-        Dim barcode As New DrawableBarcode(Color.Black, 0, 20, 20, 180, 80) With {.Symbology = DrawableBarcode.ZALVOLORSymbologies.Code128, .Code = "12345", .BarcodeRotation = 90}
-        For Each shape As Drawable In {box, ring, line, frame, label, barcode}
+        Dim wrapped As New DrawableText(DrawableText.TextContentType.Fixed, "A LABEL TEXT THAT WRAPS", Color.Black, 40, 40, 0, 0) With {.Font = New Font(FontFamily.GenericSansSerif, 14), .FontColor = Color.Black, .WordWrap = True, .MaxWidth = 150}
+        Dim barcode As New DrawableBarcode(Color.Black, 0, 20, 20, 180, 80) With {.Symbology = DrawableBarcode.ZALVOLORSymbologies.Code128, .Code = "12345", .BarcodeRotation = 90, .DisplayCode = True}
+        For Each shape As Drawable In {box, ring, line, frame, label, wrapped, barcode}
             Assert.Equal(Pixels(shape), Pixels(shape.Clone()))
         Next
     End Sub

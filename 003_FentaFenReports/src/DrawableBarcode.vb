@@ -315,6 +315,7 @@ Public Class DrawableBarcode
             ForeColorArgb = .GetValue("ForeColorArgb", GetType(Integer))
             Rotation = .GetValue("Rotation", GetType(Single))
             BarcodeRotation = .GetValue("BarcodeRotation", GetType(Single))
+            DisplayCode = .GetValue("DisplayCode", GetType(Boolean))
 
             If HasSavedValue(Info, "PaddingLeft") Then PaddingLeft = .GetValue("PaddingLeft", GetType(Integer))
             If HasSavedValue(Info, "PaddingRight") Then PaddingRight = .GetValue("PaddingRight", GetType(Integer))
@@ -804,6 +805,7 @@ Public Class DrawableBarcode
             .AddValue("ForeColorArgb", ForeColorArgb, GetType(Integer))
             .AddValue("Rotation", Rotation, GetType(Single))
             .AddValue("BarcodeRotation", BarcodeRotation, GetType(Single))
+            .AddValue("DisplayCode", DisplayCode, GetType(Boolean))
 
             .AddValue("PaddingLeft", PaddingLeft, GetType(Integer))
             .AddValue("PaddingRight", PaddingRight, GetType(Integer))

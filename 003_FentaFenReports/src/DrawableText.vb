@@ -266,6 +266,8 @@ Private Sub New(ByVal Info As System.Runtime.Serialization.SerializationInfo, By
         Me.FillColorArgb = .GetValue("FillColorArgb", GetType(System.Int32))
         Me.ForeColorArgb = .GetValue("ForeColorArgb", GetType(System.Int32))
         Me.Rotation = .GetValue("Rotation", GetType(System.Single))
+        Me.WordWrap = .GetValue("WordWrap", GetType(System.Boolean))
+        Me.MaxWidth = .GetValue("MaxWidth", GetType(System.Single))
     End With
 End Sub
 
@@ -412,6 +414,8 @@ Public Overrides Sub GetObjectData(ByVal Info As System.Runtime.Serialization.Se
         .AddValue("FillColorArgb", Me.FillColorArgb, GetType(System.Int32))
         .AddValue("ForeColorArgb", Me.ForeColorArgb, GetType(System.Int32))
         .AddValue("Rotation", Me.Rotation, GetType(System.Single))
+        .AddValue("WordWrap", Me.WordWrap, GetType(System.Boolean))
+        .AddValue("MaxWidth", Me.MaxWidth, GetType(System.Single))
     End With
 End Sub
 End Class
