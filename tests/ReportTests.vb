@@ -144,6 +144,21 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub ReportSavesOverAnExistingFileInTheFormOfANewOne()
+        Dim name As String = Path.Combine(Path.GetTempPath(), "report-save-twice.xml")
+        File.Delete(name)
+        Try
+            Dim rpt As New Report() With {.Definition = Definition}
+            Assert.True(rpt.Save(name))
+            Dim created As String = File.ReadAllText(name)
+            Assert.True(rpt.Save(name))
+            Assert.Equal(created, File.ReadAllText(name))
+        Finally
+            File.Delete(name)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ShapesDrawnUpAndLeftKeepTheirSize()
         Using page As New Bitmap(200, 200), g As Graphics = Graphics.FromImage(page)
             Dim box As New DrawableRectangle(Color.Black, Color.Green, 1, 100, 100, 40, 60)

@@ -6,7 +6,7 @@ Namespace Global.FentaFen.Application
 
         ''' <summary>
         ''' The text as Base64 of its UTF-8 bytes, the form a label definition is stored in when
-        ''' it is written to a new file.
+        ''' it is written to a file.
         ''' </summary>
         Public Shared Function Encode(ByVal text As String) As String
             Return Convert.ToBase64String(Encoding.UTF8.GetBytes(text))

@@ -483,7 +483,7 @@ Public Class Report
                     ' writes UTF-16 with a byte order mark.
                     Using fileStream As New FileStream(filePath, FileMode.Truncate, FileAccess.ReadWrite)
                         Using myStreamWriter As New StreamWriter(fileStream, Encoding.Unicode)
-                            myStreamWriter.Write(Definition)
+                            myStreamWriter.Write(FentaFen.Application.Utility.Encode(Definition))
                         End Using
                     End Using
                 Else
