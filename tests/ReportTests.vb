@@ -218,10 +218,45 @@ Public Class ReportTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ShiftDragSnapsANearlyVerticalLineToVertical()
+        Using form As New Form(), editor As New ReportEditor()
+            editor.Dock = DockStyle.Fill
+            form.Controls.Add(editor)
+            form.Show()
+            Dim canvas As Control = editor.Controls.Find("pbCanvas", True)(0)
+            editor.ToolMode = ReportEditor.ToolModeOptions.Line
+            HoldShift(form, True)
+            Try
+                Drag(canvas, 100, 20, 95, 120)
+            Finally
+                HoldShift(form, False)
+            End Try
+            Dim line As DrawableLine = Assert.IsType(Of DrawableLine)(Assert.Single(editor.Drawing.Drawables))
+            Assert.Equal(100.0F, line.X2)
+            Assert.Equal(120, CInt(line.Y2))
+        End Using
+    End Sub
+
     ' Presses the left button at one point of the canvas, moves to another and lets go there.
     Private Shared Sub Drag(ByVal canvas As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
         For Each [step] As Object() In {New Object() {"OnMouseDown", x1, y1}, New Object() {"OnMouseMove", x2, y2}, New Object() {"OnMouseUp", x2, y2}}
             GetType(Control).GetMethod(CStr([step](0)), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(canvas, {New MouseEventArgs(MouseButtons.Left, 1, CInt([step](1)), CInt([step](2)), 0)})
+        Next
+    End Sub
+
+    ' The editor reads Shift from the keyboard, so xdotool presses or releases it on the form's window;
+    ' then waits until the form has seen it.
+    Private Shared Sub HoldShift(ByVal form As Form, ByVal down As Boolean)
+        Dim info As New Diagnostics.ProcessStartInfo("xdotool", String.Format("windowfocus --sync {0} {1} shift", form.Handle.ToInt64(), If(down, "keydown", "keyup")))
+        info.UseShellExecute = False
+        Using tool As Diagnostics.Process = Diagnostics.Process.Start(info)
+            tool.WaitForExit(10000)
+        End Using
+        For i As Integer = 1 To 50
+            Application.DoEvents()
+            If ((Control.ModifierKeys And Keys.Shift) <> 0) = down Then Exit For
+            Threading.Thread.Sleep(100)
         Next
     End Sub
 

@@ -1030,14 +1030,14 @@ Imports System.IO
 
             ' find the closest mulltiple of 45 degrees
             Dim best = Math.Abs(0 - angle)
-            ' Candidates are tried as 0, -45, 90, 45 with a strict less-than, so a tie keeps the
-            ' earlier one. For example, exactly 22.5 degrees stays at 0.
+            ' Candidates are tried as 0, -45, 90 (up or down), 45 with a strict less-than, so a tie
+            ' keeps the earlier one. For example, exactly 22.5 degrees stays at 0.
             If Math.Abs(-45 - angle) < best Then
                 best = Math.Abs(-45 - angle)
                 rightAngle = -45
             End If
-            If Math.Abs(90 - angle) < best Then
-                best = Math.Abs(90 - angle)
+            If Math.Abs(90 - Math.Abs(angle)) < best Then
+                best = Math.Abs(90 - Math.Abs(angle))
                 rightAngle = 90
             End If
             If Math.Abs(45 - angle) < best Then
