@@ -94,6 +94,13 @@ Public Class MacroTests
         Assert.Equal(expected, New ExpressionEngine().Evaluate(expression, args))
     End Sub
 
+    <Theory>
+    <InlineData("-5-3", -8.0)>
+    <InlineData("(-5-3) * 2", -16.0)>
+    Public Sub ExpressionEngine_SubtractsAfterANegativeNumber(ByVal expression As String, ByVal expected As Double)
+        Assert.Equal(expected, New ExpressionEngine().Evaluate(expression, New Hashtable))
+    End Sub
+
     <Fact>
     Public Sub ExpressionEngine_RejectsMalformedExpressions()
         Dim engine As New ExpressionEngine

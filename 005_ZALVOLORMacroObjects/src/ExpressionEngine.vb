@@ -180,9 +180,9 @@ Public Class ExpressionEngine
                         c = NextChar()
                     End If
 
-                    ' Every token from this branch except ")" lets a following "-" and digit
-                    ' be read as a signed number.
-                    minusStartsNumber = (currToken <> ")")
+                    ' Every operator from this branch except ")" lets a following "-" and
+                    ' digit be read as a signed number; a signed number read here does not.
+                    minusStartsNumber = (Array.IndexOf(validOperators, currToken) >= 0 AndAlso currToken <> ")")
                     foundToken = True
                 ElseIf Char.IsWhiteSpace(c) Then
                     c = NextChar()
