@@ -695,6 +695,7 @@ ExitWithError:
         Dim CharsRead As Short
         Dim CsumHi As Byte
         Dim CsumLo As Byte
+        Dim ReplyPart(7) As Byte
         Dim Command As Protocol_X13.t_commands = Protocol_X13.t_commands.Write_Flash_Memory
 
         ClearErrorMessage()
@@ -755,7 +756,8 @@ ExitWithError:
                 temp = 10
                 BytesRead = 0
                 Do Until temp = 0 Or BytesRead = 8
-                    CharsRead = objPort.Read(RcvBuf, 8, 0)
+                    CharsRead = objPort.Read(ReplyPart, 8 - BytesRead, 0)
+                    Array.Copy(ReplyPart, 0, RcvBuf, BytesRead, CharsRead)
                     BytesRead = CShort(BytesRead + CharsRead)
                     temp = CShort(temp - 1)
                 Loop
