@@ -490,12 +490,12 @@ Public Class ECM_Model_CR59_Lorrovex
         'model specific parameters
         OpMode = System.Enum.GetName(GetType(UserMemory.OperatingMode), m_EE.OpMode)
         HorsePower = System.Enum.GetName(GetType(UserMemory.HP), m_EE.Horsepower)
-        ' Only taps 0 and 1 are read here and written in WriteToEE. The tap 2 values move only
-        ' through the XML program file.
         t0Demand = m_EE.Demand(UserMemory.Tap.T0).ToString()
         t1Demand = m_EE.Demand(UserMemory.Tap.T1).ToString()
+        t2Demand = m_EE.Demand(UserMemory.Tap.T2).ToString()
         t0RotDir = System.Enum.GetName(GetType(UserMemory.Rotation_Direction), m_EE.Rotation(UserMemory.Tap.T0))
         t1RotDir = System.Enum.GetName(GetType(UserMemory.Rotation_Direction), m_EE.Rotation(UserMemory.Tap.T1))
+        t2RotDir = System.Enum.GetName(GetType(UserMemory.Rotation_Direction), m_EE.Rotation(UserMemory.Tap.T2))
         'overrides
         m_Overrides.Clear()
         Dim OverridesEnum As IDictionaryEnumerator = m_EE.ModelOverrides.GetEnumerator()
@@ -554,6 +554,10 @@ Public Class ECM_Model_CR59_Lorrovex
         If command <> "" Then
             m_EE.Demand(UserMemory.Tap.T1) = Convert.ToInt16(command, numberFormatEnUS)
         End If
+        command = t2Demand
+        If command <> "" Then
+            m_EE.Demand(UserMemory.Tap.T2) = Convert.ToInt16(command, numberFormatEnUS)
+        End If
         command = t0RotDir
         If command <> "" Then
             m_EE.Rotation(UserMemory.Tap.T0) = CType(RotDir(command), UserMemory.Rotation_Direction)
@@ -561,6 +565,10 @@ Public Class ECM_Model_CR59_Lorrovex
         command = t1RotDir
         If command <> "" Then
             m_EE.Rotation(UserMemory.Tap.T1) = CType(RotDir(command), UserMemory.Rotation_Direction)
+        End If
+        command = t2RotDir
+        If command <> "" Then
+            m_EE.Rotation(UserMemory.Tap.T2) = CType(RotDir(command), UserMemory.Rotation_Direction)
         End If
         For Each oride As Override In m_Overrides
             If oride IsNot Nothing Then
