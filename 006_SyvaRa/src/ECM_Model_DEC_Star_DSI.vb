@@ -62,7 +62,7 @@ Public Class ECM_Model_DEC_Star_DSI
         m_fields.Add("pulses", String.Empty)
         m_fields.Add("outputstate", String.Empty)
         m_fields.Add("vspdrotdir", String.Empty)
-        m_fields.Add("airflowmaxdemand", String.Empty)
+        m_fields.Add("airflowdemandmax", String.Empty)
 
         m_fields.Add("vspdmindemand", String.Empty)
         m_fields.Add("vspdmaxdemand", String.Empty)
