@@ -323,13 +323,15 @@ Public Class ECM_Model_SyMAX_i56
                 parms = MemoryMap.ParameterPrefix & DecodeText(parms, True)
 
                 ' The name is tried with the "_nv" prefix first; if setting the flag or reading
-                ' the size throws, the name as stored is used for both instead.
+                ' the size throws, the decoded name as stored is used for the flag, the size and
+                ' the value instead.
                 Try
                     EE.Override(parms) = True
                     parmSize = EE.GetParameterSize(parms)
                 Catch ex As Exception
-                    EE.Override(o.AttribName) = True
-                    parmSize = EE.GetParameterSize(o.AttribName)
+                    parms = DecodeText(o.AttribName, True)
+                    EE.Override(parms) = True
+                    parmSize = EE.GetParameterSize(parms)
                 End Try
 
 
