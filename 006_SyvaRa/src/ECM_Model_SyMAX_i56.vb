@@ -49,6 +49,11 @@ Public Class ECM_Model_SyMAX_i56
         m_fields.Add("feedbackcoeffp", String.Empty)
         m_fields.Add("feedbackcoeffi", String.Empty)
         m_fields.Add("feedbackcoeffd", String.Empty)
+        m_fields.Add("airflowdemandmax", String.Empty)
+        m_fields.Add("a1", String.Empty)
+        m_fields.Add("a2", String.Empty)
+        m_fields.Add("a3", String.Empty)
+        m_fields.Add("a4", String.Empty)
     End Sub
 #End Region
 
