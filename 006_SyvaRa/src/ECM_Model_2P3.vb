@@ -2289,12 +2289,14 @@ Public Class ECM_Model_2P3
     Private Sub WriteContModeToEE()
         If CType(GetContMode(ContMode), UserMemory.RegulationMode) = UserMemory.RegulationMode.CFM Then
             'only set pref to CFM if regulation mode was CFM
-            'If it wasn't CFM, then leave it the way it was previously in EE.
+            'If it wasn't CFM, then clear it, as ECM_Model_5P0 does.
             If m_EE.Constant_CFM_Mode_Allowed Then
                 m_EE.Constant_CFM_Mode = True
             Else
                 m_EE.Constant_CFM_Mode = False
             End If
+        Else
+            m_EE.Constant_CFM_Mode = False
         End If
     End Sub
 
