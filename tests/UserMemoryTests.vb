@@ -174,4 +174,12 @@ Public Class UserMemoryTests
         Assert.Equal(3S, ee.TorqueInByte(1S))
     End Sub
 
+    <Fact>
+    Public Sub OneHorsepower42frTorqueByteScalesToItsFullOutput()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.ECM_42fr)
+        ee.Horsepower = UserMemory.HP.One
+        ' A full byte is the full output torque of one horsepower, 80.
+        Assert.Equal(80.0, ee.TorqueInOzFt(255S))
+    End Sub
+
 End Class

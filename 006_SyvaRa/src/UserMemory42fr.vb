@@ -186,7 +186,7 @@ Public Class UserMemory42fr
    Public Overrides Function GetFullOutputTorque() As Double
       Select Case Horsepower
          Case HP.One
-            Return 80965
+            Return 80
          Case HP.OneSpecial
             Return 47
          Case HP.ThreeQuarter
@@ -926,7 +926,7 @@ Public Class UserMemory42fr
    End Sub
 
    ''' <summary>
-   ''' Matches GetFullOutputTorque for every HP except HP.One. DemandMaxOriginal uses this table, so
+   ''' Matches GetFullOutputTorque for every HP. DemandMaxOriginal uses this table, so
    ''' percent conversions in torque mode use these values.
    ''' </summary>
    Public Overloads Function GetFullOutputTorqueOriginal() As Double
