@@ -148,6 +148,10 @@ Public Class UserMemoryTests
         Dim ee As UserMemory59 = CType(Globals.NewUserMemory(UserMemory.ProductTypes.ECM_59), UserMemory59)
         ee.DSITimeoutState = UserMemory.Timeout_Mode.Timeout_ON
         Assert.Equal(UserMemory.Timeout_Mode.Timeout_ON, ee.DSITimeoutState)
+
+        Dim cr59 As UserMemoryCR59ICE = CType(Globals.NewUserMemory(UserMemory.ProductTypes.ECM_CR59_ICE), UserMemoryCR59ICE)
+        cr59.DSITimeoutState = UserMemory.Timeout_Mode.Timeout_ON
+        Assert.Equal(UserMemory.Timeout_Mode.Timeout_ON, cr59.DSITimeoutState)
     End Sub
 
     <Fact>

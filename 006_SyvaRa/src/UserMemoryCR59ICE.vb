@@ -932,8 +932,6 @@ Public Class UserMemoryCR59ICE
         'History:       10-23-2002
 
         If (Me.ByteValueAt("_nvFlg3") And &H3) = 0 Then
-            ' Bit 0 of _nvFlg3 also decides GetDSITimeout, so turning output on or off changes the
-            ' reported DSI timeout state.
             Return Output_Mode.Output_OFF
         Else
             Return Output_Mode.Output_ON
@@ -964,7 +962,7 @@ Public Class UserMemoryCR59ICE
         'Inputs:        None
         'Outputs:       GetDSITimeout = DSI Timeout status
 
-        If (Me.ByteValueAt("_nvFlg3") And &H1) = 0 Then
+        If (Me.ByteValueAt("_nvFlg3") And &H10) = 0 Then
             Return Timeout_Mode.Timeout_OFF
         Else
             Return Timeout_Mode.Timeout_ON
