@@ -155,6 +155,15 @@ Public Class UserMemoryTests
     End Sub
 
     <Fact>
+    Public Sub LeapfrogOperatingModeReadsAsThermostat()
+        Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.LEAPFROG)
+        Assert.Equal(UserMemory.OperatingMode.TSTAT, ee.OpMode)
+        ' With no mode bit set the fallback answers.
+        ee.ByteValueAt("_nvFlg1") = 0
+        Assert.Equal(UserMemory.OperatingMode.TSTAT, ee.OpMode)
+    End Sub
+
+    <Fact>
     Public Sub MotorInfoLeavesTheDemandUnits()
         Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.MPT_35)
         ee.DemandUnits = UserMemory.UnitsType.Percent

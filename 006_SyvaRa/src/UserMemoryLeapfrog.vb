@@ -844,7 +844,7 @@ Public Class UserMemoryLeapfrog
     'Not Supported
     Protected Overrides Property PWM_Mode As Boolean
         Get
-            Throw New NotImplementedException()
+            Return False
         End Get
         Set(ByVal value As Boolean)
             Throw New NotImplementedException()
@@ -880,7 +880,7 @@ Public Class UserMemoryLeapfrog
     'Not Supported
     Protected Overrides Property Serial_Input_Mode As Boolean
         Get
-            Throw New NotImplementedException()
+            Return False
         End Get
         Set(ByVal value As Boolean)
             Throw New NotImplementedException()
