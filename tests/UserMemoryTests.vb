@@ -164,6 +164,15 @@ Public Class UserMemoryTests
     End Sub
 
     <Fact>
+    Public Sub LeapfrogInfineonIGBTThermalModelCanBeSelected()
+        Dim ee As UserMemoryLeapfrog = CType(Globals.NewUserMemory(UserMemory.ProductTypes.LEAPFROG), UserMemoryLeapfrog)
+        ee.SelectInfineonIGBTThermalModel = True
+        Assert.True(ee.SelectInfineonIGBTThermalModel)
+        ee.SelectInfineonIGBTThermalModel = False
+        Assert.False(ee.SelectInfineonIGBTThermalModel)
+    End Sub
+
+    <Fact>
     Public Sub MotorInfoLeavesTheDemandUnits()
         Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.MPT_35)
         ee.DemandUnits = UserMemory.UnitsType.Percent

@@ -117,7 +117,11 @@ Public Class UserMemoryLeapfrog
             Return (Me.ByteValueAt("_nvMflg0") And &H1) <> 0
         End Get
         Set(ByVal value As Boolean)
-            Me.ByteValueAt("_nvMflg0") = (Me.ByteValueAt("_nvMflg0") And &HFE)
+            If (value = True) Then
+                Me.ByteValueAt("_nvMflg0") = (Me.ByteValueAt("_nvMflg0") Or &H1)
+            Else
+                Me.ByteValueAt("_nvMflg0") = (Me.ByteValueAt("_nvMflg0") And &HFE)
+            End If
         End Set
     End Property
 
