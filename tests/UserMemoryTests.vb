@@ -173,6 +173,25 @@ Public Class UserMemoryTests
     End Sub
 
     <Fact>
+    Public Sub OffDelaysOfASmallMaximumReadBackAsSet()
+        Dim symax As UserMemorySyMAXi56 = CType(Globals.NewUserMemory(UserMemory.ProductTypes.SYMAX_I56), UserMemorySyMAXi56)
+        symax.ByteValueAt("_nvDelMax") = 20
+        For Each delay As String In symax.GetOffDelays().Split("|"c)
+            symax.OffDelay(UserMemory.Tap.T1) = Short.Parse(delay)
+            Assert.Equal(Short.Parse(delay), symax.OffDelay(UserMemory.Tap.T1))
+        Next
+        symax.ByteValueAt("_nvDelMax") = 0
+        symax.OffDelay(UserMemory.Tap.T1) = 0
+        Assert.Equal(0S, symax.OffDelay(UserMemory.Tap.T1))
+
+        ' Code 1 with a maximum of 20 reads 5 * 20 * 0.1 / 4 = 2.5, rounded to 2.
+        Dim mpt29 As UserMemory_MPT_29 = CType(Globals.NewUserMemory(UserMemory.ProductTypes.MPT_29), UserMemory_MPT_29)
+        mpt29.MaxOffDelay = 20
+        mpt29.OffDelay(UserMemory.Tap.T1) = 2
+        Assert.Equal(2S, mpt29.OffDelay(UserMemory.Tap.T1))
+    End Sub
+
+    <Fact>
     Public Sub MotorInfoLeavesTheDemandUnits()
         Dim ee As UserMemory = Globals.NewUserMemory(UserMemory.ProductTypes.MPT_35)
         ee.DemandUnits = UserMemory.UnitsType.Percent

@@ -683,11 +683,10 @@ Public Class UserMemorySyMAXi56
             factor(14) = 193
             factor(15) = 255
 
-            ' This inverts the getter: value * 4 / (_nvDelMax * 0.1) is rounded to a Short and
-            ' must equal a table entry exactly. Example: _nvDelMax 40 and value 9 give 9 * 4 / 4 =
-            ' 9, which is index 3. Any other result makes IndexOf return -1, which does not fit in
-            ' a Byte. An _nvDelMax of 0 makes the divisor zero.
-            newTimeOnTap = CType(Array.IndexOf(factor, Int32.Parse(CType(CType(value * 4 / (MaxTapValue * stepMS), Short), String))), Byte)
+            ' This inverts the getter: the table entry nearest to value * 4 / (_nvDelMax * 0.1) is
+            ' taken. Example: _nvDelMax 40 and value 9 give 9 * 4 / 4 = 9, which is index 3. An
+            ' _nvDelMax of 0 makes the divisor zero, and index 0 is taken.
+            newTimeOnTap = CType(Array.IndexOf(factor, factor.OrderBy(Function(f) Math.Abs(f - value * 4 / (MaxTapValue * stepMS))).First()), Byte)
             '_nvDelFlg1/2/3/4/5/6/7/8 b4-b7 = time on tap  This facilitates the off delay toggling.
             Me.ByteValueAt("_nvDelFlg" & tapNo.ToString.Remove(0, 1)) = CType((newTimeOnTap << 4) + (oldDelayFlags And &HF) And &HFF, Byte)
         End Set

@@ -822,12 +822,10 @@ Partial Public Class UserMemory_MPT_29
             Dim scaleCode As Byte
 
             'IN3P2 we have ost as parameter
-            scaleToSet = CType(Math.Round((Value * 4 * 10 / MaxOffDelay), 0), Byte)
+            scaleToSet = arrOffDelayScale.OrderBy(Function(s) Math.Abs(s - Value * 4 * 10 / MaxOffDelay)).First()
 
-            ' The setter inverts that. Round(Value * 40 / MaxOffDelay) must hit a table entry
-            ' exactly: 30 with MaxOffDelay 100 gives 12, which is code 4. A result between entries
-            ' makes IndexOf return -1, and the Byte conversion then throws an OverflowException.
-            ' MaxOffDelay must be nonzero.
+            ' The setter inverts that with the table entry nearest to Value * 40 / MaxOffDelay: 30
+            ' with MaxOffDelay 100 gives 12, which is code 4. A MaxOffDelay of 0 gives code 0.
             scaleCode = CType(Array.IndexOf(arrOffDelayScale, scaleToSet), Byte)
 
             Select Case tapNo
