@@ -282,4 +282,14 @@ Public Class ReportTests
         Return dark
     End Function
 
+    <Fact>
+    Public Sub PrintSetupOfALandscapeLabelStartsInLandscape()
+        Dim dwg As DrawablePicture = Report.Load(Definition.Replace("PageSettings_Landscape=""false""", "PageSettings_Landscape=""true"""), Nothing)
+        Dim printer As New PrinterSettings()
+        Dim page As New PageSettings(printer)
+        Assert.False(printer.DefaultPageSettings.Landscape)
+        ReportBase.SetPrinterSettings(printer, page, dwg, False)
+        Assert.True(page.Landscape)
+    End Sub
+
 End Class

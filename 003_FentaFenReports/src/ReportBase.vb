@@ -840,8 +840,7 @@ Partial Public Class ReportBase
         PageSettings.Margins.Right = drawing.PageSettings_MarginRight * 100
         PageSettings.Margins.Top = drawing.PageSettings_MarginTop * 100
         PageSettings.Margins.Bottom = drawing.PageSettings_MarginBottom * 100
-        ' Orientation comes from the printer's defaults, not from the drawing.
-        PageSettings.Landscape = PrinterSettings.DefaultPageSettings.Landscape
+        PageSettings.Landscape = drawing.PageSettings_Landscape
     End Sub
 
 
