@@ -292,4 +292,20 @@ Public Class ReportTests
         Assert.True(page.Landscape)
     End Sub
 
+    <Fact>
+    Public Sub ChoosingTheImageToolWhileATextIsTypedKeepsTheImageTool()
+        Using form As New Form(), editor As New ReportEditor()
+            editor.Dock = DockStyle.Fill
+            form.Controls.Add(editor)
+            form.Show()
+            Dim canvas As Control = editor.Controls.Find("pbCanvas", True)(0)
+            editor.ToolMode = ReportEditor.ToolModeOptions.Text
+            Drag(canvas, 50, 50, 50, 50)
+            editor.ToolMode = ReportEditor.ToolModeOptions.Image
+            Assert.Equal(ReportEditor.ToolModeOptions.Image, editor.ToolMode)
+            Drag(canvas, 100, 20, 160, 80)
+            Assert.IsType(Of DrawableImage)(Assert.Single(editor.Drawing.Drawables))
+        End Using
+    End Sub
+
 End Class

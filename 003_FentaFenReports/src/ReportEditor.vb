@@ -51,7 +51,7 @@ Imports System.IO
     Private _ToolMode As ToolModeOptions = ToolModeOptions.Pointer
     ''' <summary>
     ''' BeforeChangedToolMode fires before the change. AfterChangedToolMode always receives the
-    ''' requested mode, even when ChangeToolMode returned False and _ToolMode was put back.
+    ''' requested mode, even when ChangeToolMode returned False and _ToolMode was not changed.
     ''' </summary>
     Public Property ToolMode() As ToolModeOptions
         Get
@@ -61,11 +61,10 @@ Imports System.IO
             Dim OldToolMode As ToolModeOptions = _ToolMode
             If Value <> OldToolMode Then
                 RaiseEvent BeforeChangedToolMode(OldToolMode, Value)
-                ' _ToolMode already holds the new value while ChangeToolMode runs, and EndDrawing
-                ' reads it from there.
-                _ToolMode = Value
-                If Not ChangeToolMode(OldToolMode, Value) Then
-                    _ToolMode = OldToolMode
+                ' _ToolMode still holds the old value while ChangeToolMode runs, so EndDrawing
+                ' finishes a drawable in progress under the tool that drew it.
+                If ChangeToolMode(OldToolMode, Value) Then
+                    _ToolMode = Value
                 End If
                 RaiseEvent AfterChangedToolMode(OldToolMode, Value)
             End If
