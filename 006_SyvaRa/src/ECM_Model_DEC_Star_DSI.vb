@@ -84,6 +84,7 @@ Public Class ECM_Model_DEC_Star_DSI
         m_fields.Add("hilimitrate", String.Empty)
 
         m_fields.Add("auxoutblink", String.Empty)
+        m_fields.Add("importedfrom2p3", String.Empty)
 
         ' CBool throws InvalidCastException on an empty string, so the two Boolean-backed fields
         ' start as "False" rather than empty.
