@@ -282,14 +282,18 @@ Public Class ECM_Model_SyMAX_i56
 #Region "ee write methods"
     Private Sub WriteContModeToEE()
         Dim cm As RegulationMode = GetContMode(ContMode)
-        ' Only a CFM selection touches the flag, and it is set only when the memory allows it;
-        ' SPEED or any other mode leaves Constant_CFM_Mode unchanged.
+        ' CFM sets the flag only when the memory allows it. Clearing Constant_CFM_Mode does
+        ' nothing in this memory, so SPEED sets Constant_Speed_Mode instead. GetContMode maps any
+        ' other text, TORQUE included, to the SPEED code, so SPEED is matched by its text here and
+        ' any other mode leaves the memory's regulation mode unchanged.
         If (cm = RegulationMode.CFM) Then
             If m_EE.Constant_CFM_Mode_Allowed Then
                 m_EE.Constant_CFM_Mode = True
             Else
                 m_EE.Constant_CFM_Mode = False
             End If
+        ElseIf ContMode = "SPEED" Then
+            m_EE.Constant_Speed_Mode = True
         End If
     End Sub
 
