@@ -649,9 +649,10 @@ Public Class ECM_Model_59
         WriteOpModeToEE()
         WriteContModeToEE()
         WriteOutputStateToEE()
-        ' RotDir throws for any text other than "CW" or "CCW", including empty. By then the mode
-        ' and output state are already written, and nothing after this line is written.
-        m_EE.PWMRotation = CType(RotDir(Me.VSpdRotDir), UserMemory.Rotation_Direction)
+        ' Empty text leaves the rotation unchanged. RotDir throws for any other text than "CW" or
+        ' "CCW". By then the mode and output state are already written, and nothing after this line
+        ' is written.
+        If Not String.IsNullOrEmpty(Me.VSpdRotDir) Then m_EE.PWMRotation = CType(RotDir(Me.VSpdRotDir), UserMemory.Rotation_Direction)
         ' With NumberStyles.Any and the en-US format, "1,200" parses as 1200 and "12.0" as 12.
         ' "12.5" fails to parse.
         Dim parsedValue As Short

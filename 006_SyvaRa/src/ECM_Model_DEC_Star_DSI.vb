@@ -1205,11 +1205,11 @@ Public Class ECM_Model_DEC_Star_DSI
         WriteOutputStateToEE()
         WriteOverridesToEE()
 
-        ' RotDir has no empty-string case, so VSpdRotDir must be "CW" or "CCW" here. An empty
-        ' value throws InvalidEnumArgumentException; LoadProgramNode sets one for schema versions
-        ' below 5 when the file has no vspdrotdir element. The writes made above this line stay in
-        ' the memory image.
-        EE.PWMRotation = CType(RotDir(VSpdRotDir), Rotation_Direction)
+        ' Empty text, as in a new model or a file older than schema 5 without a vspdrotdir element,
+        ' leaves the rotation unchanged. Other text must be "CW" or "CCW"; RotDir throws
+        ' InvalidEnumArgumentException for anything else, and the writes made above this line stay
+        ' in the memory image.
+        If Not String.IsNullOrEmpty(VSpdRotDir) Then EE.PWMRotation = CType(RotDir(VSpdRotDir), Rotation_Direction)
 
         ' Empty text skips the write and leaves the memory image value as it was. Non-empty text
         ' that fails to parse still stores 0, because TryParse assigns its result argument either
