@@ -911,17 +911,18 @@ Public Class ECM_Model_3P0
             Case Else
                 DirectCast(EE, UserMemory3P0).MotorOffAtZeroDC = False
         End Select
-        ' Short.TryParse stores its result in the target even when parsing fails, so a
-        ' non-empty value that is not a valid Short, such as "abc" or "40000", writes 0 rather
-        ' than keeping the old memory value. Only an empty string skips the write.
-        If Not String.IsNullOrEmpty(MaxAirflow) Then Short.TryParse(MaxAirflow, NumberStyles.Any, numberFormatEnUS, DirectCast(EE, UserMemory3P0).AirflowDemandMax)
-        If Not String.IsNullOrEmpty(VSpdMinDemand) Then Short.TryParse(VSpdMinDemand, NumberStyles.Any, numberFormatEnUS, EE.PWMDemand(UserMemory.PWMDemandLevel.Min))
+        ' An empty value, or one that is not a valid Short, such as "abc" or "40000", keeps the
+        ' old memory value; the same holds for the A, K and high-limit values below.
+        Dim parsedValue As Short
+        Dim parsedDouble As Double
+        If Not String.IsNullOrEmpty(MaxAirflow) AndAlso Short.TryParse(MaxAirflow, NumberStyles.Any, numberFormatEnUS, parsedValue) Then DirectCast(EE, UserMemory3P0).AirflowDemandMax = parsedValue
+        If Not String.IsNullOrEmpty(VSpdMinDemand) AndAlso Short.TryParse(VSpdMinDemand, NumberStyles.Any, numberFormatEnUS, parsedValue) Then EE.PWMDemand(UserMemory.PWMDemandLevel.Min) = parsedValue
         ' This call uses the overload without NumberStyles.Any and numberFormatEnUS, so the
         ' current culture's integer rules apply here rather than the en-US rules of the
-        ' neighbouring fields. A failed parse still writes 0.
-        If Not String.IsNullOrEmpty(VSpdMaxDemand) Then Short.TryParse(VSpdMaxDemand, EE.PWMDemand(UserMemory.PWMDemandLevel.Max))
-        If Not String.IsNullOrEmpty(VSpdOn) Then Short.TryParse(VSpdOn, NumberStyles.Any, numberFormatEnUS, EE.PWMTurnOnPoint)
-        If Not String.IsNullOrEmpty(VSpdOff) Then Short.TryParse(VSpdOff, NumberStyles.Any, numberFormatEnUS, EE.PWMTurnOffPoint)
+        ' neighbouring fields.
+        If Not String.IsNullOrEmpty(VSpdMaxDemand) AndAlso Short.TryParse(VSpdMaxDemand, parsedValue) Then EE.PWMDemand(UserMemory.PWMDemandLevel.Max) = parsedValue
+        If Not String.IsNullOrEmpty(VSpdOn) AndAlso Short.TryParse(VSpdOn, NumberStyles.Any, numberFormatEnUS, parsedValue) Then EE.PWMTurnOnPoint = parsedValue
+        If Not String.IsNullOrEmpty(VSpdOff) AndAlso Short.TryParse(VSpdOff, NumberStyles.Any, numberFormatEnUS, parsedValue) Then EE.PWMTurnOffPoint = parsedValue
         'Need to pass non-blank OR default if wanting to zero out something or this setting more likely that we didn't
         'See a value we want for it
         If Pulses <> "" Then
@@ -939,15 +940,15 @@ Public Class ECM_Model_3P0
         End If
 
 
-        If A1 <> "" Then ParseToDouble(A1, DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A1))
-        If A2 <> "" Then ParseToDouble(A2, DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A2))
-        If A3 <> "" Then ParseToDouble(A3, DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A3))
-        If A4 <> "" Then ParseToDouble(A4, DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A4))
-        If Ki <> "" Then Short.TryParse(Ki, NumberStyles.Any, numberFormatEnUS, DirectCast(EE, UserMemory3P0).FeedbackConstant(UserMemory.FeedbackConstantLetter.Ki))
-        If Kp <> "" Then Short.TryParse(Kp, NumberStyles.Any, numberFormatEnUS, DirectCast(EE, UserMemory3P0).FeedbackConstant(UserMemory.FeedbackConstantLetter.Kp))
-        If Kd <> "" Then Short.TryParse(Kd, NumberStyles.Any, numberFormatEnUS, DirectCast(EE, UserMemory3P0).FeedbackConstant(UserMemory.FeedbackConstantLetter.Kd))
-        If HiLimitSpeed <> "" Then Short.TryParse(HiLimitSpeed, NumberStyles.Any, numberFormatEnUS, DirectCast(EE, UserMemory3P0).MultHiLimitSpeed)
-        If HiLimitRate <> "" Then Short.TryParse(HiLimitRate, NumberStyles.Any, numberFormatEnUS, DirectCast(EE, UserMemory3P0).MultHiLimitRate)
+        If A1 <> "" AndAlso ParseToDouble(A1, parsedDouble) Then DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A1) = parsedDouble
+        If A2 <> "" AndAlso ParseToDouble(A2, parsedDouble) Then DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A2) = parsedDouble
+        If A3 <> "" AndAlso ParseToDouble(A3, parsedDouble) Then DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A3) = parsedDouble
+        If A4 <> "" AndAlso ParseToDouble(A4, parsedDouble) Then DirectCast(EE, UserMemory3P0).DemandConstant_Airflow(UserMemory.ConstantLetter.A4) = parsedDouble
+        If Ki <> "" AndAlso Short.TryParse(Ki, NumberStyles.Any, numberFormatEnUS, parsedValue) Then DirectCast(EE, UserMemory3P0).FeedbackConstant(UserMemory.FeedbackConstantLetter.Ki) = parsedValue
+        If Kp <> "" AndAlso Short.TryParse(Kp, NumberStyles.Any, numberFormatEnUS, parsedValue) Then DirectCast(EE, UserMemory3P0).FeedbackConstant(UserMemory.FeedbackConstantLetter.Kp) = parsedValue
+        If Kd <> "" AndAlso Short.TryParse(Kd, NumberStyles.Any, numberFormatEnUS, parsedValue) Then DirectCast(EE, UserMemory3P0).FeedbackConstant(UserMemory.FeedbackConstantLetter.Kd) = parsedValue
+        If HiLimitSpeed <> "" AndAlso Short.TryParse(HiLimitSpeed, NumberStyles.Any, numberFormatEnUS, parsedValue) Then DirectCast(EE, UserMemory3P0).MultHiLimitSpeed = parsedValue
+        If HiLimitRate <> "" AndAlso Short.TryParse(HiLimitRate, NumberStyles.Any, numberFormatEnUS, parsedValue) Then DirectCast(EE, UserMemory3P0).MultHiLimitRate = parsedValue
 
         ' A Nothing ArchiveInfo keeps whatever archive data the memory image already holds.
         If Not ArchiveInfo Is Nothing Then DirectCast(m_EE, UserMemory3P0).ArchiveInfo = ArchiveInfo

@@ -2390,19 +2390,19 @@ Public Class ECM_Model_5P0
         EE5.Rotation = RotDir(t1RotDir)
         If VSpdRotDir <> "" Then EE.PWMRotation = RotDir(VSpdRotDir)
 
-        ' The four VSpd values that follow are parsed only when non-empty, so empty text keeps the
-        ' memory value. Non-numeric text still writes 0, because TryParse returns its out value
-        ' through the ByRef property.
+        ' The four VSpd values that follow are written only when they parse, so empty or
+        ' non-numeric text keeps the memory value.
         WriteFieldSelectTapsToEE()
+        Dim parsedValue As Short
 
         'INT - vspdmindemand
-        If Not String.IsNullOrEmpty(VSpdMinDemand) Then Short.TryParse(VSpdMinDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, EE.PWMDemand(PWMDemandLevel.Min))
+        If Not String.IsNullOrEmpty(VSpdMinDemand) AndAlso Short.TryParse(VSpdMinDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then EE.PWMDemand(PWMDemandLevel.Min) = parsedValue
         'INT - vspdmaxdemand
-        If Not String.IsNullOrEmpty(VSpdMaxDemand) Then Short.TryParse(VSpdMaxDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, EE.PWMDemand(PWMDemandLevel.Max))
+        If Not String.IsNullOrEmpty(VSpdMaxDemand) AndAlso Short.TryParse(VSpdMaxDemand, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then EE.PWMDemand(PWMDemandLevel.Max) = parsedValue
         'INT - vspdon
-        If Not String.IsNullOrEmpty(VSpdOn) Then Short.TryParse(VSpdOn, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, EE.PWMTurnOnPoint)
+        If Not String.IsNullOrEmpty(VSpdOn) AndAlso Short.TryParse(VSpdOn, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then EE.PWMTurnOnPoint = parsedValue
         'INT - vspdoff
-        If Not String.IsNullOrEmpty(VSpdOff) Then Short.TryParse(VSpdOff, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, EE.PWMTurnOffPoint)
+        If Not String.IsNullOrEmpty(VSpdOff) AndAlso Short.TryParse(VSpdOff, Globalization.NumberStyles.Any, ECM_Model.numberFormatEnUS, parsedValue) Then EE.PWMTurnOffPoint = parsedValue
 
         ' TryParse assigns its out argument even when it fails, and VB copies that back into a
         ' property passed ByRef. So empty or malformed text writes False or 0 into memory rather
