@@ -954,7 +954,7 @@ Public Class ECM_Model_2P3
         'After checking the point of origin, if next four lines for label are blank then return with successful = True
         Dim index() As Integer = {31, 32, 33, 34}
         For n As Integer = 0 To index.Count() - 1
-            If lines(index(n)).Length = 0 Then
+            If index(n) >= lines.Count OrElse lines(index(n)).Length = 0 Then
                 successful = True
                 Exit For
             End If
@@ -991,7 +991,7 @@ Public Class ECM_Model_2P3
         ' spaces therefore collapses runs of spaces.
         Dim index() As Integer = {43, 44, 45, 46}
         For n As Integer = 0 To index.Count() - 1
-            If lines(index(n)).Length = 0 Then
+            If index(n) >= lines.Count OrElse lines(index(n)).Length = 0 Then
                 successful = True
                 Exit For
             End If
