@@ -1211,13 +1211,13 @@ Public Class ECM_Model_DEC_Star_DSI
         ' in the memory image.
         If Not String.IsNullOrEmpty(VSpdRotDir) Then EE.PWMRotation = CType(RotDir(VSpdRotDir), Rotation_Direction)
 
-        ' Empty text skips the write and leaves the memory image value as it was. Non-empty text
-        ' that fails to parse still stores 0, because TryParse assigns its result argument either
-        ' way.
-        If Not String.IsNullOrEmpty(VSpdMinDemand) Then Short.TryParse(VSpdMinDemand, EE.PWMDemand(UserMemory.PWMDemandLevel.Min))
-        If Not String.IsNullOrEmpty(VSpdMaxDemand) Then Short.TryParse(VSpdMaxDemand, EE.PWMDemand(UserMemory.PWMDemandLevel.Max))
-        If Not String.IsNullOrEmpty(VSpdOn) Then Short.TryParse(VSpdOn, EE.PWMTurnOnPoint)
-        If Not String.IsNullOrEmpty(VSpdOff) Then Short.TryParse(VSpdOff, EE.PWMTurnOffPoint)
+        ' Empty text, or text that fails to parse, skips the write and leaves the memory image
+        ' value as it was.
+        Dim parsedValue As Short
+        If Not String.IsNullOrEmpty(VSpdMinDemand) AndAlso Short.TryParse(VSpdMinDemand, parsedValue) Then EE.PWMDemand(UserMemory.PWMDemandLevel.Min) = parsedValue
+        If Not String.IsNullOrEmpty(VSpdMaxDemand) AndAlso Short.TryParse(VSpdMaxDemand, parsedValue) Then EE.PWMDemand(UserMemory.PWMDemandLevel.Max) = parsedValue
+        If Not String.IsNullOrEmpty(VSpdOn) AndAlso Short.TryParse(VSpdOn, parsedValue) Then EE.PWMTurnOnPoint = parsedValue
+        If Not String.IsNullOrEmpty(VSpdOff) AndAlso Short.TryParse(VSpdOff, parsedValue) Then EE.PWMTurnOffPoint = parsedValue
 
         ' Unlike the four demand values above, this call and the parses after it have no
         ' empty-string guard. TryParse always assigns its result, so empty or non-numeric text
