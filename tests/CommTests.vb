@@ -160,6 +160,20 @@ Public Class CommTests
     End Sub
 
     <Fact>
+    Public Sub WritesSecondaryMemoryFromBytesOnceTheWriteCompletes()
+        m_device.Start("X13", PORT)
+        Dim bytes() As Byte = {1, 2, 3, 4}
+        Assert.True(m_cm.WriteSecondaryMemory(bytes, 0, &HAD, 4), m_cm.ErrorMessage)
+        ' The completion message was taken by the write, so the next command gets its own reply.
+        Dim rpm As Single
+        Assert.True(m_cm.RequestSpeed(rpm, False), m_cm.ErrorMessage)
+        ' A motor taken off the interface answers nothing.
+        m_device.SwapMotor()
+        Threading.Thread.Sleep(500)
+        Assert.False(m_cm.WriteSecondaryMemory(bytes, 0, &HAD, 4))
+    End Sub
+
+    <Fact>
     Public Sub RunsTheMotorAndStopsIt()
         m_device.Start("X13", PORT)
         Dim rpm As Single

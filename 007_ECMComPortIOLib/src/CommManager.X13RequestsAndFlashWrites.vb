@@ -587,11 +587,14 @@ ExitWithError:
         For retry = 0 To 2
             Response = SendX13Packet(packet, intTimeoutMs)
 
-            ' Unlike the other overload, a reply whose first byte echoes the command counts as
-            ' success. No separate completion message is awaited.
-            If Response(0) = Command Then
-                complete = True
-                Exit For
+            ' As in the other overload, the in-progress acknowledgement is followed by the
+            ' completion message, which alone counts as success.
+            If Response.Length >= 4 AndAlso Response(0) = Command Then
+                ReDim Response(7)
+                If GetReply(Response, 8, 9000) = 8 AndAlso Response(0) = Command Then
+                    complete = True
+                    Exit For
+                End If
             End If
             If retry = 2 Then
                 LogErrorMessage(ComErr.write_secondary_user_memory_failure)
