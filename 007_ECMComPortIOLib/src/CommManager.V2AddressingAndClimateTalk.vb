@@ -280,7 +280,7 @@ Partial Public Class CommManager
     ''' <summary>
     ''' Moves the motor from OldAddress to OldAddress + 1 and pings the new address. This repeats up
     ''' to 25 times until the motor answers there with a complete, non-conflicting reply. False
-    ''' means a set or ping call failed outright.
+    ''' means a set or ping call failed outright, or the motor never answered so.
     ''' </summary>
     Public Function ReAddressMotorV2(ByVal OldAddress As Short) As Boolean
 
@@ -314,7 +314,7 @@ Partial Public Class CommManager
 
         Loop
 
-        Return True
+        Return MotorAddressed
     End Function
 
     ''' <summary>
