@@ -986,10 +986,8 @@ Partial Public Class CommManager
     'It will read response until cr, lf, or ':' or ','. Response
     'is captured in RcvBuf. It increases the buffer size 
     'for long messages such as read history command or any 
-    'other commands returning multiple lines. It will return
-    'a byte value in 0 to 255 inclueive as an acknowledgment;
-    '0 is returned when no response is received, no bytes were
-    'received or illegal response was received.
+    'other commands returning multiple lines. It returns the
+    'number of bytes received, 0 when none were received.
     '
     Private Function ReadResponse() As Integer
 
@@ -1001,12 +999,8 @@ Partial Public Class CommManager
         For i = 0 To wSize - 1
             RcvBuf(i) = TempRcvBuf(i)
         Next
-        ' When fewer than 2 bytes arrive, the byte count itself is returned. Otherwise byte 1 is
-        ' returned, which ReadX13Response compares with the count to check the message length.
-        ReadResponse = wSize ' default value in case of bad response
-        If wSize >= 2 Then
-            ReadResponse = TempRcvBuf(1) ' return value in SA byte
-        End If
+        ' The byte count, which the callers compare with the length the reply carries.
+        ReadResponse = wSize
     End Function
     Private Function CT_ReadResponse() As Integer
 
@@ -1017,12 +1011,8 @@ Partial Public Class CommManager
 
         Array.Copy(TempRcvBuf, RcvBuf, wSize)
 
-        CT_ReadResponse = wSize ' default value in case of bad response
-        ' When at least 9 bytes arrive, the return is byte 3 plus 6, the full message length,
-        ' rather than the byte count.
-        If wSize >= 9 Then
-            CT_ReadResponse = TempRcvBuf(3) + 6  ' return full message length
-        End If
+        ' The byte count, which the caller compares with the length the reply carries.
+        CT_ReadResponse = wSize
     End Function
     ''' <summary>
     ''' Any exception is swallowed, and the size reached so far is returned.
